@@ -1,0 +1,15 @@
+#!/usr/bin/env bash
+# Builds every project into out/ and runs the tests under Mono, with the web stand-in running.
+set -uo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+dotnet build Peldatia.sln -nologo -v q || exit 1
+log=$(mktemp)
+xvfb-run -a dotnet test tests/Peldatia.Tests.vbproj --no-build -nologo 2>&1 | tee "$log"
+rc=${PIPESTATUS[0]}
+line=$(grep -E 'Failed: +[0-9]+, Passed: +[0-9]+' "$log" | tail -1)
+passed=$(sed -E 's/.*Passed: +([0-9]+).*/\1/' <<<"$line")
+failed=$(sed -E 's/.*Failed: +([0-9]+).*/\1/' <<<"$line")
+echo "${passed:-0} passed, ${failed:-0} failed"
+[ -n "$line" ] || rc=1
+exit $rc
