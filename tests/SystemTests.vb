@@ -1,0 +1,34 @@
+Imports Xunit
+Imports Peldatia
+
+Public Class SystemTests
+    <Fact> Public Sub RegistryValueRoundTrip()
+        Const key As String = "Software\Francophonie\Peldatia\Miscellaneous"
+        SystemCtrl.RegWriteData_User(key, "TestValue", 42)
+        Assert.Equal(42, CInt(SystemCtrl.RegReadData_User(key, "TestValue", 0)))
+        Assert.Equal("none", SystemCtrl.RegReadData_User(key, "NoSuchValue", "none"))
+    End Sub
+
+    <Fact> Public Sub ResourcesGiveTextImageAndIcon()
+        FrResource.Initialize()
+        Assert.Equal("确定", FrResource.GetText("BtnOk"))
+        Assert.NotNull(FrResource.GetImage("frmReg.Bar1.jpg"))
+        Assert.NotNull(FrResource.GetIcon("frmReg.ico"))
+    End Sub
+
+    <Fact> Public Sub SimplifiedTraditionalConversion()
+        Dim s As String = "法语词典：这个单词的解释"
+        SystemCtrl.GetBig5(s)
+        Assert.Equal("法語詞典：這個單詞的解釋", s)
+        SystemCtrl.GetGB(s)
+        Assert.Equal("法语词典：这个单词的解释", s)
+    End Sub
+
+    <Fact> Public Sub LicenceKeyRefused()
+        Dim machine As String = SystemCtrl.getMachineCode()
+        Assert.NotEqual("00000000", machine)
+        Assert.False(SystemCtrl.ValidLicenseCode("012345678901234567890"))
+        Assert.False(SystemCtrl.CheckREGKey(machine, "ABCDE-FGHIJ-KLMNO-PQRST"))
+        Assert.False(SystemCtrl.CheckREGKey(SystemCtrl.getDiffMachineCode(machine), "ABCDE-FGHIJ-KLMNO-PQRST"))
+    End Sub
+End Class
