@@ -300,8 +300,17 @@ Partial Public Module SystemCtrl
         End Select
     End Sub
 
+    ''' <summary>The active form, or the one that holds the focus.</summary>
+    Private Function ForegroundForm() As Form
+        If Form.ActiveForm IsNot Nothing Then Return Form.ActiveForm
+        For Each f As Form In Application.OpenForms
+            If f.ContainsFocus Then Return f
+        Next
+        Return Nothing
+    End Function
+
     Public Function GetForegroundWindow() As Integer
-        Dim f As Form = Form.ActiveForm
+        Dim f As Form = ForegroundForm()
         If f Is Nothing Then Return 0
         Return f.Handle.ToInt32()
     End Function
@@ -311,20 +320,34 @@ Partial Public Module SystemCtrl
         If frm IsNot Nothing Then frm.Activate()
     End Sub
 
-    ''' <summary>Ctrl+V to the window that has the focus.</summary>
+    ''' <summary>Types the text into the text box or combo box that has the focus, at its caret.</summary>
+    Private Sub TypeText(ByVal text As String)
+        Dim c As Control = ForegroundForm()
+        While TypeOf c Is ContainerControl AndAlso CType(c, ContainerControl).ActiveControl IsNot Nothing
+            c = CType(c, ContainerControl).ActiveControl
+        End While
+        If TypeOf c Is TextBoxBase Then
+            CType(c, TextBoxBase).SelectedText = text
+        ElseIf TypeOf c Is ComboBox Then
+            CType(c, ComboBox).SelectedText = text
+        End If
+    End Sub
+
+    ''' <summary>Ctrl+V: pastes the clipboard text into the focused text box.</summary>
     Public Sub SendPasteKey()
-        SendKeys.SendWait("^v")
+        If Clipboard.ContainsText() Then TypeText(Clipboard.GetText())
     End Sub
 
     ''' <summary>
-    ''' Replays a key press (letters, digits, the number pad and the punctuation keys) to the
-    ''' control that has the focus, shifted if Shift is held.
+    ''' Replays a key press (letters, digits, the number pad and the punctuation keys) into the
+    ''' focused text box; a letter is a capital while Shift is held.
     ''' </summary>
     Public Sub keybd_event(ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Integer, ByVal dwExtraInfo As Integer)
         Dim k As Keys = CType(bVk, Keys)
         Dim ch As String = Nothing
         If (k >= Keys.A AndAlso k <= Keys.Z) Then
             ch = ChrW(AscW("a"c) + k - Keys.A)
+            If (Control.ModifierKeys And Keys.Shift) = Keys.Shift Then ch = ch.ToUpper()
         ElseIf k >= Keys.D0 AndAlso k <= Keys.D9 Then
             ch = ChrW(AscW("0"c) + k - Keys.D0)
         ElseIf k >= Keys.NumPad0 AndAlso k <= Keys.NumPad9 Then
@@ -333,11 +356,9 @@ Partial Public Module SystemCtrl
             Dim i As Integer = Array.IndexOf({Keys.Space, Keys.Multiply, Keys.Add, Keys.Subtract, Keys.Decimal, Keys.Divide,
                 Keys.OemSemicolon, Keys.Oemplus, Keys.Oemcomma, Keys.OemMinus, Keys.OemPeriod, Keys.OemQuestion,
                 Keys.Oemtilde, Keys.OemOpenBrackets, Keys.OemPipe, Keys.OemCloseBrackets, Keys.OemQuotes}, k)
-            If i >= 0 Then ch = {" ", "*", "{+}", "-", ".", "/", ";", "=", ",", "-", ".", "/", "`", "{[}", "\", "{]}", "'"}(i)
+            If i >= 0 Then ch = " *+-./;=,-./`[\]'".Substring(i, 1)
         End If
-        If ch Is Nothing Then Return
-        If (Control.ModifierKeys And Keys.Shift) = Keys.Shift Then ch = "+" & ch
-        SendKeys.Send(ch)
+        If ch IsNot Nothing Then TypeText(ch)
     End Sub
 
     ''' <summary>The class of one of this program's windows: its .NET type.</summary>
@@ -368,7 +389,8 @@ Partial Public Module SystemCtrl
         Try
             Dim parts As String() = File.ReadAllText(runFile).Split(" "c)
             Dim other As Process = Process.GetProcessById(CInt(parts(0)))
-            If other.Id <> me_.Id AndAlso other.StartTime.Ticks.ToString() = parts(1) Then Return other.Id
+            ' Start times read from another process differ a little from the process's own.
+            If other.Id <> me_.Id AndAlso Math.Abs(other.StartTime.Ticks - CLng(parts(1))) < TimeSpan.TicksPerSecond * 2 Then Return other.Id
         Catch ex As Exception
         End Try
         Try
