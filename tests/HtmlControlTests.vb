@@ -4,7 +4,9 @@ Imports Peldatia.Html
 
 Public Class HtmlControlTests
     Private Shared Function NewView() As HtmlControl
-        Return New HtmlControl With {.Size = New Size(400, 300)}
+        Dim h As New HtmlControl With {.Size = New Size(400, 300)}
+        h.CreateControl()
+        Return h
     End Function
 
     Private Shared Function Engine(ByVal h As HtmlControl) As PageView
@@ -90,5 +92,12 @@ Public Class HtmlControlTests
         h.LoadHtml("<p>maison bleue</p>")
         GetType(PageView).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Engine(h), {New MouseEventArgs(MouseButtons.Left, 2, 12, 12, 0)})
         Assert.Equal("maison", word)
+    End Sub
+
+    <Fact> Public Sub JumpToAnchorScrollsToTheSection()
+        Dim h = NewView()
+        h.LoadHtml("<p>" & String.Join("<br>", Enumerable.Repeat("ligne", 80)) & "</p><div id=""FC"">section</div>")
+        h.JumpToAnchor("FC")
+        Assert.True(Engine(h).AutoScrollPosition.Y < -500)
     End Sub
 End Class

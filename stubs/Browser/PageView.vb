@@ -39,6 +39,7 @@ Namespace Browser
         Private lines As New List(Of LineBox)
         Private fonts As New Dictionary(Of String, Font)
         Private fmt As StringFormat
+        Private g As Graphics = Graphics.FromImage(New Bitmap(1, 1))
         Private _text As String = ""
         Private selStart, selLen, anchor As Integer
         Private dragging As Boolean
@@ -143,7 +144,7 @@ Namespace Browser
             Return fonts(key)
         End Function
 
-        Private Function Measure(ByVal g As Graphics, ByVal s As String, ByVal f As Font) As Single
+        Private Function Measure(ByVal s As String, ByVal f As Font) As Single
             If s.Length = 0 Then Return 0
             Return g.MeasureString(s, f, New PointF(0, 0), fmt).Width
         End Function
@@ -152,54 +153,52 @@ Namespace Browser
         Private Sub DoLayout()
             lines.Clear()
             Dim width = Math.Max(50, ClientSize.Width - 2 * Pad - SystemInformation.VerticalScrollBarWidth)
-            Using bmp As New Bitmap(1, 1), g = Graphics.FromImage(bmp)
-                Dim line As New LineBox With {.Top = Pad}
-                Dim x As Single = 0
-                Dim newLine = Sub()
-                                  If line.Height = 0 Then line.Height = GetFont(New PageRun).GetHeight()
-                                  lines.Add(line)
-                                  line = New LineBox With {.Top = line.Top + line.Height}
-                                  x = 0
-                              End Sub
-                For Each r In Runs
-                    Dim f = GetFont(r)
-                    If r.Field IsNot Nothing Then
-                        If x > 0 AndAlso x + r.Field.Width > width Then newLine()
-                        line.Frags.Add(New Frag With {.X = x, .W = r.Field.Width, .Start = r.Start, .Text = "", .Run = r, .F = f})
-                        line.Height = Math.Max(line.Height, r.Field.Height + 2)
-                        x += r.Field.Width + 4
-                        Continue For
+            Dim line As New LineBox With {.Top = Pad}
+            Dim x As Single = 0
+            Dim newLine = Sub()
+                              If line.Height = 0 Then line.Height = GetFont(New PageRun).GetHeight()
+                              lines.Add(line)
+                              line = New LineBox With {.Top = line.Top + line.Height}
+                              x = 0
+                          End Sub
+            For Each r In Runs
+                Dim f = GetFont(r)
+                If r.Field IsNot Nothing Then
+                    If x > 0 AndAlso x + r.Field.Width > width Then newLine()
+                    line.Frags.Add(New Frag With {.X = x, .W = r.Field.Width, .Start = r.Start, .Text = "", .Run = r, .F = f})
+                    line.Height = Math.Max(line.Height, r.Field.Height + 2)
+                    x += r.Field.Width + 4
+                    Continue For
+                End If
+                Dim i = 0
+                While i < r.Text.Length
+                    Dim c = r.Text(i)
+                    If c = vbLf Then newLine() : i += 1 : Continue While
+                    Dim j = i + 1
+                    If Char.IsWhiteSpace(c) Then
+                        While j < r.Text.Length AndAlso r.Text(j) = " "c : j += 1 : End While
+                    ElseIf AscW(c) < &H2E80 Then
+                        While j < r.Text.Length AndAlso Not Char.IsWhiteSpace(r.Text(j)) AndAlso AscW(r.Text(j)) < &H2E80 : j += 1 : End While
                     End If
-                    Dim i = 0
-                    While i < r.Text.Length
-                        Dim c = r.Text(i)
-                        If c = vbLf Then newLine() : i += 1 : Continue While
-                        Dim j = i + 1
-                        If Char.IsWhiteSpace(c) Then
-                            While j < r.Text.Length AndAlso r.Text(j) = " "c : j += 1 : End While
-                        ElseIf AscW(c) < &H2E80 Then
-                            While j < r.Text.Length AndAlso Not Char.IsWhiteSpace(r.Text(j)) AndAlso AscW(r.Text(j)) < &H2E80 : j += 1 : End While
+                    Dim tok = r.Text.Substring(i, j - i)
+                    Dim tw = Measure(tok, f)
+                    If x > 0 AndAlso x + tw > width AndAlso Not Char.IsWhiteSpace(c) Then newLine()
+                    If Not (x = 0 AndAlso Char.IsWhiteSpace(c)) Then
+                        Dim last = If(line.Frags.Count > 0, line.Frags(line.Frags.Count - 1), Nothing)
+                        If last IsNot Nothing AndAlso last.Run Is r AndAlso last.Start + last.Text.Length = r.Start + i Then
+                            last.Text &= tok
+                            last.W = Measure(last.Text, f)
+                        Else
+                            line.Frags.Add(New Frag With {.X = x, .W = tw, .Start = r.Start + i, .Text = tok, .Run = r, .F = f})
                         End If
-                        Dim tok = r.Text.Substring(i, j - i)
-                        Dim tw = Measure(g, tok, f)
-                        If x > 0 AndAlso x + tw > width AndAlso Not Char.IsWhiteSpace(c) Then newLine()
-                        If Not (x = 0 AndAlso Char.IsWhiteSpace(c)) Then
-                            Dim last = If(line.Frags.Count > 0, line.Frags(line.Frags.Count - 1), Nothing)
-                            If last IsNot Nothing AndAlso last.Run Is r AndAlso last.Start + last.Text.Length = r.Start + i Then
-                                last.Text &= tok
-                                last.W = Measure(g, last.Text, f)
-                            Else
-                                line.Frags.Add(New Frag With {.X = x, .W = tw, .Start = r.Start + i, .Text = tok, .Run = r, .F = f})
-                            End If
-                            x = line.Frags(line.Frags.Count - 1).X + line.Frags(line.Frags.Count - 1).W
-                            line.Height = Math.Max(line.Height, f.GetHeight())
-                        End If
-                        i = j
-                    End While
-                Next
-                If line.Frags.Count > 0 Then newLine()
-                AutoScrollMinSize = New Size(0, CInt(line.Top + Pad))
-            End Using
+                        x = line.Frags(line.Frags.Count - 1).X + line.Frags(line.Frags.Count - 1).W
+                        line.Height = Math.Max(line.Height, f.GetHeight())
+                    End If
+                    i = j
+                End While
+            Next
+            If line.Frags.Count > 0 Then newLine()
+            AutoScrollMinSize = New Size(0, CInt(line.Top + Pad))
             Invalidate()
         End Sub
 
@@ -213,8 +212,8 @@ Namespace Browser
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             MyBase.OnPaint(e)
-            Dim g = e.Graphics
-            g.TranslateTransform(Pad, AutoScrollPosition.Y)
+            Dim pg = e.Graphics
+            pg.TranslateTransform(Pad, AutoScrollPosition.Y)
             Dim selEnd = selStart + selLen
             Using selBrush As New SolidBrush(Color.FromArgb(110, SystemColors.Highlight))
                 For Each l In lines
@@ -224,15 +223,15 @@ Namespace Browser
                         Dim h = fr.F.GetHeight()
                         Dim top = l.Top + l.Height - h
                         If fr.Run.BackColor <> Color.Empty Then
-                            Using b As New SolidBrush(fr.Run.BackColor) : g.FillRectangle(b, fr.X, top, fr.W, h) : End Using
+                            Using b As New SolidBrush(fr.Run.BackColor) : pg.FillRectangle(b, fr.X, top, fr.W, h) : End Using
                         End If
                         Using b As New SolidBrush(If(fr.Run.Href IsNot Nothing, Color.Blue, fr.Run.ForeColor))
-                            g.DrawString(fr.Text, fr.F, b, fr.X, top, fmt)
+                            pg.DrawString(fr.Text, fr.F, b, fr.X, top, fmt)
                         End Using
                         Dim a = Math.Max(selStart, fr.Start) - fr.Start, z = Math.Min(selEnd, fr.Start + fr.Text.Length) - fr.Start
                         If z > a Then
-                            Dim x1 = Measure(g, fr.Text.Substring(0, a), fr.F)
-                            g.FillRectangle(selBrush, fr.X + x1, top, Measure(g, fr.Text.Substring(0, z), fr.F) - x1, h)
+                            Dim x1 = Measure(fr.Text.Substring(0, a), fr.F)
+                            pg.FillRectangle(selBrush, fr.X + x1, top, Measure(fr.Text.Substring(0, z), fr.F) - x1, h)
                         End If
                     Next
                 Next
@@ -250,11 +249,9 @@ Namespace Browser
             If l Is Nothing Then Return 0
             For Each fr In l.Frags
                 If x < fr.X + fr.W OrElse fr Is l.Frags(l.Frags.Count - 1) Then
-                    Using bmp As New Bitmap(1, 1), g = Graphics.FromImage(bmp)
-                        For k = 0 To fr.Text.Length - 1
-                            If fr.X + (Measure(g, fr.Text.Substring(0, k), fr.F) + Measure(g, fr.Text.Substring(0, k + 1), fr.F)) / 2 > x Then Return fr.Start + k
-                        Next
-                    End Using
+                    For k = 0 To fr.Text.Length - 1
+                        If fr.X + (Measure(fr.Text.Substring(0, k), fr.F) + Measure(fr.Text.Substring(0, k + 1), fr.F)) / 2 > x Then Return fr.Start + k
+                    Next
                     Return fr.Start + fr.Text.Length
                 End If
             Next
@@ -312,7 +309,7 @@ Namespace Browser
         End Sub
 
         Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
-            ScrollBy(-e.Delta \ 120 * 3 * CInt(GetFont(New PageRun).GetHeight()))
+            ScrollBy((-e.Delta \ 120) * 3 * CInt(GetFont(New PageRun).GetHeight()))
         End Sub
 
         Protected Overrides Sub OnScroll(ByVal se As ScrollEventArgs)
