@@ -278,7 +278,7 @@ Namespace Html
         End Sub
 
         Private Shared Function Enc(ByVal s As String) As String
-            Return System.Net.WebUtility.HtmlEncode(s)
+            Return s.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace("""", "&quot;")
         End Function
 
         Private Sub Render(ByVal keepScroll As Boolean)
