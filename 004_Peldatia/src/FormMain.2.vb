@@ -259,10 +259,10 @@ Partial Public Class FormMain
         btnMouseAuto1.Checked = checked
         btnMouseHighLight.Checked = myStatus.config.Mouse_HighLightCap
 
-        If myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.ModifyKey Then
+        If myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.CapWhileModifyKey Then
             btnMouseAuto.Text = GetText("FrmMain.btnMouseAuto") + " (仅按下 " + myStatus.config.Mouse_CapModifyTxt + " 键时)"
             btnMouseAuto1.Text = btnMouseAuto.Text
-        ElseIf myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.OnEveryWord Then
+        ElseIf myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.AutoCap Then
             btnMouseAuto.Text = GetText("FrmMain.btnMouseAuto")
         End If
     End Sub

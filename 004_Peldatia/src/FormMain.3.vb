@@ -289,9 +289,9 @@ Partial Public Class FormMain
             Case "btnMouseAuto"
 
                 If Not btnMouseAuto.Checked Then
-                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.MouseCaption
+                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.AutoCap
                 Else
-                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.MouseCaptionForce
+                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.Manual
                 End If
                 mouseCaption.ChangeMouseCapStatus()
             Case "btnMouseHighLight"
@@ -442,9 +442,9 @@ Partial Public Class FormMain
             Case "btnMouseAuto"
 
                 If Not btnMouseAuto.Checked Then
-                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.MouseCaption
+                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.AutoCap
                 Else
-                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.MouseCaptionForce
+                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.Manual
                 End If
                 mouseCaption.ChangeMouseCapStatus()
             Case "btnMouseHighLight"

@@ -323,19 +323,19 @@ Partial Public Class FormMain
         Dim BalloonTips As String
         If Not Me.myNotifyIcon.Visible Then Exit Sub
         Select Case myStatus.config.Mouse_CapStatus
-            Case Configuration.MouseCapStatuses.Auto
+            Case Configuration.MouseCapStatuses.AutoCap
                 Me.myNotifyIcon.Icon = FrResource.GetIcon("btnAbout.ico")
                 BalloonTips = FrResource.GetText("FrmMain.Ballon.Mouse0")
                 ' NotifyIcon.Text throws if it exceeds 63 characters, so the prefix plus the tip
                 ' text must stay within that.
                 Me.myNotifyIcon.Text = "法语助手  | " & BalloonTips
-            Case Configuration.MouseCapStatuses.Manuel
+            Case Configuration.MouseCapStatuses.CapWhileModifyKey
                 Me.myNotifyIcon.Icon = FrResource.GetIcon("btnAbout.ico")
                 BalloonTips = FrResource.GetText("FrmMain.Ballon.Mouse1")
                 ' Manual mode shows the configured modifier in place of "Ctrl".
                 BalloonTips = BalloonTips.Replace("Ctrl", Me.myStatus.config.Mouse_CapModifyTxt)
                 Me.myNotifyIcon.Text = "法语助手  | " & BalloonTips
-            Case Configuration.MouseCapStatuses.Disableic
+            Case Configuration.MouseCapStatuses.Manual
                 BalloonTips = String.Format(FrResource.GetText("FrmMain.Ballon.Mouse2"), myStatus.config.ShortCut_MouseCaptionOnOFFName)
                 Me.myNotifyIcon.Text = "法语助手  | " & BalloonTips
                 Me.myNotifyIcon.Icon = FrResource.GetIcon("DisableMouse.ico")
@@ -355,11 +355,11 @@ Partial Public Class FormMain
         ' Any failure while setting the overlay is ignored, so a mode change never stops on it.
         Try
             Select Case myStatus.config.Mouse_CapStatus
-                Case Configuration.MouseCapStatuses.Auto
+                Case Configuration.MouseCapStatuses.AutoCap
                     Windows7.DesktopIntegration.Windows7Taskbar.SetTaskbarOverlayIcon(Me.Handle, FrResource.GetIcon("overlay_ok.ico"), Me.myNotifyIcon.Text)
-                Case Configuration.MouseCapStatuses.Manuel
+                Case Configuration.MouseCapStatuses.CapWhileModifyKey
                     Windows7.DesktopIntegration.Windows7Taskbar.SetTaskbarOverlayIcon(Me.Handle, FrResource.GetIcon("overlay_manual.ico"), Me.myNotifyIcon.Text)
-                Case Configuration.MouseCapStatuses.Disableic
+                Case Configuration.MouseCapStatuses.Manual
                     Windows7.DesktopIntegration.Windows7Taskbar.SetTaskbarOverlayIcon(Me.Handle, FrResource.GetIcon("overlay_stop.ico"), Me.myNotifyIcon.Text)
             End Select
         Catch ex As Exception

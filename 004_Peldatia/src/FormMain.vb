@@ -95,10 +95,10 @@ Partial Public Class FormMain : Inherits RibbonForm
 
                 Case 1028
 
-                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.DictAndCg
+                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.AutoCap
                     mouseCaption.ChangeMouseCapStatus()
                 Case 1029
-                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.Translation
+                    myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.Manual
                     mouseCaption.ChangeMouseCapStatus()
             End Select
         End If
