@@ -17,13 +17,22 @@ Namespace EXControls
         Public Sub AddControlToSubItem(ByVal c As Control, ByVal subItem As EXControlListViewSubItem)
             placed(subItem) = c
             c.Visible = False
-            Controls.Add(c)
+            Surface.Controls.Add(c)
         End Sub
 
         Public Shadows Sub EndUpdate()
             MyBase.EndUpdate()
             PlaceControls()
         End Sub
+
+        ' Mono draws the rows on an inner control covering the list; controls placed there show
+        ' above the rows (it shares the list's coordinates).
+        Private ReadOnly Property Surface As Control
+            Get
+                Dim f = GetType(ListView).GetField("item_control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Return If(If(f Is Nothing, Nothing, TryCast(f.GetValue(Me), Control)), Me)
+            End Get
+        End Property
 
         ' Puts each placed control over its cell; drops those whose row is gone.
         Private Sub PlaceControls()
@@ -34,11 +43,11 @@ Namespace EXControls
                     If s IsNot Nothing AndAlso placed.ContainsKey(s) Then live(s) = s.Bounds
                 Next
             Next
-            Dim top As Integer = If(HeaderStyle = ColumnHeaderStyle.None, 0, Font.Height + 6)
+            Dim top As Integer = If(TopItem Is Nothing, 0, TopItem.Bounds.Y)
             For Each kv In placed.ToList()
                 Dim r As Rectangle
                 If Not live.TryGetValue(kv.Key, r) Then
-                    Controls.Remove(kv.Value)
+                    kv.Value.Parent = Nothing
                     placed.Remove(kv.Key)
                 Else
                     kv.Value.Bounds = New Rectangle(r.X + 2, r.Y, Math.Max(r.Width - 2, 1), r.Height)

@@ -1,0 +1,193 @@
+' Stand-in for DevComponents.DotNetBar's item model (BaseItem and its sub item collection, the
+' enums): items live in Bar, RibbonControl or SuperTabControl, which show them with WinForms.
+Namespace DevComponents.DotNetBar
+
+    Public Enum eStyle
+        Metro
+    End Enum
+    Public Enum eCornerType
+        Square
+    End Enum
+    Public Enum eItemAlignment
+        Near
+        Far
+    End Enum
+    Public Enum eButtonStyle
+        [Default]
+        ImageAndText
+    End Enum
+    Public Enum eBorderType
+        None
+        SingleLine
+    End Enum
+    Public Enum eTabStripAlignment
+        Top
+        Left
+    End Enum
+    Public Enum eSuperTabStyle
+        Office2010BackstageBlue
+    End Enum
+
+    ' What shows a collection of items: rebuilt when the items change, told of clicks.
+    Friend Interface IItemHost
+        Sub Rebuild()
+        Sub OnItemClick(ByVal item As BaseItem)
+    End Interface
+
+    Public Class BaseItem
+        Private _text As String
+        Private _visible As Boolean = True
+        Friend Owner As SubItemsCollection
+        Friend View As ToolStripItem
+
+        Public Event Click As EventHandler
+
+        Public Sub New()
+            SubItems = New SubItemsCollection(Me, Nothing)
+        End Sub
+
+        Public Property Name As String
+        Public Property Tag As Object
+        Public ReadOnly Property SubItems As SubItemsCollection
+
+        Public Property Text As String
+            Get
+                Return _text
+            End Get
+            Set(ByVal value As String)
+                _text = value
+                Changed()
+            End Set
+        End Property
+
+        Public Property Visible As Boolean
+            Get
+                Return _visible
+            End Get
+            Set(ByVal value As Boolean)
+                _visible = value
+                Changed()
+            End Set
+        End Property
+
+        ' Clicks the item from code, as the user would.
+        Public Sub RaiseClick()
+            OnClick()
+            RaiseEvent Click(Me, EventArgs.Empty)
+            Dim h = Host
+            If h IsNot Nothing Then h.OnItemClick(Me)
+        End Sub
+
+        Friend Overridable Sub OnClick()
+        End Sub
+
+        Friend ReadOnly Property Host As IItemHost
+            Get
+                Dim c As SubItemsCollection = Owner
+                While c IsNot Nothing AndAlso c.Host Is Nothing AndAlso c.Parent IsNot Nothing
+                    c = c.Parent.Owner
+                End While
+                Return If(c Is Nothing, Nothing, c.Host)
+            End Get
+        End Property
+
+        ' Brings the shown item up to date with this one.
+        Friend Sub Changed()
+            If View IsNot Nothing Then ApplyTo(View)
+        End Sub
+
+        Friend Sub Restructure()
+            Dim h = Host
+            If h IsNot Nothing Then h.Rebuild()
+        End Sub
+
+        ' The WinForms item that shows this one, on a bar or in a drop-down menu.
+        Friend Overridable Function MakeView(ByVal inMenu As Boolean) As ToolStripItem
+            Dim v As ToolStripItem
+            If inMenu Then
+                v = If(TypeOf View Is ToolStripMenuItem, View, New ToolStripMenuItem)
+            ElseIf SubItems.Count = 0 Then
+                v = If(TypeOf View Is ToolStripLabel, View, New ToolStripLabel)
+            Else
+                v = If(TypeOf View Is ToolStripDropDownButton, View, New ToolStripDropDownButton)
+            End If
+            If v IsNot View Then
+                View = v
+                If TypeOf v Is ToolStripSplitButton Then
+                    AddHandler CType(v, ToolStripSplitButton).ButtonClick, Sub() RaiseClick()
+                Else
+                    AddHandler v.Click, Sub() RaiseClick()
+                End If
+                AddHandler v.MouseEnter, Sub() OnViewMouse(True)
+                AddHandler v.MouseLeave, Sub() OnViewMouse(False)
+            End If
+            ApplyTo(v)
+            Dim dd = TryCast(v, ToolStripDropDownItem)
+            If dd IsNot Nothing Then
+                dd.DropDownItems.Clear()
+                For Each s As BaseItem In SubItems
+                    If s.Visible AndAlso s.BeginGroup AndAlso dd.DropDownItems.Count > 0 Then dd.DropDownItems.Add(New ToolStripSeparator)
+                    dd.DropDownItems.Add(s.MakeView(True))
+                Next
+            End If
+            Return v
+        End Function
+
+        Friend Overridable Sub OnViewMouse(ByVal enter As Boolean)
+        End Sub
+
+        Friend Overridable Sub ApplyTo(ByVal v As ToolStripItem)
+            v.Text = _text
+            v.Available = _visible
+        End Sub
+
+        Friend Overridable ReadOnly Property BeginGroup As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+    End Class
+
+    Public Class SubItemsCollection
+        Inherits System.Collections.ObjectModel.Collection(Of BaseItem)
+
+        Friend ReadOnly Parent As BaseItem
+        Friend ReadOnly Host As IItemHost
+
+        Friend Sub New(ByVal parent As BaseItem, ByVal host As IItemHost)
+            Me.Parent = parent
+            Me.Host = host
+        End Sub
+
+        Default Public Overloads ReadOnly Property Item(ByVal name As String) As BaseItem
+            Get
+                Return Me.FirstOrDefault(Function(i) i.Name = name)
+            End Get
+        End Property
+
+        Protected Overrides Sub InsertItem(ByVal index As Integer, ByVal item As BaseItem)
+            item.Owner = Me
+            MyBase.InsertItem(index, item)
+            Changed()
+        End Sub
+
+        Protected Overrides Sub RemoveItem(ByVal index As Integer)
+            Me(index).Owner = Nothing
+            MyBase.RemoveItem(index)
+            Changed()
+        End Sub
+
+        Protected Overrides Sub ClearItems()
+            For Each i As BaseItem In Me
+                i.Owner = Nothing
+            Next
+            MyBase.ClearItems()
+            Changed()
+        End Sub
+
+        Private Sub Changed()
+            If Host IsNot Nothing Then Host.Rebuild() Else Parent.Restructure()
+        End Sub
+    End Class
+
+End Namespace
