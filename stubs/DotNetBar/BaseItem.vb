@@ -46,6 +46,9 @@ Namespace DevComponents.DotNetBar
             SubItems = New SubItemsCollection(Me, Nothing)
         End Sub
 
+        Private _tip As String
+        Private _group As Boolean
+
         Public Property Name As String
         Public Property Tag As Object
         Public ReadOnly Property SubItems As SubItemsCollection
@@ -67,6 +70,27 @@ Namespace DevComponents.DotNetBar
             Set(ByVal value As Boolean)
                 _visible = value
                 Changed()
+            End Set
+        End Property
+
+        Public Property Tooltip As String
+            Get
+                Return _tip
+            End Get
+            Set(ByVal value As String)
+                _tip = value
+                Changed()
+            End Set
+        End Property
+
+        ' Shows a separator before the item.
+        Public Property BeginGroup As Boolean
+            Get
+                Return _group
+            End Get
+            Set(ByVal value As Boolean)
+                _group = value
+                Restructure()
             End Set
         End Property
 
@@ -103,15 +127,10 @@ Namespace DevComponents.DotNetBar
 
         ' The WinForms item that shows this one, on a bar or in a drop-down menu.
         Friend Overridable Function MakeView(ByVal inMenu As Boolean) As ToolStripItem
-            Dim v As ToolStripItem
-            If inMenu Then
-                v = If(TypeOf View Is ToolStripMenuItem, View, New ToolStripMenuItem)
-            ElseIf SubItems.Count = 0 Then
-                v = If(TypeOf View Is ToolStripLabel, View, New ToolStripLabel)
-            Else
-                v = If(TypeOf View Is ToolStripDropDownButton, View, New ToolStripDropDownButton)
-            End If
-            If v IsNot View Then
+            Dim t As Type = ViewType(inMenu)
+            Dim v As ToolStripItem = View
+            If v Is Nothing OrElse v.GetType() IsNot t Then
+                v = NewView(t)
                 View = v
                 If TypeOf v Is ToolStripSplitButton Then
                     AddHandler CType(v, ToolStripSplitButton).ButtonClick, Sub() RaiseClick()
@@ -133,19 +152,25 @@ Namespace DevComponents.DotNetBar
             Return v
         End Function
 
+        Friend Overridable Function ViewType(ByVal inMenu As Boolean) As Type
+            If inMenu Then Return GetType(ToolStripMenuItem)
+            If SubItems.Count = 0 Then Return GetType(ToolStripLabel)
+            Return GetType(ToolStripDropDownButton)
+        End Function
+
+        Friend Overridable Function NewView(ByVal t As Type) As ToolStripItem
+            Return CType(Activator.CreateInstance(t), ToolStripItem)
+        End Function
+
         Friend Overridable Sub OnViewMouse(ByVal enter As Boolean)
         End Sub
 
         Friend Overridable Sub ApplyTo(ByVal v As ToolStripItem)
             v.Text = _text
+            v.ToolTipText = _tip
             v.Available = _visible
         End Sub
 
-        Friend Overridable ReadOnly Property BeginGroup As Boolean
-            Get
-                Return False
-            End Get
-        End Property
     End Class
 
     Public Class SubItemsCollection
@@ -183,6 +208,18 @@ Namespace DevComponents.DotNetBar
             Next
             MyBase.ClearItems()
             Changed()
+        End Sub
+
+        ' Shows these items on a bar.
+        Friend Sub ShowOn(ByVal strip As ToolStrip)
+            strip.SuspendLayout()
+            strip.Items.Clear()
+            For Each i As BaseItem In Me
+                Dim v = i.MakeView(False)
+                If i.BeginGroup AndAlso strip.Items.Count > 0 Then strip.Items.Add(New ToolStripSeparator With {.Alignment = v.Alignment})
+                strip.Items.Add(v)
+            Next
+            strip.ResumeLayout()
         End Sub
 
         Private Sub Changed()
