@@ -564,7 +564,7 @@ Namespace FrDataBase
         ''' <param name="Exp">The exp.</param>
         ''' <param name="AddExpAsync">if set to <c>true</c> [add exp async].</param>
         ''' <returns>String.</returns>
-        Public Function AddExpSection(ByVal DicID As String, ByVal DicName As String, ByRef Exp As String, ByVal AddExpAsync As Boolean) As String
+        Public Function AddExpSection(ByVal DicID As String, ByVal DicName As String, ByRef Exp As String, Optional ByVal AddExpAsync As Boolean = False) As String
             ' An empty explanation adds no section and returns Nothing.
             If Exp <> "" Then
                 ' Without registration, dictionaries FF, FE and any ID starting with "ID" show
