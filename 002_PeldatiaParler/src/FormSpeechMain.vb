@@ -303,11 +303,11 @@ Public Class FormSpeechMain
 
     ''' <summary>
     ''' Falls back to tbContent when tbTrans is empty or starts with a character CheckCharType rates
-    ''' ENGLISH. Otherwise the current box is kept.
+    ''' WESTEN_CHAR. Otherwise the current box is kept.
     ''' </summary>
     Private Sub DetectCurrentTextBox()
         Dim Selstr As String = tbTrans.Text.Trim
-        If Selstr = "" OrElse Peldatia.SystemCtrl.CheckCharType(Selstr.Chars(0)) = DBEnums.CHAR_TYPE.ENGLISH Then
+        If Selstr = "" OrElse Peldatia.SystemCtrl.CheckCharType(Selstr.Chars(0)) = DBEnums.CHAR_TYPE.WESTEN_CHAR Then
             currentTextbox = tbContent
         End If
         '其它目前没实现，忽略
@@ -343,7 +343,7 @@ Public Class FormSpeechMain
                 sfd.Filter = "Mp3文件 (*.mp3)|*.mp3|所有文件 (*.*)|*.*"
                 If sfd.ShowDialog = Windows.Forms.DialogResult.OK Then
                     'Stop Audio
-                    Call AudioStop()
+                    Call myTTS.StopSpeak()
                     Dim Converter As New FrmConverting(myTTS, sfd.FileName, currentTextbox.Text)
                     Converter.ShowDialog()
                     Converter.Dispose()

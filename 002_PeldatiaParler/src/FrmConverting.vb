@@ -15,13 +15,15 @@ Partial Public Class FrmConverting
 		InitializeComponent()
 
 		myTTS = tts
-		' Attach before starting so a finish raised during StartSaveToMp3 still reaches this form.
+		' Attach before starting, with the window handle made, so a finish raised before ShowDialog still reaches this form.
+		Me.CreateHandle()
 		AddHandler myTTS.OnConvertFinish, AddressOf OnMp3Ok
 		myTTS.StartSaveToMp3(loc, s)
 
 	End Sub
 
 	Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+		RemoveHandler myTTS.OnConvertFinish, AddressOf OnMp3Ok
 		myTTS.StopSpeak()
 		Me.Close()
 	End Sub
