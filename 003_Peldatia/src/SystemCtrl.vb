@@ -103,6 +103,29 @@ Partial Public Module SystemCtrl
     End Sub
 #End Region
 
+#Region "Start page"
+    ''' <summary>A tip for the start page: a line picked at random from frqod\tips.frqod.</summary>
+    Public Sub GetTip(ByVal config As Configuration, ByRef tip As String)
+        tip = PickLine("tips.frqod")
+    End Sub
+
+    ''' <summary>The local proverb of the day: a line picked at random from frqod\proverbs.frqod.</summary>
+    Public Sub GetLocalProverb(ByVal config As Configuration, ByRef text As String)
+        text = PickLine("proverbs.frqod")
+    End Sub
+
+    ' The files hold one entry a line (UTF-8, HTML allowed); blank lines are skipped.
+    Private Function PickLine(ByVal fileName As String) As String
+        Try
+            Dim lines As String() = File.ReadAllLines(Path.Combine(Application.StartupPath, "frqod", fileName)).Where(Function(l) l.Trim() <> "").ToArray()
+            If lines.Length = 0 Then Return ""
+            Return lines(New Random().Next(lines.Length))
+        Catch ex As IOException
+            Return ""
+        End Try
+    End Function
+#End Region
+
 #Region "Licence"
     ''' <summary>
     ''' Eight hex digits derived from the machine's id (or, lacking one, its name), so the code
