@@ -15,8 +15,21 @@ Namespace Aga.Controls.Tree
             Nodes = New NodeCollection(Me)
         End Sub
 
+        Private _color As Color
+
         Public ReadOnly Property Nodes As Collection(Of Node)
         Public Property Tag As Object
+
+        ' The colour NodeDetailLabel draws the text in (Empty: the usual colour).
+        Public Property FontColor As Color
+            Get
+                Return _color
+            End Get
+            Set(ByVal value As Color)
+                _color = value
+                Changed()
+            End Set
+        End Property
 
         Public Property Text As String
             Get
@@ -488,8 +501,7 @@ Namespace Aga.Controls.Tree.NodeControls
         Public MustOverride Sub Draw(ByVal node As TreeNodeAdv, ByVal context As DrawContext)
     End Class
 
-    ' The node's text, on several lines where it has line breaks, in the node's FontColor when it
-    ' has one.
+    ' The node's text, on several lines where it has line breaks, in the node's FontColor.
     Public Class NodeDetailLabel
         Inherits NodeControl
 
@@ -498,13 +510,9 @@ Namespace Aga.Controls.Tree.NodeControls
         End Function
 
         Public Overrides Sub Draw(ByVal node As TreeNodeAdv, ByVal context As DrawContext)
-            Dim color As Color = SystemColors.WindowText
-            If context.Selected Then
-                color = SystemColors.HighlightText
-            ElseIf node.Tag.GetType().GetMember("FontColor").Length > 0 Then
-                Dim c As Color = CObj(node.Tag).FontColor
-                If Not c.IsEmpty Then color = c
-            End If
+            Dim color As Color = node.Tag.FontColor
+            If context.Selected Then color = SystemColors.HighlightText
+            If color.IsEmpty Then color = SystemColors.WindowText
             TextRenderer.DrawText(context.Graphics, node.Tag.Text, context.Font, context.Bounds, color, _
                 TextFormatFlags.Left Or TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPrefix)
         End Sub

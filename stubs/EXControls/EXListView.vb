@@ -52,7 +52,6 @@ Namespace EXControls
                 Else
                     kv.Value.Bounds = New Rectangle(r.X + 2, r.Y, Math.Max(r.Width - 2, 1), r.Height)
                     kv.Value.Visible = r.Y >= top AndAlso r.Bottom <= ClientSize.Height
-                    kv.Value.BringToFront()
                 End If
             Next
         End Sub
