@@ -475,7 +475,13 @@ Namespace Aga.Controls.Tree
                     If c.ToolTipProvider IsNot Nothing Then text = c.ToolTipProvider.GetToolTip(New TreeNodeAdv(Me, rows(i)), c)
                 Next
             End If
-            tip.SetToolTip(Me, text)
+            If String.IsNullOrEmpty(text) Then tip.Hide(Me) Else tip.Show(text, Me, e.X + 10, e.Y + 20, 5000)
+        End Sub
+
+        Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
+            MyBase.OnMouseLeave(e)
+            tipRow = -1
+            tip.Hide(Me)
         End Sub
 
         Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
