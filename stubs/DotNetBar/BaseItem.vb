@@ -37,6 +37,8 @@ Namespace DevComponents.DotNetBar
     Public Class BaseItem
         Private _text As String
         Private _visible As Boolean = True
+        Private _tip As String
+        Private _group As Boolean
         Friend Owner As SubItemsCollection
         Friend View As ToolStripItem
 
@@ -45,9 +47,6 @@ Namespace DevComponents.DotNetBar
         Public Sub New()
             SubItems = New SubItemsCollection(Me, Nothing)
         End Sub
-
-        Private _tip As String
-        Private _group As Boolean
 
         Public Property Name As String
         Public Property Tag As Object
@@ -153,9 +152,7 @@ Namespace DevComponents.DotNetBar
         End Function
 
         Friend Overridable Function ViewType(ByVal inMenu As Boolean) As Type
-            If inMenu Then Return GetType(ToolStripMenuItem)
-            If SubItems.Count = 0 Then Return GetType(ToolStripLabel)
-            Return GetType(ToolStripDropDownButton)
+            Return If(inMenu, GetType(ToolStripMenuItem), GetType(ToolStripButton))
         End Function
 
         Friend Overridable Function NewView(ByVal t As Type) As ToolStripItem
