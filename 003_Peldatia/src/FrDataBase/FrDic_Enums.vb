@@ -34,6 +34,10 @@ Namespace FrDataBase
             CUSTOMDIC_Item = -999
             DIC_Item = -9999               '以-9999开始，是用户的排列位置
             Phrase_Item = -9998
+            ' The conjugation categories run 1..VERBPP (participe passé), see ConjugaisonFetchPC;
+            ' ERROR: no conjugation loaded.
+            VERBPP = 17
+            [ERROR] = -1
         End Enum
 
         Public Enum CHAR_TYPE
