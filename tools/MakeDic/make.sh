@@ -11,3 +11,5 @@ mk examples.txt $d/examples.eudb
 mk intelli.txt $d/IntelliInput.bin
 mk proverbes.txt ../../tests/data/proverbes.quavefen
 mk online.txt $d/online.eudb
+mk treedata.txt $d/TreeData.bin
+mk treedatahz.txt $d/TreeDataHZ.bin
