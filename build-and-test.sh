@@ -4,6 +4,10 @@ set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build Peldatia.sln -nologo -v q || exit 1
+# The web stand-in (stubs/WebServer) answers for the web services the code calls; stopped at the end
+# if this run started it.
+web=$(bash stubs/WebServer/start.sh) || exit 1
+trap '[ -n "$web" ] && kill "$web" 2>/dev/null' EXIT
 log=$(mktemp)
 xvfb-run -a dotnet test tests/Peldatia.Tests.vbproj --no-build -nologo 2>&1 | tee "$log"
 rc=${PIPESTATUS[0]}
