@@ -13,7 +13,7 @@ Public Class WikiFetch
         AutoSelectFirst = False
 
         Dim query_str As String = "http://@langid.wikipedia.org/w/api.php?action=opensearch&search=@word&format=json"
-        Dim uri As New Uri(query_str.Replace("@word", Uri.EscapeDataString(word)).Replace("@langid", "fr"))
+        Dim uri As New Uri(query_str.Replace("@word", System.Uri.EscapeDataString(word)).Replace("@langid", "fr"))
 
 
         Dim wbc As New WebClient()
