@@ -27,7 +27,7 @@ Public Class RssReader
     ''' one linked entry per item, then extra.
     ''' </summary>
     Public Shared Function CreateHtml(ByVal feed As RssFeed, ByVal pageTemplate As String, ByVal prefix As String, ByVal extra As String) As String
-        Dim enc = Function(s As String) Web.HttpUtility.HtmlEncode(s)
+        Dim enc = Function(s As String) If(s, "").Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace("""", "&quot;")
         Dim items As New System.Text.StringBuilder(prefix)
         For Each it In feed.Items
             items.Append("<div class=""rssitem""><a href=""" & enc(it.Link) & """>" & enc(it.Title) & "</a>")

@@ -1,0 +1,54 @@
+Imports System.Threading
+Imports Peldatia
+Imports Peldatia.FrDataBase
+Imports Xunit
+
+' The online jobs, against the web stand-in (stubs/WebServer) that build-and-test.sh starts.
+Public Class WebTests
+    <Fact> Public Sub WikipediaTitlesArriveForAWord()
+        Dim w As New WikiFetch(), got As List(Of String) = Nothing, done As New ManualResetEvent(False)
+        AddHandler w.OnLibGotDicListAsync, Sub(l)
+                                               got = l
+                                               done.Set()
+                                           End Sub
+        w.LibGetDicListAsync("bonj")
+        Assert.True(done.WaitOne(10000))
+        Assert.Equal({"Bonjour", "Bonjour (film)"}, got)
+    End Sub
+
+    <Fact> Public Sub TranslationComesBackThroughEachForm()
+        Dim t As New Translation(), got As New List(Of OnlineDicData), done As New AutoResetEvent(False)
+        AddHandler t.OnGotExplainAsync, Sub(d)
+                                            got.Add(d)
+                                            done.Set()
+                                        End Sub
+        t.StartTranslate(New OnlineDicData(-999, "文章翻译", "le chat", False), Translation.TranslateLanguages.Auto)
+        Assert.True(done.WaitOne(10000))
+        t.StartTranslate("你好", Translation.TranslateLanguages.ZhToFr)
+        Assert.True(done.WaitOne(10000))
+        t.StartTranslate("the cat", "en", "zh")
+        Assert.True(done.WaitOne(10000))
+        Assert.All(got, Sub(d) Assert.True(d.HasExplain))
+        Assert.Equal({"[fr→zh] le chat", "[zh→fr] 你好", "[en→zh] the cat"}, got.Select(Function(d) d.Explain))
+    End Sub
+
+    <Fact> Public Sub RssFeedIsReadIntoItemsAndHtml()
+        Dim feed = New RssReader().Retrieve("http://www.dictionary-site.example/rss/news.xml")
+        Assert.Equal(3, feed.Items.Count)
+        Assert.Equal("http://fr.wikipedia.org/wiki/Paris", feed.Items(1).Link)
+        Dim html = RssReader.CreateHtml(feed, "<h1><!--Title--></h1><!--Items-->", "<p>pre</p>", "")
+        Assert.StartsWith("<h1>Actualités</h1><p>pre</p><div class=""rssitem""><a href=", html)
+        Assert.Contains("<a href=""http://fr.wikipedia.org/wiki/Paris"">Paris en fête</a>", html)
+    End Sub
+
+    <Fact> Public Sub ReportIsSentAndStored()
+        Dim text = "mot faux " & Guid.NewGuid().ToString()
+        Assert.True(SystemCtrl.SendWebReport(text, "wordfix"))
+        Assert.Contains("wordfix" & vbLf & text, SystemCtrl.DownloadWebDataString(SystemCtrl.WebSiteRoot & "report.aspx"))
+    End Sub
+
+    <Fact> Public Sub LicenceServerRefusesACode()
+        Assert.Equal("REFUSED", SystemCtrl.DownloadWebDataString(SystemCtrl.LicenceServer & "?code=0123456789"))
+        Assert.Null(SystemCtrl.GetREGKeyOnline("0123456789", False))
+    End Sub
+End Class
