@@ -24,7 +24,7 @@ Partial Public Class FormMain
             Dim list = Newtonsoft.Json.Linq.JArray.Parse(DownloadWebDataString("http://api.wordimages.example/api/v2/dicts/image/list?word=" & HttpUtility.UrlEncode(word) & "&lang=fr"))
             If list.Count = 0 Then Exit Sub
             Dim path = IO.Path.Combine(FrDBConstants.myUserAppDataPath, "thumbs\") & word
-            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(path))
+            IO.Directory.CreateDirectory(IO.Path.Combine(FrDBConstants.myUserAppDataPath, "thumbs"))
             Using wc As New Net.WebClient()
                 wc.DownloadFile(CStr(list(0)("url")), path)
             End Using
