@@ -3,13 +3,14 @@ Imports System.Text
 Imports System.Xml.Linq
 
 Namespace FrDataBase
-    ''' <summary>
-    ''' The settings of an online dictionary, read from its header's XML_META, and a cache of the
-    ''' explanations already fetched. XML_META is
-    ''' &lt;online&gt;&lt;url&gt;…@word…&lt;/url&gt;&lt;encoding&gt;gb2312&lt;/encoding&gt;&lt;begin&gt;…&lt;/begin&gt;&lt;end&gt;…&lt;/end&gt;&lt;script&gt;…&lt;/script&gt;&lt;/online&gt;:
-    ''' the reply is read in the encoding and the explanation is the text between the first begin
-    ''' marker and the next end marker; script (optional) is run after the explanation is shown.
-    ''' </summary>
+    ' The settings of an online dictionary, read from its header's XML_META, and a cache of the
+    ' explanations already fetched. XML_META is
+    '   <online><url>…@word…</url><encoding>gb2312</encoding><begin>…</begin><end>…</end><script>…</script></online>
+    ' The reply is read in the encoding (default UTF-8); the explanation is the text between the first
+    ' begin marker and the next end marker; script (optional) is run once the explanation is shown.
+    ' The online library answered by stubs/WebServer has:
+    '   <online><url>http://www.dictionary-site.example/online/exp.aspx?lib=20001&amp;enc=gb2312&amp;word=@word</url>
+    '   <encoding>gb2312</encoding><begin>&lt;div id="olexp"&gt;</begin><end>&lt;/div&gt;</end></online>
     Public Class OnlineDataOutput
         Implements IDisposable
 
