@@ -14,9 +14,9 @@ if up; then exit 0; fi
 [ -f "$root/out/WebServer.exe" ] || dotnet build "$root/stubs/WebServer/WebServer.vbproj" -nologo -v q >&2
 nohup mono "$root/out/WebServer.exe" >"${TMPDIR:-/tmp}/peldatia-webserver.log" 2>&1 &
 pid=$!
+# A stand-in started meanwhile by another run also counts; this one's pid is printed only if it lives.
 for _ in $(seq 50); do
-  if up; then echo "$pid"; exit 0; fi
-  kill -0 "$pid" 2>/dev/null || break
+  if up; then kill -0 "$pid" 2>/dev/null && echo "$pid"; exit 0; fi
   sleep 0.2
 done
 echo "web stand-in did not start; see ${TMPDIR:-/tmp}/peldatia-webserver.log" >&2
