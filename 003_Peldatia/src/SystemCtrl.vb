@@ -241,19 +241,16 @@ Partial Public Module SystemCtrl
         Return New String(cs)
     End Function
 
-    ''' <summary>
-    ''' The kind of a character, as the values of FrDataBase.DBEnums.CHAR_TYPE: 0 western letter or
-    ''' digit, 1 Chinese (ideographs and CJK punctuation), 2 other, 3 space, 4 quotation mark.
-    ''' </summary>
-    Public Function CheckCharType(ByVal c As Char) As Integer
-        If Char.IsWhiteSpace(c) Then Return 3
+    ''' <summary>The kind of a character: western letter or digit, Chinese (ideographs and CJK punctuation), space, quotation mark or other.</summary>
+    Public Function CheckCharType(ByVal c As Char) As FrDataBase.DBEnums.CHAR_TYPE
+        If Char.IsWhiteSpace(c) Then Return FrDataBase.DBEnums.CHAR_TYPE.SPACE
         Select Case AscW(c)
-            Case &H22, &HAB, &HBB, &H201C, &H201D, &H201E, &H2039, &H203A : Return 4
+            Case &H22, &HAB, &HBB, &H201C, &H201D, &H201E, &H2039, &H203A : Return FrDataBase.DBEnums.CHAR_TYPE.GUILLEMET
         End Select
         If (c >= ChrW(&H4E00) AndAlso c <= ChrW(&H9FFF)) OrElse (c >= ChrW(&H3400) AndAlso c <= ChrW(&H4DBF)) OrElse
-           (c >= ChrW(&H3000) AndAlso c <= ChrW(&H303F)) OrElse (c >= ChrW(&HFF00) AndAlso c <= ChrW(&HFFEF)) Then Return 1
-        If AscW(c) < &H250 AndAlso Char.IsLetterOrDigit(c) Then Return 0
-        Return 2
+           (c >= ChrW(&H3000) AndAlso c <= ChrW(&H303F)) OrElse (c >= ChrW(&HFF00) AndAlso c <= ChrW(&HFFEF)) Then Return FrDataBase.DBEnums.CHAR_TYPE.CHINESE_CHAR
+        If AscW(c) < &H250 AndAlso Char.IsLetterOrDigit(c) Then Return FrDataBase.DBEnums.CHAR_TYPE.WESTEN_CHAR
+        Return FrDataBase.DBEnums.CHAR_TYPE.OTHER
     End Function
 
     ''' <summary>Simplified to traditional Chinese, in place.</summary>
