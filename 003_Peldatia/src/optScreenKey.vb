@@ -19,7 +19,7 @@ Public Class optScreenKey
             Me.tbIntellinput.KeyData = .ShortCut_IntelliInputOnOFF
             ' Any value other than 1 leaves the designer default, Enter, checked.
             If .Screenkey_InputType = 1 Then
-                Me.gbSpace.Select()
+                Me.gbSpace.Checked = True
             End If
         End With
     End Sub
