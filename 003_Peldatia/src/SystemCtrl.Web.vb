@@ -31,7 +31,7 @@ Partial Public Module SystemCtrl
     ''' Nothing when the server refuses or cannot be reached. isCheck marks the check at start-up.
     ''' </summary>
     Public Function GetREGKeyOnline(ByVal code As String, ByVal isCheck As Boolean) As String
-        Dim s As String = DownloadWebDataString(LicenceServer & "?code=" & Web.HttpUtility.UrlEncode(code) & "&check=" & If(isCheck, "1", "0"))
+        Dim s As String = DownloadWebDataString(LicenceServer & "?code=" & Web.HttpUtility.UrlEncode(code) & "&mc=" & getMachineCode() & "&check=" & If(isCheck, "1", "0"))
         If s.Length = 23 Then Return s
         Return Nothing
     End Function
