@@ -218,7 +218,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
             Dim libID As Integer
             ExpOrderList = New List(Of Integer)
             For i As Integer = 0 To xmlitem.Count - 1
-                If Integer.TryParse(xmlitem.Item(i).Attributes.Item("libID").Value, libID) Then
+                If Integer.TryParse(xmlitem.Item(i).Attributes("libID").Value, libID) Then
                     ' Skips -999 and duplicate ids, so each id appears at most once in an order.
                     If libID <> -999 AndAlso (Not ExpOrderList.Contains(libID)) Then
                         ExpOrderList.Add(libID)
@@ -230,7 +230,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
             If xmlitem Is Nothing Then Return False
             MouseExpOrderList = New List(Of Integer)
             For i As Integer = 0 To xmlitem.Count - 1
-                If Integer.TryParse(xmlitem.Item(i).Attributes.Item("libID").Value, libID) Then
+                If Integer.TryParse(xmlitem.Item(i).Attributes("libID").Value, libID) Then
                     If libID <> -999 AndAlso (Not MouseExpOrderList.Contains(libID)) Then
                         MouseExpOrderList.Add(libID)
                     End If
@@ -243,17 +243,18 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
             Dim orgIfo As DicInfo
             Dim orgLibId As Integer
             For i As Integer = 0 To xmlitem.Count - 1
-                If Integer.TryParse(xmlitem.Item(i).Attributes.Item("libID").Value, orgLibId) Then
+                If Integer.TryParse(xmlitem.Item(i).Attributes("libID").Value, orgLibId) Then
                     orgIfo = New DicInfo
                     orgIfo.LibID = orgLibId
-                    orgIfo.DicPath = xmlitem.Item(i).Attributes.Item("path").Value
-                    orgIfo.IsVisible = Boolean.Parse(xmlitem.Item(i).Attributes.Item("visible").Value)
+                    orgIfo.DicPath = xmlitem.Item(i).Attributes("path").Value
+                    orgIfo.IsVisible = Boolean.Parse(xmlitem.Item(i).Attributes("visible").Value)
 
                     ' Only visible libraries are opened. LoadLib's ByRef argument replaces
-                    ' orgIfo.LibID with the header id.
+                    ' orgIfo.LibID with the header id. The image section (-6) lives in the main
+                    ' file, which is already open.
                     If orgIfo.IsVisible Then
                         '必须重新读取完整ifo, 因为在libcfg中只保存此三项, 主要是为了减小libcfg.xml的大小方便阅读
-                        If LoadLib(orgIfo.DicPath, orgIfo.LibID) Then
+                        If orgIfo.LibID = MainDB.IMAGE OrElse LoadLib(orgIfo.DicPath, orgIfo.LibID) Then
                             _LibInfos.Add(orgIfo.LibID, GetDicInfo(orgIfo.LibID))
                         End If
                     Else
@@ -269,11 +270,12 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
                 End If
             Next
 
-            ' Id -6 is appended to the explanation order whenever the lib list lacks it. This is
-            ' why DisableImageDict keeps a hidden -6 entry instead of removing it.
+            ' Id -6 is appended to the explanation order whenever the lib list lacks it and the
+            ' order does not have it yet. This is why DisableImageDict keeps a hidden -6 entry
+            ' instead of removing it.
             If Not _LibInfos.ContainsKey(-6) Then
                 _LibInfos.Add(-6, GetDicInfo(-6))
-                ExpOrderList.Add(-6)
+                If Not ExpOrderList.Contains(-6) Then ExpOrderList.Add(-6)
             End If
             xmldoc = Nothing
             Return True

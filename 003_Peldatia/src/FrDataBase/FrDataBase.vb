@@ -189,9 +189,9 @@ Namespace FrDataBase
                     If IS_Sich = True Then
                         stringTempToReturn = splitedCons(0) +
                                 " dich @pre " + splitedCons(1) +
-                                "wir uns @pre " + splitedCons(2) +
+                                " wir uns @pre " + splitedCons(2) +
                                 " euch @pre " + splitedCons(3) +
-                                "Sie sich @pre"
+                                " Sie sich @pre"
                     Else
                         stringTempToReturn = splitedCons(0) +
                                 " @pre" + splitedCons(1) +
