@@ -431,7 +431,7 @@ Public Class FormSpeechMain
     Private Sub GotExplainAsync(ByVal exp As OnlineDicData)
         ' The result may arrive off the UI thread. BeginInvoke moves it there, and
         ' GotExplainUpdate reads exp back from o.
-        Call tbTrans.BeginInvoke(New EventHandler(AddressOf GotExplainUpdate), exp)
+        Call tbTrans.BeginInvoke(New EventHandler(AddressOf GotExplainUpdate), exp, EventArgs.Empty)
     End Sub
 
     Private Sub GotExplainUpdate(ByVal o As Object, ByVal e As EventArgs)
