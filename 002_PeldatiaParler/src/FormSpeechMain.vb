@@ -265,6 +265,8 @@ Public Class FormSpeechMain
 
         '返回
         Me.tbContent.ContextMenuStrip = cStrip
+        ' Mono's TextBox shows its own edit menu instead of the strip until its ContextMenu is cleared.
+        Me.tbContent.ContextMenu = Nothing
 
         ' The menu bar is added last, so it docks outermost, above the tool strip.
         Me.Controls.Add(tStrip)
