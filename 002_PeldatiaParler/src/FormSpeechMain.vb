@@ -265,6 +265,8 @@ Public Class FormSpeechMain
 
         '返回
         Me.tbContent.ContextMenuStrip = cStrip
+        ' Mono's TextBox shows its own edit menu instead of the strip until its ContextMenu is cleared.
+        Me.tbContent.ContextMenu = Nothing
 
         ' The menu bar is added last, so it docks outermost, above the tool strip.
         Me.Controls.Add(tStrip)
@@ -431,7 +433,7 @@ Public Class FormSpeechMain
     Private Sub GotExplainAsync(ByVal exp As OnlineDicData)
         ' The result may arrive off the UI thread. BeginInvoke moves it there, and
         ' GotExplainUpdate reads exp back from o.
-        Call tbTrans.BeginInvoke(New EventHandler(AddressOf GotExplainUpdate), exp)
+        Call tbTrans.BeginInvoke(New EventHandler(AddressOf GotExplainUpdate), exp, EventArgs.Empty)
     End Sub
 
     Private Sub GotExplainUpdate(ByVal o As Object, ByVal e As EventArgs)
