@@ -7,7 +7,8 @@ Imports System.Threading
 ''' Syncs the study lists, notes and own words with the user's account on the word-list service:
 ''' login.aspx (user, pass) answers "OK&lt;TAB&gt;userid&lt;TAB&gt;token"; download.aspx answers
 ''' "OK&lt;TAB&gt;time" and the stored rows (CustomizeSQL.ExportSync) on the following lines; upload.aspx
-''' stores the merged rows. Each request runs on a worker thread and ends in its event.
+''' stores the merged rows. Each request runs on a worker thread; its event is raised on the thread
+''' that made the SyncManager when that one has a message loop (frmSync's), so the form may close itself.
 ''' </summary>
 Public Class SyncManager
     Public Const SyncRoot As String = "http://www.dictionary.example/sync/"
@@ -18,6 +19,7 @@ Public Class SyncManager
     Private config As Configuration
     ' A request whose generation is no longer current was cancelled: its result is dropped.
     Private generation As Integer
+    Private ui As SynchronizationContext = SynchronizationContext.Current
 
     Public Sub New(ByVal store As CustomizeSQL, ByVal config As Configuration)
         Me.store = store
@@ -51,7 +53,8 @@ Public Class SyncManager
                                          Catch ex As Exception
                                              err = ex.Message
                                          End Try
-                                         If gen = generation Then done(ok, err)
+                                         If gen <> generation Then Return
+                                         If ui Is Nothing Then done(ok, err) Else ui.Post(Sub() If gen = generation Then done(ok, err), Nothing)
                                      End Sub)
     End Sub
 

@@ -29,13 +29,13 @@ Public Class frmSync
     Private Sub StartSync()
         If syncMng Is Nothing Then
             syncMng = New SyncManager(mCustomizeClass, _config)
+            AddHandler syncMng.LoginCompleted, AddressOf AsyncLoginCompleted
+            AddHandler syncMng.SyncCompleted, AddressOf SyncCompleted
         End If
 
-        ' Reuses one SyncManager per form and drops any pending request before a new login or sync
-        ' starts.
+        ' Reuses one SyncManager per form (its handlers attached once) and drops any pending
+        ' request before a new login or sync starts.
         syncMng.CancelAllRequest()
-        AddHandler syncMng.LoginCompleted, AddressOf AsyncLoginCompleted
-        AddHandler syncMng.SyncCompleted, AddressOf SyncCompleted
 
         ' Logs in only when there is no saved token or user id, or the typed name differs from the
         ' saved one; otherwise the saved token is used.
