@@ -266,7 +266,8 @@ Partial Public Class CustomizeSQL
         Dim sql As String = Nothing
         Select Case t
             Case CustomizeListType.HistoryList
-                l.AddRange(HisList)
+                ' Each entry once, at its latest visit.
+                l.AddRange(HisList.GroupBy(Function(x) x.Word & vbTab & x.dbidx.IsCg).Select(Function(g) g.First()))
             Case CustomizeListType.StudyList
                 sql = "SELECT Word, RecordType, AddTime, Rating, Categories FROM StudyList WHERE Tombstone=0"
             Case CustomizeListType.TodayList
