@@ -32,7 +32,7 @@ Public Module FrResource
         Dim texts As New Dictionary(Of String, String)
         Dim textDir As String = Path.Combine(ResRoot, "text")
         If Directory.Exists(textDir) Then
-            For Each f As String In Directory.GetFiles(textDir, "*.xml")
+            For Each f As String In Directory.GetFiles(textDir, "*.xml").OrderBy(Function(n) n)
                 For Each el As XElement In XDocument.Load(f).Root.Elements("text")
                     texts(el.Attribute("key").Value) = el.Value
                 Next
