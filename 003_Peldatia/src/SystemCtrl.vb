@@ -284,7 +284,7 @@ Partial Public Module SystemCtrl
             Dim frm As Form = ctl.FindForm()
             If frm Is Nothing Then Return 0
             Dim startMouse As Point = Cursor.Position, startBounds As Rectangle = frm.Bounds
-            While Control.MouseButtons = MouseButtons.Left
+            While Control.MouseButtons = MouseButtons.Left AndAlso Not frm.IsDisposed
                 Dim dx As Integer = Cursor.Position.X - startMouse.X, dy As Integer = Cursor.Position.Y - startMouse.Y
                 If wParam = 2 Then
                     frm.Location = New Point(startBounds.X + dx, startBounds.Y + dy)
