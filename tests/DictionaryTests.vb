@@ -135,6 +135,7 @@ Public Class DictionaryTests
             Assert.DoesNotContain(9, dl.MouseExpOrderList)
             dl.BuildExpOrderList(expOrder, mouseOrder)
             Assert.False(expOrder.First(Function(d) d.LibID = 9).IsVisible)
+            dl.ReGenDicLibCfg(expOrder, mouseOrder) ' the options page closed again unchanged
         Next
     End Sub
 
