@@ -388,7 +388,7 @@ Partial Public Class FormMain
             End If
             If panelBarTitle IsNot Nothing Then panelBarTitle.ForeColor = Color.Gray
             Select Case myStatus.BtnStatus
-                Case FrmMainStatus.btnStatuses.Dicos
+                Case FrmMainStatus.btnStatuses.DIC_Normal, FrmMainStatus.btnStatuses.DIC_FullTxt, FrmMainStatus.btnStatuses.DIC_Blur
                     ribbonTabDict.Select()
                     If panelLeftFrame.Visible = False Then ShowLeftPanel()
                     panelBarTitle.Width = 180
@@ -458,7 +458,7 @@ Partial Public Class FormMain
                     ribbonTabStudy.HotFontBold = False
                     ribbonTabTrans.FontBold = True
                     ribbonTabTrans.HotFontBold = True
-                Case FrmMainStatus.btnStatuses.StudyWordList, FrmMainStatus.btnStatuses.StudyDictation, FrmMainStatus.btnStatuses.StudyCollection
+                Case FrmMainStatus.btnStatuses.StudyList, FrmMainStatus.btnStatuses.ANNO, FrmMainStatus.btnStatuses.CustomList, FrmMainStatus.btnStatuses.HISTORY
                     ribbonTabStudy.Select()
                     LbLeft.Model = LbLeftModel_dicList
                     HideReference()

@@ -27,7 +27,7 @@ Partial Public Class FormMain
         ' A status above Dictionary means a list view is showing, so switch back to the normal
         ' dictionary view first. An empty search box also clears the list and shows the
         ' welcome page.
-        If myStatus.BtnStatus > FrmMainStatus.btnStatuses.Dictionary Then
+        If myStatus.BtnStatus > FrmMainStatus.btnStatuses.DIC_Blur Then
             myStatus.BtnStatus = FrmMainStatus.btnStatuses.DIC_Normal
             If String.IsNullOrEmpty(cbSearch.Text) Then
                 LbLeftModel_dicList.Nodes.Clear()
@@ -162,7 +162,7 @@ Partial Public Class FormMain
         If cbSearch.Text = Nothing Then Exit Sub
 
         ' In any list view, advanced search falls back to a normal search.
-        If myStatus.BtnStatus > FrmMainStatus.btnStatuses.Dictionary Then
+        If myStatus.BtnStatus > FrmMainStatus.btnStatuses.DIC_Blur Then
             BeginSearch()
             Exit Sub
         End If

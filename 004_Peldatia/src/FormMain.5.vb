@@ -163,7 +163,7 @@ Partial Public Class FormMain
                 If myStatus.config.System_ShowToolTip Then
                     myToolTip.Show(FrResource.GetText("FrmMain.ToolTip_cbSearch1"), Me, 100, 80, 5000)
                 End If
-            Case FrmMainStatus.btnStatuses.DIC_Blur, FrmMainStatus.btnStatuses.DIC_Full, FrmMainStatus.btnStatuses.DIC_Normal
+            Case FrmMainStatus.btnStatuses.DIC_Blur, FrmMainStatus.btnStatuses.DIC_FullTxt, FrmMainStatus.btnStatuses.DIC_Normal
                 ' Every dictionary mode restarts as normal; RefreshDicList switches back to blur
                 ' if the text holds wildcards.
                 myStatus.BtnStatus = FrmMainStatus.btnStatuses.DIC_Normal
@@ -269,7 +269,7 @@ Partial Public Class FormMain
         Dim myIDX As List(Of String) = myCustomize.GetCusWordList(cbSearchTmp, DBIdx.Word)
         If Not myIDX Is Nothing Then
             For Each x In myIDX
-                lb.Add(New DBIndex(DBEnums.RecordItem_TYPE.CusDic, x))
+                lb.Add(New DBIndex(DBEnums.RecordItem_TYPE.CUSTOMDIC_Item, x))
             Next
             ' Sorting only happens when custom words were merged, putting them in word order among
             ' dictionary entries.
@@ -458,7 +458,7 @@ Partial Public Class FormMain
             Exit Sub
         End If
         lbi.Category = TreeNodeCategories.ListWord
-        If _dbIDX.RecordType = DBEnums.RecordItem_TYPE.CusDic Then
+        If _dbIDX.RecordType = DBEnums.RecordItem_TYPE.CUSTOMDIC_Item Then
             lbi.Text = _dbIDX.Word & FrResource.GetText("Customize.CusdicTag")
             lbi.FontColor = Color.Green
         End If

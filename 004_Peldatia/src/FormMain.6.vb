@@ -266,6 +266,9 @@ Partial Public Class FormMain
     End Sub
 
     Private Sub FormMain_SizeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
+        If mouseCaption Is Nothing = False Then
+            mouseCaption.captureForm.FormHidden()
+        End If
         If myStatus.MainfrmLoading Then Exit Sub
 
         If Me.WindowState = FormWindowState.Minimized Then

@@ -141,7 +141,7 @@ Partial Public Class FormMain
 
             myCustomize.ShowAnno(myStatus.CurrentIdx, htmlViewer)
 
-            If myStatus.CurrentIdx.RecordType = DBEnums.RecordItem_TYPE.DIC_txt_typed Then
+            If myStatus.CurrentIdx.RecordType = DBEnums.RecordItem_TYPE.DIC_Item Then
                 htmlViewer.FindWordAndHighLight(myStatus.CurrentIdx.Word)
             End If
             If myStatus.BtnStatus = FrmMainStatus.btnStatuses.DIC_FullTxt Then
@@ -252,13 +252,13 @@ Partial Public Class FormMain
         LbLeftModel_dicList.Nodes.Clear()
         Dim listType As CustomizeSQL.CustomizeListType
         Select Case myStatus.BtnStatus
-            Case FrmMainStatus.btnStatuses.HistoryList
+            Case FrmMainStatus.btnStatuses.HISTORY
                 listType = CustomizeSQL.CustomizeListType.HistoryList
             Case FrmMainStatus.btnStatuses.StudyList
                 listType = CustomizeSQL.CustomizeListType.StudyList
-            Case FrmMainStatus.btnStatuses.TodayList
+            Case FrmMainStatus.btnStatuses.ANNO
                 listType = CustomizeSQL.CustomizeListType.TodayList
-            Case FrmMainStatus.btnStatuses.FavoriteList
+            Case FrmMainStatus.btnStatuses.CustomList
                 listType = CustomizeSQL.CustomizeListType.FavoriteList
         End Select
         Dim mySortedList As List(Of CustomizeListItemSQL) = myCustomize.GetSortedList(listType, myStatus.config.System_LeftListSortType)

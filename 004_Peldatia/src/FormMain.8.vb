@@ -107,12 +107,12 @@ Partial Public Class FormMain
         ' Which store the entry is removed from depends on the list the main window currently
         ' shows.
         Select Case CType(myStatus.BtnStatus, FrmMainStatus.btnStatuses)
-            Case FrmMainStatus.btnStatuses.AnnotationList
+            Case FrmMainStatus.btnStatuses.ANNO
                 myCustomize.RemoveAnnoListItem(node.dbIdx)
             Case FrmMainStatus.btnStatuses.StudyList
 
                 myCustomize.SqlDeleteStudyListItem(node.dbIdx)
-            Case FrmMainStatus.btnStatuses.AddCustomWords
+            Case FrmMainStatus.btnStatuses.CustomList
                 myCustomize.RemoveCuswordItem(node.dbIdx.Word)
             Case FrmMainStatus.btnStatuses.CG
         End Select
@@ -391,6 +391,9 @@ Partial Public Class FormMain
     Private Delegate Sub UpdateStartupContentDelegate(ByVal s As String, ByVal DivID As String)
 
     Private Sub FormMain_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseClick
+        If mouseCaption Is Nothing = False Then
+            mouseCaption.ShowAllForms()
+        End If
         ' A click in the top 10 px within 30 px of the right edge closes the form. For example, at
         ' width 800 that means X above 770.
         If e.Y < 10 AndAlso e.X > Me.Width - 30 Then Me.Close()

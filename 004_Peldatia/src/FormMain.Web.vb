@@ -5,9 +5,6 @@ Imports System.Web
 Imports Peldatia.FrDataBase
 
 Partial Public Class FormMain
-    ''' <summary>Set once the shown page is complete (ReadyStateComplete); results wait for it.</summary>
-    Friend canPostAsyncData As New ManualResetEvent(False)
-
     ''' <summary>
     ''' DicFetch.OnLibGotExplainAsync arrives on a worker thread: it waits until the page is
     ''' ready, then fills the result's placeholder on the UI thread.

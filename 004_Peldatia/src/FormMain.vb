@@ -107,18 +107,7 @@ Partial Public Class FormMain : Inherits RibbonForm
 #End Region
 
 #Region "Messges from drop captureform"
-    Private Sub FormMain_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
-        If mouseCaption Is Nothing = False Then
-            mouseCaption.captureForm.FormHidden()
-        End If
-
-    End Sub
-
-    Private Sub FormMain_MouseClick(sender As Object, e As MouseEventArgs) Handles Me.MouseClick
-        If mouseCaption Is Nothing = False Then
-            mouseCaption.ShowAllForms()
-        End If
-    End Sub
+    ' FormMain_SizeChanged (FormMain.6.vb) hides the capture form; FormMain_MouseClick (FormMain.8.vb) shows it again.
 #End Region
 
 #Region "test reg"
