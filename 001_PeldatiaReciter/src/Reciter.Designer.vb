@@ -2,6 +2,8 @@ Partial Class Reciter
 
     Private Sub InitializeComponent()
         Me.SuspendLayout()
+        ' Manual: CreateBar places the form at its saved location.
+        Me.StartPosition = FormStartPosition.Manual
         CreateBar()
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.FormBorderStyle = FormBorderStyle.None
@@ -10,6 +12,7 @@ Partial Class Reciter
         Me.Text = FrResource.GetText("Reciter.Title")
         Me.TopMost = True
         Me.ResumeLayout(False)
+        Me.PerformLayout()
     End Sub
 
 End Class
