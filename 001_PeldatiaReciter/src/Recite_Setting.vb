@@ -11,8 +11,8 @@ Public Class Recite_Setting
         cbFile.SelectedIndex = 0
     End Sub
 
-    ''' <summary>A dictionary picked fills the word lists with its words and shows its info; the words already chosen stay when it has them.</summary>
-    Private Sub cbFile_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cbFile.SelectedIndexChanged
+    ''' <summary>A dictionary picked, and the one shown when the dialog opens, fills the word lists with its words and shows its info; the words already chosen stay when it has them.</summary>
+    Private Sub cbFile_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cbFile.SelectedIndexChanged, Me.Load
         If cbFile.SelectedIndex < 0 Then Return
         Dim f As DictionaryFetchBase = ctrlScrollWord.GetFetch(CType(cbFile.SelectedItem, DicListClass))
         Dim words = Enumerable.Range(1, f.TotalRecordCount).Select(Function(i) CObj(f.GetDicIdx(i).Word)).ToArray()
