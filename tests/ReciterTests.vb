@@ -49,6 +49,10 @@ Public Class ReciterTests
         End While
     End Sub
 
+    Private Shared Function AllControls(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(AllControls(x)))
+    End Function
+
     Private Shared Function Bar(ByVal f As Form) As ToolStrip
         Return f.Controls.OfType(Of Panel).SelectMany(Function(p) p.Controls.OfType(Of ToolStrip)).First()
     End Function
@@ -196,10 +200,12 @@ Public Class ReciterTests
         Dim shown As Boolean
         WhenOpen(Of frmAbout)(Sub(a)
                                   shown = a.Visible
-                                  a.Close()
+                                  AllControls(a).OfType(Of Button).First(Function(b) b.Text = FrResource.GetText("BtnOk")).PerformClick()
                               End Sub)
         Click(f, "btnAbout")
         Assert.True(shown)
+        ' Its OK button gives the bar back to the user.
+        Assert.True(f.Enabled)
     End Sub
 
     <Fact> Public Sub PositionAndLastLineKeptOverRestarts()

@@ -18,7 +18,7 @@ Partial Class Recite_Setting
         Me.SuspendLayout()
         lbFile.SetBounds(12, 15, 70, 20) : lbFile.Text = FrResource.GetText("Reciter.Setting.lbFile")
         cbFile.SetBounds(85, 12, 250, 21) : cbFile.DropDownStyle = ComboBoxStyle.DropDownList
-        lbInfo.SetBounds(85, 38, 250, 20) : lbInfo.ForeColor = Color.DimGray
+        lbInfo.SetBounds(85, 38, 250, 20) : lbInfo.ForeColor = Color.DimGray : lbInfo.AutoEllipsis = True
         lbRange.SetBounds(12, 65, 70, 20) : lbRange.Text = FrResource.GetText("Reciter.Setting.lbRange")
         cbBeginWord.SetBounds(85, 62, 110, 21)
         lbTo.SetBounds(200, 65, 25, 20) : lbTo.Text = FrResource.GetText("Reciter.Setting.lbTo")
