@@ -90,12 +90,12 @@ Public Class ctrlScrollWord
 
     Public Sub goBackWard()
         pos = (pos - 1 + lines.Count) Mod lines.Count
-        ShowLine()
+        ShowLine(True)
     End Sub
 
     Public Sub goForward()
         pos = (pos + 1) Mod lines.Count
-        ShowLine()
+        ShowLine(True)
     End Sub
 
     ''' <summary>Stops the strip where it is; every caller passes False.</summary>
@@ -107,10 +107,11 @@ Public Class ctrlScrollWord
         t.Start()
     End Sub
 
-    Private Sub ShowLine()
+    ''' <param name="whole">True: shown at once where it is read (a step the user asked for); else it comes in.</param>
+    Private Sub ShowLine(Optional ByVal whole As Boolean = False)
         currentWord = lines(pos).Word
         currentExp = fetch.GetExplainSimplify(lines(pos), False).Replace(vbCr, " ").Replace(vbLf, " ")
-        ticks = 0
+        ticks = If(whole, If(config.Rev_ScrollMethod = 0, Width - 2, Height) \ StepPixels, 0)
         Invalidate()
         If config.Rev_ReadWord Then
             If speech Is Nothing Then speech = New SpeechClass
@@ -126,7 +127,12 @@ Public Class ctrlScrollWord
         Else
             done = ticks > Height \ StepPixels + HoldTicks
         End If
-        If done Then goForward() Else Invalidate()
+        If done Then
+            pos = (pos + 1) Mod lines.Count
+            ShowLine()
+        Else
+            Invalidate()
+        End If
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
