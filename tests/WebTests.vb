@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Threading
 Imports Peldatia
 Imports Peldatia.FrDataBase
@@ -5,6 +6,28 @@ Imports Xunit
 
 ' The online jobs, against the web stand-in (stubs/WebServer) that build-and-test.sh starts.
 Public Class WebTests
+    <Fact> Public Sub OnlineSectionArrivesAndLandsInItsPlaceholder()
+        Dim outDir = Path.GetDirectoryName(New Uri(GetType(DataOutput).Assembly.CodeBase).LocalPath)
+        FrDBConstants.ApplicationPath = outDir
+        File.Delete(FrDBConstants.myUserAppDataPath & "\libcfg.xml")
+        Dim dl As New DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
+        dl.LoadLibs()
+        Dim got As OnlineDicData = Nothing, done As New ManualResetEvent(False), idx As DBIndex = Nothing
+        AddHandler dl.OnLibGotExplainAsync, Sub(d)
+                                                got = d
+                                                done.Set()
+                                            End Sub
+        Assert.True(dl.GetDicIdx("maison", False, idx, False))
+        Dim page = dl.GetHTMLExplain(idx, New ManualResetEvent(False))
+        Assert.True(done.WaitOne(10000))
+        Assert.Equal(20001, got.LibID)
+        ' As FormMain.HtmlViewer_UpdateAsyncExp puts it into the shown page.
+        Dim h As New Html.HtmlControl()
+        h.LoadHtml(page)
+        h.SetInnerHTML(got.Uuid, got.Explain)
+        Assert.Contains("房子，住宅", h.GetInnerText(got.Uuid))
+    End Sub
+
     <Fact> Public Sub WikipediaTitlesArriveForAWord()
         Dim w As New WikiFetch(), got As List(Of String) = Nothing, done As New ManualResetEvent(False)
         AddHandler w.OnLibGotDicListAsync, Sub(l)
