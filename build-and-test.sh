@@ -3,7 +3,14 @@
 set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-dotnet build Peldatia.sln -nologo -v q || exit 1
+if [ -z "${PELDATIA_NETNS:-}" ]; then
+  dotnet build Peldatia.sln -nologo -v q || exit 1
+  # The tests run in a network namespace of their own where root can make one, so this tree's web
+  # stand-in answers on 127.0.0.1:80 whatever else runs on the machine.
+  if [ "$(id -u)" = 0 ] && unshare -n sh -c 'ip link set lo up' 2>/dev/null; then
+    PELDATIA_NETNS=1 exec unshare -n bash -c 'ip link set lo up && exec bash "$0"' "$0"
+  fi
+fi
 # The web stand-in (stubs/WebServer) answers for the web services the code calls; stopped at the end
 # if this run started it.
 web=$(bash stubs/WebServer/start.sh) || exit 1

@@ -6,12 +6,18 @@ Imports Xunit
 
 ' The online jobs, against the web stand-in (stubs/WebServer) that build-and-test.sh starts.
 Public Class WebTests
-    <Fact> Public Sub OnlineSectionArrivesAndLandsInItsPlaceholder()
+    ' The shipped libraries, in their first-start order.
+    Private Shared Function Libs() As DicLibsWindows
         Dim outDir = Path.GetDirectoryName(New Uri(GetType(DataOutput).Assembly.CodeBase).LocalPath)
         FrDBConstants.ApplicationPath = outDir
         File.Delete(FrDBConstants.myUserAppDataPath & "\libcfg.xml")
         Dim dl As New DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
         dl.LoadLibs()
+        Return dl
+    End Function
+
+    <Fact> Public Sub OnlineSectionArrivesAndLandsInItsPlaceholder()
+        Dim dl = Libs()
         Dim got As OnlineDicData = Nothing, done As New ManualResetEvent(False), idx As DBIndex = Nothing
         AddHandler dl.OnLibGotExplainAsync, Sub(d)
                                                 got = d
@@ -68,6 +74,22 @@ Public Class WebTests
         Dim text = "mot faux " & Guid.NewGuid().ToString()
         Assert.True(SystemCtrl.SendWebReport(text, "wordfix"))
         Assert.Contains("wordfix" & vbLf & text, SystemCtrl.DownloadWebDataString(SystemCtrl.WebSiteRoot & "report.aspx"))
+    End Sub
+
+    <Fact> Public Sub ExtraDictionaryListIsParsedByTheLibraryManager()
+        Dim f As New Form(), page As New optDicLibs(New Configuration(), Libs(), f)
+        f.Controls.Add(page)
+        f.Show()
+        Dim online = CType(GetType(optDicLibs).GetField("onlineOrder", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(page), List(Of DicInfo))
+        Dim until = Now.AddSeconds(10)
+        While online.Count < 2 AndAlso Now < until
+            Application.DoEvents()
+        End While
+        f.Close()
+        ' The installed online library (version 2) is offered as an upgrade and comes first (product 1).
+        Assert.Equal({"Dictionnaire en ligne", "Expressions"}, online.Select(Function(d) d.DicName))
+        Assert.Equal({"词库升级", "扩展词库"}, online.Select(Function(d) d.DicCategory))
+        Assert.Equal(3001, online(1).LibID)
     End Sub
 
     <Fact> Public Sub LicenceServerRefusesACode()
