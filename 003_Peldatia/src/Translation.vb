@@ -7,12 +7,11 @@ Imports Peldatia.FrDataBase
 Public Class Translation
     ''' <summary>In the order of the reader's language list (Parler.Trans1..5); Auto picks by the text.</summary>
     Public Enum TranslateLanguages
-        Auto = -1
-        FrToZh = 0
-        ZhToFr = 1
-        EnToZh = 2
-        ZhToEn = 3
-        FrToEn = 4
+        Auto = 0
+        FrToZh = 1
+        ZhToFr = 2
+        EnToZh = 3
+        ZhToEn = 4
     End Enum
 
     Public Const TransUrl As String = "http://www.dictionary-site.example/trans.aspx"
@@ -21,12 +20,8 @@ Public Class Translation
     Public Event OnGotExplainAsync(ByVal data As OnlineDicData)
 
     Public Sub StartTranslate(ByVal data As OnlineDicData, ByVal lang As TranslateLanguages)
-        Dim pair As String() = {"fr", "zh", "zh", "fr", "en", "zh", "zh", "en", "fr", "en"}
-        If lang = TranslateLanguages.Auto Then
-            Start(data, "auto", "auto")
-        Else
-            Start(data, pair(lang * 2), pair(lang * 2 + 1))
-        End If
+        Dim pair As String() = {"auto", "auto", "fr", "zh", "zh", "fr", "en", "zh", "zh", "en"}
+        Start(data, pair(lang * 2), pair(lang * 2 + 1))
     End Sub
 
     Public Sub StartTranslate(ByVal text As String, ByVal lang As TranslateLanguages)
