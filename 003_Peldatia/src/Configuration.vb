@@ -129,10 +129,7 @@ End Class
 ''' </summary>
 Friend Module SettingsFile
     Friend Function FilePath(ByVal fileName As String) As String
-        ' The user's data folder that FrDataBase.FrDBConstants.myUserAppDataPath names.
-        Dim folder As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Selvafen\Peldatia"
-        IO.Directory.CreateDirectory(folder)
-        Return folder & "\" & fileName
+        Return FrDataBase.FrDBConstants.myUserAppDataPath & "\" & fileName
     End Function
 
     Friend Sub Save(ByVal settings As Object, ByVal fileName As String)
