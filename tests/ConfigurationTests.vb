@@ -6,7 +6,7 @@ Imports Xunit
 ''' <summary>Settings saved, then read back by a new load as on the next start. The user's own file is put back afterwards.</summary>
 Public Class ConfigurationTests
     Private Shared Sub KeepingUserFile(ByVal fileName As String, ByVal test As Action)
-        Dim path As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Selvafen\Peldatia\" & fileName
+        Dim path As String = FrDataBase.FrDBConstants.myUserAppDataPath & "\" & fileName
         Dim saved As Byte() = If(IO.File.Exists(path), IO.File.ReadAllBytes(path), Nothing)
         Try
             IO.File.Delete(path)
