@@ -9,12 +9,9 @@ Imports Microsoft.Win32
 ''' </summary>
 Partial Public Module SystemCtrl
     Public Const SW_HIDE As Integer = 0
-    Public Const SW_SHOWNORMAL As Integer = 1
-    Public Const SW_SHOW As Integer = 5
     Public Const SW_RESTORE As Integer = 9
 
     Private Const CustomerKey As String = "Software\Francophonie\Peldatia\Customer Info"
-    Private Const SiteUrl As String = "http://www.dictionary-site.example"
 
 #Region "Registry"
     Public Function RegReadData_User(ByVal subKey As String, ByVal name As String, ByVal defaultValue As Object) As Object
@@ -65,19 +62,19 @@ Partial Public Module SystemCtrl
     End Sub
 
     Public Sub GoHomePage()
-        ShellStart(SiteUrl)
+        ShellStart(WebSiteRoot)
     End Sub
 
     Public Sub showSupport(ByVal hwnd As Integer)
-        ShellStart(SiteUrl & "/support.htm")
+        ShellStart(WebSiteRoot & "support.htm")
     End Sub
 
     Public Sub showRegHelp(ByVal hwnd As Integer)
-        ShellStart(SiteUrl & "/reghelp.htm")
+        ShellStart(WebSiteRoot & "reghelp.htm")
     End Sub
 
     Public Sub showBuyCDHelp(ByVal hwnd As Integer)
-        ShellStart(SiteUrl & "/buy.htm")
+        ShellStart(WebSiteRoot & "buy.htm")
     End Sub
 
     ''' <summary>
