@@ -158,6 +158,7 @@ Namespace Peldatia.Speech
                 SyncLock lck
                     If myGen = gen AndAlso File.Exists("/usr/bin/aplay") AndAlso Directory.Exists("/dev/snd") Then
                         player = Process.Start(New ProcessStartInfo("aplay", "-q """ & wav & """") With {.UseShellExecute = False})
+                        If m_Paused Then Signal("STOP")
                     End If
                 End SyncLock
                 Dim clock As New Stopwatch
