@@ -1,0 +1,6 @@
+Module Startup
+    <STAThread> Sub Main()
+        Application.EnableVisualStyles()
+        Application.Run(New FrmFrkey)
+    End Sub
+End Module
