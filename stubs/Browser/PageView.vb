@@ -258,6 +258,21 @@ Namespace Browser
             Return 0
         End Function
 
+        ''' <summary>The index of the character under a point of the client area, or -1 off the text.</summary>
+        Public Function CharIndexAt(ByVal p As Point) As Integer
+            Dim y = p.Y - AutoScrollPosition.Y, x = p.X - Pad
+            For Each l In lines
+                If y < l.Top OrElse y >= l.Top + l.Height Then Continue For
+                For Each fr In l.Frags
+                    If x < fr.X OrElse x >= fr.X + fr.W Then Continue For
+                    For k = 1 To fr.Text.Length
+                        If fr.X + Measure(fr.Text.Substring(0, k), fr.F) > x Then Return fr.Start + k - 1
+                    Next
+                Next
+            Next
+            Return -1
+        End Function
+
         Private Function RunAt(ByVal index As Integer) As PageRun
             For Each r In Runs
                 If index >= r.Start AndAlso index < r.Start + r.Text.Length Then Return r
