@@ -50,6 +50,7 @@ Namespace WordCapture
                 Dim tb = CType(c, TextBoxBase)
                 Dim i = tb.GetCharIndexFromPosition(p)
                 Dim at = tb.GetPositionFromCharIndex(i)
+                If p.X < at.X AndAlso i > 0 Then i -= 1 : at = tb.GetPositionFromCharIndex(i)
                 If i >= tb.TextLength OrElse p.X < at.X OrElse p.Y < at.Y OrElse p.Y >= at.Y + tb.Font.Height OrElse p.X >= at.X + TextRenderer.MeasureText(tb.Text(i).ToString(), tb.Font, Size.Empty, TextFormatFlags.NoPadding).Width Then i = -1
                 Return New CapturedText With {.Text = tb.Text, .Index = i, .SelectedText = tb.SelectedText}
             End If
