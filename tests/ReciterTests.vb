@@ -92,9 +92,12 @@ Public Class ReciterTests
         Trace.Listeners.Remove(l)
         If Not File.Exists(Path.Combine(OutDir, exe)) Then Return log.ToString().Contains("ShellStart " & exe)
         Threading.Thread.Sleep(1000)
+        ' Only a process this test started: its parent (the 4th field of /proc/<id>/stat) is this one.
         For Each p In Process.GetProcesses()
             Try
-                If File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains(exe) Then p.Kill() : Return True
+                Dim stat As String = File.ReadAllText("/proc/" & p.Id & "/stat")
+                Dim parent As String = stat.Substring(stat.LastIndexOf(")"c) + 2).Split(" "c)(1)
+                If parent = CStr(Process.GetCurrentProcess().Id) AndAlso File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains(exe) Then p.Kill() : Return True
             Catch ex As Exception
             End Try
         Next
@@ -190,8 +193,13 @@ Public Class ReciterTests
         SystemCtrl.RegWriteData_User(Misc, "rev_request", "")
         Dim f = Start()
         Click(f, "btnForward")
-        Assert.True(Launched("Peldatia.exe", Sub() Click(f, "btnRunPeldatia")))
-        Assert.Equal("aller", SystemCtrl.RegReadData_User(Misc, "rev_request", ""))
+        Dim request As Object = Nothing
+        ' Read at once: the main program clears the value when it has read it.
+        Assert.True(Launched("Peldatia.exe", Sub()
+                                                 Click(f, "btnRunPeldatia")
+                                                 request = SystemCtrl.RegReadData_User(Misc, "rev_request", "")
+                                             End Sub))
+        Assert.Equal("aller", request)
     End Sub
 
     <Fact> Public Sub ScreenKeyboardAndAbout()
