@@ -165,7 +165,7 @@ Public Class ReciterTests
         Assert.Equal("faire", s.currentWord)
         Assert.Equal(50, s.t.Interval)
         WhenOpen(Of Recite_Setting)(Sub(d)
-                                        Assert.Equal("avoir", d.cbBeginWord.SelectedItem)
+                                        Assert.Equal({"法语例句库", "avoir"}, {d.cbFile.Text, d.cbBeginWord.SelectedItem})
                                         d.cbFile.SelectedIndex = 0 : d.cbSortType.SelectedIndex = 0 : d.TrackBarSpeed.Value = 20 : d.cbSpeech.Checked = True
                                         d.btnCancel.PerformClick()
                                     End Sub)
