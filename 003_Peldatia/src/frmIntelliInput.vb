@@ -100,7 +100,11 @@ Public Class frmIntelliInput
             p.Y += tb.Font.Height + 2
         End If
         Location = target.PointToScreen(p)
-        If Not Visible Then Show()
+        If Visible Then Return
+        Show()
+        ' Mono activates a form it shows: the text box typed in gets the focus back.
+        target.FindForm().Activate()
+        target.Focus()
     End Sub
 
     ''' <summary>The word replaces the letters typed: they are selected, and the word is pasted over them.</summary>
