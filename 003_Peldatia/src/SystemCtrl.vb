@@ -47,7 +47,7 @@ Partial Public Module SystemCtrl
     ''' </summary>
     Public Sub ShellStart(ByVal target As String)
         Try
-            Dim local As String = Path.Combine(Application.StartupPath, target)
+            Dim local As String = Path.Combine(FrDataBase.FrDBConstants.ApplicationPath, target)
             If Not target.Contains("://") AndAlso File.Exists(local) Then target = local
             Dim psi As New ProcessStartInfo(target)
             psi.UseShellExecute = True
@@ -332,8 +332,13 @@ Partial Public Module SystemCtrl
         End Select
     End Sub
 
-    ''' <summary>The active form, or the one that holds the focus.</summary>
+    ' Activation is the window manager's, done later or (with none) not at all: a form brought to
+    ' the front stays the foreground one until the active form changes.
+    Private mFront As Form, mActiveThen As Form
+
+    ''' <summary>The form brought to the front, the active form, or the one that holds the focus.</summary>
     Private Function ForegroundForm() As Form
+        If mFront IsNot Nothing AndAlso Not mFront.IsDisposed AndAlso Form.ActiveForm Is mActiveThen Then Return mFront
         If Form.ActiveForm IsNot Nothing Then Return Form.ActiveForm
         For Each f As Form In Application.OpenForms
             If f.ContainsFocus Then Return f
@@ -349,7 +354,10 @@ Partial Public Module SystemCtrl
 
     Public Sub SetForegroundWindow(ByVal hWnd As Integer)
         Dim frm As Form = TryCast(FromHwnd(hWnd), Form)
-        If frm IsNot Nothing Then frm.Activate()
+        If frm Is Nothing Then Return
+        mFront = frm
+        mActiveThen = Form.ActiveForm
+        frm.Activate()
     End Sub
 
     ''' <summary>Types the text into the text box or combo box that has the focus, at its caret.</summary>
