@@ -107,7 +107,7 @@ Public Class frmIntelliInput
         target.Focus()
     End Sub
 
-    ''' <summary>The word replaces the letters typed: they are selected, and the word is pasted over them.</summary>
+    ''' <summary>The word replaces the letters typed: they are selected, and the word is pasted over them in the window typed in.</summary>
     Private Sub PutWord(ByVal word As String)
         If Char.IsUpper(typed(0)) Then word = Char.ToUpper(word(0)) & word.Substring(1)
         Dim tb As TextBoxBase = TryCast(target, TextBoxBase)
@@ -116,6 +116,7 @@ Public Class frmIntelliInput
         End If
         typed = ""
         Hide()
+        SystemCtrl.SetForegroundWindow(target.FindForm().Handle.ToInt32)
         Clipboard.SetDataObject(word)
         SystemCtrl.SendPasteKey()
     End Sub
