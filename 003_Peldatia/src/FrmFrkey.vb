@@ -154,8 +154,9 @@ Public Class FrmFrkey
 
 
     Private Sub PanelLeft_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles PanelLeft.MouseLeave, KeyBar.MouseLeave
-        ' The bar fades to 70% when the pointer leaves and turns opaque on enter or drag.
-        Me.Opacity = 0.7
+        ' The bar fades to the options page's opacity when the pointer leaves and turns opaque on
+        ' enter or drag.
+        Me.Opacity = config.ScreenKey_Opacity
     End Sub
     Dim IsCapital As Boolean
     Private Sub KeyBar_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles KeyBar.ItemClicked

@@ -9,7 +9,7 @@ Public Class optAutoUpdate
 
     Private Sub optAutoUpdate_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Only the exact text "True" enables; a missing value reads as "False".
-        If (CStr(SystemCtrl.RegReadData_User("Software\Telnonia\Peldatia\Update", "EnableAutoUpdte", "False")) = "True") Then
+        If (CStr(SystemCtrl.RegReadData_User("Software\Francophonie\Peldatia\Update", "EnableAutoUpdte", "False")) = "True") Then
             rbEnable.Checked = True
         Else
             rbDisable.Checked = True
@@ -20,7 +20,7 @@ Public Class optAutoUpdate
     End Sub
     Public Sub UnloadMe()
         ' Boolean.ToString writes "True" or "False", matching the Load check.
-        SystemCtrl.RegWriteData_User("Software\Telnonia\Peldatia\Update", "EnableAutoUpdte", rbEnable.Checked.ToString())
+        SystemCtrl.RegWriteData_User("Software\Francophonie\Peldatia\Update", "EnableAutoUpdte", rbEnable.Checked.ToString())
         ' Name is compared trimmed, password as typed; if neither changed, the proxy credentials
         ' are left alone.
         If (tbUser.Text.Trim() <> Config.NET_Proxy_UserName) OrElse (tbPass.Text <> Config.NET_Proxy_Password) Then

@@ -296,7 +296,7 @@ Public Class optDicLibs
         Me.loading = False
     End Sub
     Private Sub DeleteDic(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If Me.Tabs.SelectedIndex > 2 Then
+        If Me.Tabs.SelectedIndex >= 2 Then
             Exit Sub
         End If
         If Me.cbDicList.SelectedIndices.Count = 0 Then
