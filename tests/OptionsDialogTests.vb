@@ -1,0 +1,183 @@
+Imports System.IO
+Imports Microsoft.Win32
+Imports Peldatia
+Imports Xunit
+
+''' <summary>The options dialog driven as the program drives it: opened on a configuration (on a named tab or
+''' by clicking one), a setting changed on a panel, then OK or Cancel; reopening shows what was kept.</summary>
+Public Class OptionsDialogTests
+    Private Const UpdateKey As String = "Software\Francophonie\Peldatia\Update"
+
+    ''' <summary>Shows frmConfiguration(c, dl, Nothing, loadTab) modally, runs act once it is up, then presses OK or Cancel.</summary>
+    Private Shared Function Dialog(ByVal c As Configuration, ByVal loadTab As String, ByVal ok As Boolean, ByVal act As Action(Of frmConfiguration), Optional ByVal dl As FrDataBase.DicLibsWindows = Nothing) As DialogResult
+        Dim f As New frmConfiguration(c, dl, Nothing, loadTab)
+        Dim failure As Exception = Nothing
+        Dim tm As New Timer With {.Interval = 100}
+        AddHandler tm.Tick, Sub()
+                                If Not f.Visible Then Return
+                                tm.Stop()
+                                Try
+                                    act(f)
+                                Catch ex As Exception
+                                    failure = ex
+                                End Try
+                                If ok AndAlso failure Is Nothing Then f.Button1.PerformClick() Else f.Button2.PerformClick()
+                            End Sub
+        tm.Start()
+        Dim r = f.ShowDialog()
+        tm.Dispose()
+        f.Dispose()
+        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
+        Return r
+    End Function
+
+    ''' <summary>The panel on show: the one opened with the dialog, or the one a click on the tab named shows.</summary>
+    Private Shared Function Panel(Of T As UserControl)(ByVal f As frmConfiguration, Optional ByVal tab As String = Nothing) As T
+        If tab IsNot Nothing Then f.SideBar.Tabs(tab).RaiseClick()
+        Application.DoEvents()
+        Return f.CtrlPanel.Controls.OfType(Of T).Single()
+    End Function
+
+    ''' <summary>A key pressed in a box, raised as the keyboard raises it (SendKeys does not reach the dialog under Xvfb).</summary>
+    Private Shared Sub KeyDown(ByVal box As Control, ByVal keyData As Keys)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyEventArgs(keyData)})
+    End Sub
+
+    <Fact> Public Sub SystemPanelShowsAndSavesTheStartAndWindowSettings()
+        Dim c As New Configuration With {.System_ShowToolTip = True, .System_RunMin = False}
+        Assert.Equal(DialogResult.OK, Dialog(c, Nothing, True, Sub(f)
+                                                                   Assert.Empty(f.CtrlPanel.Controls)
+                                                                   Dim p = Panel(Of optSystem)(f, "btnSystem")
+                                                                   Assert.True(p.cbShowToolTip.Checked)
+                                                                   p.cbShowToolTip.Checked = False
+                                                                   p.cbRunMin.Checked = True
+                                                               End Sub))
+        Assert.False(c.System_ShowToolTip)
+        Assert.True(c.System_RunMin)
+        Dialog(c, Nothing, False, Sub(f)
+                                      Dim p = Panel(Of optSystem)(f, "btnSystem")
+                                      Assert.False(p.cbShowToolTip.Checked)
+                                      Assert.True(p.cbRunMin.Checked)
+                                      p.cbRunMin.Checked = False
+                                  End Sub)
+        Assert.True(c.System_RunMin)
+    End Sub
+
+    <Fact> Public Sub ShortCutsPanelRecordsTheKeysPressed()
+        Dim c As New Configuration
+        Dialog(c, Nothing, True, Sub(f)
+                                     Dim p = Panel(Of optShortCuts)(f, "btnShortCuts")
+                                     Dim box = p.tbMiniMainFrm.Controls.OfType(Of TextBox).Single()
+                                     Assert.Equal("Ctrl + M", box.Text)
+                                     KeyDown(box, Keys.Control Or Keys.Shift Or Keys.ShiftKey)
+                                     KeyDown(box, Keys.Control Or Keys.Shift Or Keys.K)
+                                     Assert.Equal("Ctrl + Shift + K", box.Text)
+                                     p.cbScreenKey.Checked = False
+                                 End Sub)
+        Assert.Equal(Keys.Control Or Keys.Shift Or Keys.K, c.ShortCut_MiniMainFrm)
+        Assert.False(c.ScreenKey_EnableShortCut)
+        Assert.Equal(Keys.Control Or Keys.Alt Or Keys.S, c.ShortCut_Speak)
+    End Sub
+
+    <Fact> Public Sub MousePanelOpenedOnItsTabSavesDelayAndModifierCapture()
+        Dim c As New Configuration With {.Mouse_CapDelay = 700}
+        Dialog(c, "btnMouse", True, Sub(f)
+                                        Dim p = Panel(Of optMouse)(f)
+                                        Assert.Equal(700D, p.numDelay.Value)
+                                        Assert.True(p.cbMouseAuto.Checked)
+                                        p.numDelay.Value = 1200
+                                        p.cbShift.Checked = True
+                                    End Sub)
+        Assert.Equal(1200, c.Mouse_CapDelay)
+        Assert.True(c.Mouse_CapWhileShift)
+        Assert.Equal(Configuration.MouseCapStatuses.CapWhileModifyKey, c.Mouse_CapStatus)
+    End Sub
+
+    <Fact> Public Sub ScreenKeyPanelSavesOpacityPhrasesAndInputKeyAndShowsThemAgain()
+        Dim c As New Configuration
+        Dialog(c, Nothing, True, Sub(f)
+                                     Dim p = Panel(Of optScreenKey)(f, "btnScreenKey")
+                                     p.TrackBarOpacity.Value = 45
+                                     p.TextBox1.Text = "Bien à vous,"
+                                     p.gbSpace.Checked = True
+                                 End Sub)
+        Assert.Equal(0.45, c.ScreenKey_Opacity)
+        Assert.Equal("Bien à vous,", c.Screenkey_ShortCutStr1)
+        Assert.Equal(1, c.Screenkey_InputType)
+        Dialog(c, Nothing, False, Sub(f)
+                                      Dim p = Panel(Of optScreenKey)(f, "btnScreenKey")
+                                      Assert.Equal(45, p.TrackBarOpacity.Value)
+                                      Assert.True(p.gbSpace.Checked)
+                                  End Sub)
+    End Sub
+
+    <Fact> Public Sub UpdatePanelSwitchIsWhereTheMainWindowReadsItAndProxyIsKept()
+        Registry.CurrentUser.CreateSubKey(UpdateKey).SetValue("EnableAutoUpdte", "False")
+        Dim c As New Configuration
+        Dialog(c, "btnUpdate", True, Sub(f)
+                                         Dim p = Panel(Of optAutoUpdate)(f)
+                                         Assert.True(p.rbDisable.Checked)
+                                         p.rbEnable.Checked = True
+                                         p.tbUser.Text = " jean "
+                                         p.tbPass.Text = "secret"
+                                     End Sub)
+        Assert.Equal("True", CStr(SystemCtrl.RegReadData_User(UpdateKey, "EnableAutoUpdte", "False")))
+        Assert.Equal("jean", c.NET_Proxy_UserName)
+        Assert.Equal("secret", c.NET_Proxy_Password)
+        Dialog(c, "btnUpdate", False, Sub(f) Panel(Of optAutoUpdate)(f).rbDisable.Checked = True)
+        Assert.Equal("True", CStr(SystemCtrl.RegReadData_User(UpdateKey, "EnableAutoUpdte", "False")))
+        Registry.CurrentUser.CreateSubKey(UpdateKey).SetValue("EnableAutoUpdte", "False")
+    End Sub
+
+    <Fact> Public Sub RegistrationPanelShowsMachineCodeAndWordCount()
+        Dim c As New Configuration With {.System_WordCount = 42}
+        Dialog(c, Nothing, True, Sub(f)
+                                     Dim p = Panel(Of optReg)(f, "btnReg")
+                                     Assert.Contains(SystemCtrl.getMachineCode(), p.TextBox1.Text)
+                                     Assert.EndsWith("42", p.lbNum.Text)
+                                 End Sub)
+    End Sub
+
+    ''' <summary>Every public setting, as text, to tell whether Cancel left any of them changed.</summary>
+    Private Shared Function Settings(ByVal c As Configuration) As String
+        Return String.Join("|", GetType(Configuration).GetFields().Select(Function(fi) fi.Name & "=" & If(TypeOf fi.GetValue(c) Is Array, String.Join(",", CType(fi.GetValue(c), Array).Cast(Of Object)), CStr(fi.GetValue(c)?.ToString()))))
+    End Function
+
+    <Fact> Public Sub CancelKeepsEveryPanelsSettings()
+        Dim c As New Configuration
+        Dim before = Settings(c)
+        Assert.Equal(DialogResult.Cancel, Dialog(c, Nothing, False, Sub(f)
+                                                                       Panel(Of optSystem)(f, "btnSystem").cbCloseIsMinimize.Checked = True
+                                                                       Panel(Of optShortCuts)(f, "btnShortCuts").cbScreenKey.Checked = False
+                                                                       Panel(Of optMouse)(f, "btnMouse").cbMouseAuto.Checked = False
+                                                                       Panel(Of optScreenKey)(f, "btnScreenKey").TextBox2.Text = "Merci"
+                                                                       Panel(Of optAutoUpdate)(f, "btnUpdate").tbUser.Text = "paul"
+                                                                       Panel(Of optSpeaker)(f, "btnSpeak").cbDicAutoSpeak.Checked = True
+                                                                       Assert.IsType(Of optReg)(Panel(Of UserControl)(f, "btnReg"))
+                                                                   End Sub))
+        Assert.Equal(before, Settings(c))
+    End Sub
+
+    <Fact> Public Sub DictionaryPanelOpenedOnTheOnlineListSavesOrderAndVisibility()
+        Dim outDir = Path.GetDirectoryName(New Uri(GetType(Configuration).Assembly.CodeBase).LocalPath)
+        FrDataBase.FrDBConstants.ApplicationPath = outDir
+        File.Delete(FrDataBase.FrDBConstants.myUserAppDataPath & "\libcfg.xml")
+        Dim dl As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
+        dl.LoadLibs()
+        Dim order = dl.ExpOrderList.ToList()
+        Dialog(New Configuration, "btnDicLibs", True, Sub(f)
+                                                           Dim p = Panel(Of optDicLibs)(f)
+                                                           Assert.Equal(2, p.Tabs.SelectedIndex)
+                                                           p.Tabs.SelectedIndex = 0
+                                                           p.cbDicList.Items(1).Selected = True
+                                                           p.ToolStrip1.Items(0).PerformClick()
+                                                           ' The visibility boxes sit on the inner control Mono draws the rows on.
+                                                           Dim rows = CType(GetType(ListView).GetField("item_control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(p.cbDicList), Control)
+                                                           rows.Controls.OfType(Of CheckBox).First(Function(b) CInt(b.Tag) = 2).Checked = False
+                                                       End Sub, dl)
+        Dim dl2 As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
+        dl2.LoadLibs()
+        Assert.Equal({order(1), order(0)}, dl2.ExpOrderList.Take(2))
+        Assert.DoesNotContain(order(2), dl2.ExpOrderList)
+    End Sub
+End Class
