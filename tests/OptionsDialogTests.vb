@@ -38,9 +38,9 @@ Public Class OptionsDialogTests
         Return f.CtrlPanel.Controls.OfType(Of T).Single()
     End Function
 
-    ''' <summary>A key pressed in a box, raised as the keyboard raises it (SendKeys does not reach the dialog under Xvfb).</summary>
-    Private Shared Sub KeyDown(ByVal box As Control, ByVal keyData As Keys)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyEventArgs(keyData)})
+    ''' <summary>Raises a control's event as the keyboard or mouse raises it (SendKeys and xdotool do not reach a test's window).</summary>
+    Private Shared Sub Raise(ByVal c As Control, ByVal onEvent As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(onEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
     End Sub
 
     <Fact> Public Sub SystemPanelShowsAndSavesTheStartAndWindowSettings()
@@ -69,8 +69,8 @@ Public Class OptionsDialogTests
                                      Dim p = Panel(Of optShortCuts)(f, "btnShortCuts")
                                      Dim box = p.tbMiniMainFrm.Controls.OfType(Of TextBox).Single()
                                      Assert.Equal("Ctrl + M", box.Text)
-                                     KeyDown(box, Keys.Control Or Keys.Shift Or Keys.ShiftKey)
-                                     KeyDown(box, Keys.Control Or Keys.Shift Or Keys.K)
+                                     Raise(box, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.Shift Or Keys.ShiftKey))
+                                     Raise(box, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.Shift Or Keys.K))
                                      Assert.Equal("Ctrl + Shift + K", box.Text)
                                      p.cbScreenKey.Checked = False
                                  End Sub)
@@ -109,6 +109,20 @@ Public Class OptionsDialogTests
                                       Assert.Equal(45, p.TrackBarOpacity.Value)
                                       Assert.True(p.gbSpace.Checked)
                                   End Sub)
+        ' The screen keyboard started after the main window saved the settings fades to that opacity.
+        Dim file = FrDataBase.FrDBConstants.myUserAppDataPath & "\Configuration.xml"
+        Dim saved = If(IO.File.Exists(file), IO.File.ReadAllBytes(file), Nothing)
+        Try
+            Configuration.SaveConfiguration(c)
+            Using k As New FrmFrkey
+                k.Show()
+                Raise(k.Controls.OfType(Of Panel).First(), "OnMouseLeave", EventArgs.Empty)
+                Assert.Equal(0.45, k.Opacity, 2)
+                k.Close()
+            End Using
+        Finally
+            If saved Is Nothing Then IO.File.Delete(file) Else IO.File.WriteAllBytes(file, saved)
+        End Try
     End Sub
 
     <Fact> Public Sub UpdatePanelSwitchIsWhereTheMainWindowReadsItAndProxyIsKept()
