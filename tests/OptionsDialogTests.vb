@@ -14,15 +14,15 @@ Public Class OptionsDialogTests
         Dim failure As Exception = Nothing
         Dim tm As New Timer With {.Interval = 100}
         AddHandler tm.Tick, Sub()
-                                If Not f.Visible Then Return
-                                tm.Stop()
-                                Try
-                                    act(f)
-                                Catch ex As Exception
-                                    failure = ex
-                                End Try
-                                If ok AndAlso failure Is Nothing Then f.Button1.PerformClick() Else f.Button2.PerformClick()
-                            End Sub
+            If Not f.Visible Then Return
+            tm.Stop()
+            Try
+                act(f)
+            Catch ex As Exception
+                failure = ex
+            End Try
+            If ok AndAlso failure Is Nothing Then f.Button1.PerformClick() Else f.Button2.PerformClick()
+        End Sub
         tm.Start()
         Dim r = f.ShowDialog()
         tm.Dispose()
@@ -46,34 +46,34 @@ Public Class OptionsDialogTests
     <Fact> Public Sub SystemPanelShowsAndSavesTheStartAndWindowSettings()
         Dim c As New Configuration With {.System_ShowToolTip = True, .System_RunMin = False}
         Assert.Equal(DialogResult.OK, Dialog(c, Nothing, True, Sub(f)
-                                                                   Assert.Empty(f.CtrlPanel.Controls)
-                                                                   Dim p = Panel(Of optSystem)(f, "btnSystem")
-                                                                   Assert.True(p.cbShowToolTip.Checked)
-                                                                   p.cbShowToolTip.Checked = False
-                                                                   p.cbRunMin.Checked = True
-                                                               End Sub))
+            Assert.Empty(f.CtrlPanel.Controls)
+            Dim p = Panel(Of optSystem)(f, "btnSystem")
+            Assert.True(p.cbShowToolTip.Checked)
+            p.cbShowToolTip.Checked = False
+            p.cbRunMin.Checked = True
+        End Sub))
         Assert.False(c.System_ShowToolTip)
         Assert.True(c.System_RunMin)
         Dialog(c, Nothing, False, Sub(f)
-                                      Dim p = Panel(Of optSystem)(f, "btnSystem")
-                                      Assert.False(p.cbShowToolTip.Checked)
-                                      Assert.True(p.cbRunMin.Checked)
-                                      p.cbRunMin.Checked = False
-                                  End Sub)
+            Dim p = Panel(Of optSystem)(f, "btnSystem")
+            Assert.False(p.cbShowToolTip.Checked)
+            Assert.True(p.cbRunMin.Checked)
+            p.cbRunMin.Checked = False
+        End Sub)
         Assert.True(c.System_RunMin)
     End Sub
 
     <Fact> Public Sub ShortCutsPanelRecordsTheKeysPressed()
         Dim c As New Configuration
         Dialog(c, Nothing, True, Sub(f)
-                                     Dim p = Panel(Of optShortCuts)(f, "btnShortCuts")
-                                     Dim box = p.tbMiniMainFrm.Controls.OfType(Of TextBox).Single()
-                                     Assert.Equal("Ctrl + M", box.Text)
-                                     Raise(box, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.Shift Or Keys.ShiftKey))
-                                     Raise(box, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.Shift Or Keys.K))
-                                     Assert.Equal("Ctrl + Shift + K", box.Text)
-                                     p.cbScreenKey.Checked = False
-                                 End Sub)
+            Dim p = Panel(Of optShortCuts)(f, "btnShortCuts")
+            Dim box = p.tbMiniMainFrm.Controls.OfType(Of TextBox).Single()
+            Assert.Equal("Ctrl + M", box.Text)
+            Raise(box, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.Shift Or Keys.ShiftKey))
+            Raise(box, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.Shift Or Keys.K))
+            Assert.Equal("Ctrl + Shift + K", box.Text)
+            p.cbScreenKey.Checked = False
+        End Sub)
         Assert.Equal(Keys.Control Or Keys.Shift Or Keys.K, c.ShortCut_MiniMainFrm)
         Assert.False(c.ScreenKey_EnableShortCut)
         Assert.Equal(Keys.Control Or Keys.Alt Or Keys.S, c.ShortCut_Speak)
@@ -82,12 +82,12 @@ Public Class OptionsDialogTests
     <Fact> Public Sub MousePanelOpenedOnItsTabSavesDelayAndModifierCapture()
         Dim c As New Configuration With {.Mouse_CapDelay = 700}
         Dialog(c, "btnMouse", True, Sub(f)
-                                        Dim p = Panel(Of optMouse)(f)
-                                        Assert.Equal(700D, p.numDelay.Value)
-                                        Assert.True(p.cbMouseAuto.Checked)
-                                        p.numDelay.Value = 1200
-                                        p.cbShift.Checked = True
-                                    End Sub)
+            Dim p = Panel(Of optMouse)(f)
+            Assert.Equal(700D, p.numDelay.Value)
+            Assert.True(p.cbMouseAuto.Checked)
+            p.numDelay.Value = 1200
+            p.cbShift.Checked = True
+        End Sub)
         Assert.Equal(1200, c.Mouse_CapDelay)
         Assert.True(c.Mouse_CapWhileShift)
         Assert.Equal(Configuration.MouseCapStatuses.CapWhileModifyKey, c.Mouse_CapStatus)
@@ -96,19 +96,19 @@ Public Class OptionsDialogTests
     <Fact> Public Sub ScreenKeyPanelSavesOpacityPhrasesAndInputKeyAndShowsThemAgain()
         Dim c As New Configuration
         Dialog(c, Nothing, True, Sub(f)
-                                     Dim p = Panel(Of optScreenKey)(f, "btnScreenKey")
-                                     p.TrackBarOpacity.Value = 45
-                                     p.TextBox1.Text = "Bien à vous,"
-                                     p.gbSpace.Checked = True
-                                 End Sub)
+            Dim p = Panel(Of optScreenKey)(f, "btnScreenKey")
+            p.TrackBarOpacity.Value = 45
+            p.TextBox1.Text = "Bien à vous,"
+            p.gbSpace.Checked = True
+        End Sub)
         Assert.Equal(0.45, c.ScreenKey_Opacity)
         Assert.Equal("Bien à vous,", c.Screenkey_ShortCutStr1)
         Assert.Equal(1, c.Screenkey_InputType)
         Dialog(c, Nothing, False, Sub(f)
-                                      Dim p = Panel(Of optScreenKey)(f, "btnScreenKey")
-                                      Assert.Equal(45, p.TrackBarOpacity.Value)
-                                      Assert.True(p.gbSpace.Checked)
-                                  End Sub)
+            Dim p = Panel(Of optScreenKey)(f, "btnScreenKey")
+            Assert.Equal(45, p.TrackBarOpacity.Value)
+            Assert.True(p.gbSpace.Checked)
+        End Sub)
         ' The screen keyboard started after the main window saved the settings fades to that opacity.
         Dim file = FrDataBase.FrDBConstants.myUserAppDataPath & "\Configuration.xml"
         Dim saved = If(IO.File.Exists(file), IO.File.ReadAllBytes(file), Nothing)
@@ -129,12 +129,12 @@ Public Class OptionsDialogTests
         Registry.CurrentUser.CreateSubKey(UpdateKey).SetValue("EnableAutoUpdte", "False")
         Dim c As New Configuration
         Dialog(c, "btnUpdate", True, Sub(f)
-                                         Dim p = Panel(Of optAutoUpdate)(f)
-                                         Assert.True(p.rbDisable.Checked)
-                                         p.rbEnable.Checked = True
-                                         p.tbUser.Text = " jean "
-                                         p.tbPass.Text = "secret"
-                                     End Sub)
+            Dim p = Panel(Of optAutoUpdate)(f)
+            Assert.True(p.rbDisable.Checked)
+            p.rbEnable.Checked = True
+            p.tbUser.Text = " jean "
+            p.tbPass.Text = "secret"
+        End Sub)
         Assert.Equal("True", CStr(SystemCtrl.RegReadData_User(UpdateKey, "EnableAutoUpdte", "False")))
         Assert.Equal("jean", c.NET_Proxy_UserName)
         Assert.Equal("secret", c.NET_Proxy_Password)
@@ -146,10 +146,10 @@ Public Class OptionsDialogTests
     <Fact> Public Sub RegistrationPanelShowsMachineCodeAndWordCount()
         Dim c As New Configuration With {.System_WordCount = 42}
         Dialog(c, Nothing, True, Sub(f)
-                                     Dim p = Panel(Of optReg)(f, "btnReg")
-                                     Assert.Contains(SystemCtrl.getMachineCode(), p.TextBox1.Text)
-                                     Assert.EndsWith("42", p.lbNum.Text)
-                                 End Sub)
+            Dim p = Panel(Of optReg)(f, "btnReg")
+            Assert.Contains(SystemCtrl.getMachineCode(), p.TextBox1.Text)
+            Assert.EndsWith("42", p.lbNum.Text)
+        End Sub)
     End Sub
 
     ''' <summary>Every public setting, as text, to tell whether Cancel left any of them changed.</summary>
@@ -161,14 +161,14 @@ Public Class OptionsDialogTests
         Dim c As New Configuration
         Dim before = Settings(c)
         Assert.Equal(DialogResult.Cancel, Dialog(c, Nothing, False, Sub(f)
-                                                                       Panel(Of optSystem)(f, "btnSystem").cbCloseIsMinimize.Checked = True
-                                                                       Panel(Of optShortCuts)(f, "btnShortCuts").cbScreenKey.Checked = False
-                                                                       Panel(Of optMouse)(f, "btnMouse").cbMouseAuto.Checked = False
-                                                                       Panel(Of optScreenKey)(f, "btnScreenKey").TextBox2.Text = "Merci"
-                                                                       Panel(Of optAutoUpdate)(f, "btnUpdate").tbUser.Text = "paul"
-                                                                       Panel(Of optSpeaker)(f, "btnSpeak").cbDicAutoSpeak.Checked = True
-                                                                       Assert.IsType(Of optReg)(Panel(Of UserControl)(f, "btnReg"))
-                                                                   End Sub))
+            Panel(Of optSystem)(f, "btnSystem").cbCloseIsMinimize.Checked = True
+            Panel(Of optShortCuts)(f, "btnShortCuts").cbScreenKey.Checked = False
+            Panel(Of optMouse)(f, "btnMouse").cbMouseAuto.Checked = False
+            Panel(Of optScreenKey)(f, "btnScreenKey").TextBox2.Text = "Merci"
+            Panel(Of optAutoUpdate)(f, "btnUpdate").tbUser.Text = "paul"
+            Panel(Of optSpeaker)(f, "btnSpeak").cbDicAutoSpeak.Checked = True
+            Assert.IsType(Of optReg)(Panel(Of UserControl)(f, "btnReg"))
+        End Sub))
         Assert.Equal(before, Settings(c))
     End Sub
 
@@ -180,15 +180,15 @@ Public Class OptionsDialogTests
         dl.LoadLibs()
         Dim order = dl.ExpOrderList.ToList()
         Dialog(New Configuration, "btnDicLibs", True, Sub(f)
-                                                           Dim p = Panel(Of optDicLibs)(f)
-                                                           Assert.Equal(2, p.Tabs.SelectedIndex)
-                                                           p.Tabs.SelectedIndex = 0
-                                                           p.cbDicList.Items(1).Selected = True
-                                                           p.ToolStrip1.Items(0).PerformClick()
-                                                           ' The visibility boxes sit on the inner control Mono draws the rows on.
-                                                           Dim rows = CType(GetType(ListView).GetField("item_control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(p.cbDicList), Control)
-                                                           rows.Controls.OfType(Of CheckBox).First(Function(b) CInt(b.Tag) = 2).Checked = False
-                                                       End Sub, dl)
+            Dim p = Panel(Of optDicLibs)(f)
+            Assert.Equal(2, p.Tabs.SelectedIndex)
+            p.Tabs.SelectedIndex = 0
+            p.cbDicList.Items(1).Selected = True
+            p.ToolStrip1.Items(0).PerformClick()
+            ' The visibility boxes sit on the inner control Mono draws the rows on.
+            Dim rows = CType(GetType(ListView).GetField("item_control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(p.cbDicList), Control)
+            rows.Controls.OfType(Of CheckBox).First(Function(b) CInt(b.Tag) = 2).Checked = False
+        End Sub, dl)
         Dim dl2 As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
         dl2.LoadLibs()
         Assert.Equal({order(1), order(0)}, dl2.ExpOrderList.Take(2))
