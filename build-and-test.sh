@@ -16,7 +16,7 @@ fi
 web=$(bash stubs/WebServer/start.sh) || exit 1
 trap '[ -n "$web" ] && kill "$web" 2>/dev/null' EXIT
 log=$(mktemp)
-xvfb-run -a dotnet test tests/Peldatia.Tests.vbproj --no-build -nologo 2>&1 | tee "$log"
+xvfb-run -a dotnet test tests/Peldatia.Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" --blame-hang-timeout 5min 2>&1 | tee "$log"
 rc=${PIPESTATUS[0]}
 line=$(grep -E 'Failed: +[0-9]+, Passed: +[0-9]+' "$log" | tail -1)
 passed=$(sed -E 's/.*Passed: +([0-9]+).*/\1/' <<<"$line")
