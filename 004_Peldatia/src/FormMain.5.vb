@@ -266,7 +266,7 @@ Partial Public Class FormMain
         Next
         ' The user's own words are requested with the search text and the last fetched word, then
         ' merged in.
-        Dim myIDX As List(Of String) = myCustomize.GetCusWordList(cbSearchTmp, DBIdx.Word)
+        Dim myIDX As List(Of String) = myCustomize.GetCusWordList(cbSearchTmp, If(DBIdx Is Nothing, Nothing, DBIdx.Word))
         If Not myIDX Is Nothing Then
             For Each x In myIDX
                 lb.Add(New DBIndex(DBEnums.RecordItem_TYPE.CUSTOMDIC_Item, x))
@@ -409,7 +409,7 @@ Partial Public Class FormMain
         Dim dbFirstOne As DBIndex = Nothing  '' 第一个单词
         Me.DicFetch.GetDicIdx(cbSearchTmp, True, dbFirstOne, False)
         ' No dictionary position for the input means no list is built.
-        If dbFirstOne Is Nothing Then Exit Sub
+        If dbFirstOne Is Nothing Then LbLeft.EndUpdate() : Exit Sub
 
         Dim lbNode = New LbLeftNode(FrResource.GetText("FrmMain.Lists.lbDic"))
         lbNode.IsExpanded = True
