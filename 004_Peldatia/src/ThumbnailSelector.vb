@@ -52,7 +52,9 @@ Public Class ThumbnailSelector
         Dim pb As PictureBox = CType(sender, PictureBox)
         Dim dir = IO.Path.Combine(FrDBConstants.myUserAppDataPath, "thumbs")
         IO.Directory.CreateDirectory(dir)
-        pb.Image.Save(IO.Path.Combine(dir, word), Imaging.ImageFormat.Png)
+        Using fs As IO.Stream = IO.File.Create(IO.Path.Combine(dir, word))
+            pb.Image.Save(fs, Imaging.ImageFormat.Png)
+        End Using
         selectedImageId = CStr(pb.Tag)
         DialogResult = DialogResult.OK
     End Sub
