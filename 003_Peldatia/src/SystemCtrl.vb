@@ -9,12 +9,9 @@ Imports Microsoft.Win32
 ''' </summary>
 Partial Public Module SystemCtrl
     Public Const SW_HIDE As Integer = 0
-    Public Const SW_SHOWNORMAL As Integer = 1
-    Public Const SW_SHOW As Integer = 5
     Public Const SW_RESTORE As Integer = 9
 
     Private Const CustomerKey As String = "Software\Francophonie\Peldatia\Customer Info"
-    Private Const SiteUrl As String = "http://www.dictionary-site.example"
 
 #Region "Registry"
     Public Function RegReadData_User(ByVal subKey As String, ByVal name As String, ByVal defaultValue As Object) As Object
@@ -50,7 +47,7 @@ Partial Public Module SystemCtrl
     ''' </summary>
     Public Sub ShellStart(ByVal target As String)
         Try
-            Dim local As String = Path.Combine(Application.StartupPath, target)
+            Dim local As String = Path.Combine(FrDataBase.FrDBConstants.ApplicationPath, target)
             If Not target.Contains("://") AndAlso File.Exists(local) Then target = local
             Dim psi As New ProcessStartInfo(target)
             psi.UseShellExecute = True
@@ -65,19 +62,19 @@ Partial Public Module SystemCtrl
     End Sub
 
     Public Sub GoHomePage()
-        ShellStart(SiteUrl)
+        ShellStart(WebSiteRoot)
     End Sub
 
     Public Sub showSupport(ByVal hwnd As Integer)
-        ShellStart(SiteUrl & "/support.htm")
+        ShellStart(WebSiteRoot & "support.htm")
     End Sub
 
     Public Sub showRegHelp(ByVal hwnd As Integer)
-        ShellStart(SiteUrl & "/reghelp.htm")
+        ShellStart(WebSiteRoot & "reghelp.htm")
     End Sub
 
     Public Sub showBuyCDHelp(ByVal hwnd As Integer)
-        ShellStart(SiteUrl & "/buy.htm")
+        ShellStart(WebSiteRoot & "buy.htm")
     End Sub
 
     ''' <summary>
@@ -335,8 +332,13 @@ Partial Public Module SystemCtrl
         End Select
     End Sub
 
-    ''' <summary>The active form, or the one that holds the focus.</summary>
+    ' Activation is the window manager's, done later or (with none) not at all: a form brought to
+    ' the front stays the foreground one until the active form changes.
+    Private mFront As Form, mActiveThen As Form
+
+    ''' <summary>The form brought to the front, the active form, or the one that holds the focus.</summary>
     Private Function ForegroundForm() As Form
+        If mFront IsNot Nothing AndAlso Not mFront.IsDisposed AndAlso Form.ActiveForm Is mActiveThen Then Return mFront
         If Form.ActiveForm IsNot Nothing Then Return Form.ActiveForm
         For Each f As Form In Application.OpenForms
             If f.ContainsFocus Then Return f
@@ -352,7 +354,10 @@ Partial Public Module SystemCtrl
 
     Public Sub SetForegroundWindow(ByVal hWnd As Integer)
         Dim frm As Form = TryCast(FromHwnd(hWnd), Form)
-        If frm IsNot Nothing Then frm.Activate()
+        If frm Is Nothing Then Return
+        mFront = frm
+        mActiveThen = Form.ActiveForm
+        frm.Activate()
     End Sub
 
     ''' <summary>Types the text into the text box or combo box that has the focus, at its caret.</summary>
