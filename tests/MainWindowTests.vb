@@ -1,0 +1,304 @@
+Imports System.Reflection
+Imports Microsoft.Win32
+Imports Xunit
+Imports Peldatia
+Imports Peldatia.FrDataBase
+Imports Peldatia.Html
+
+''' <summary>
+''' The main window's jobs, each driven through FormMain's own code as a user's keys, clicks and
+''' links reach it. Every test starts a new window, behind the trial check, on a fresh counter.
+''' </summary>
+Public Class MainWindowTests
+    Implements IDisposable
+    Private Const CustomerKey As String = "Software\Francophonie\Peldatia\Customer Info"
+    Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic
+    Private f As FormMain
+
+    ''' <summary>Starts the main window; timesLeft Nothing means a fresh trial counter.</summary>
+    Private Function Start(Optional ByVal timesLeft As Object = Nothing) As FormMain
+        Using k = Registry.CurrentUser.CreateSubKey(CustomerKey)
+            If timesLeft Is Nothing Then k.DeleteValue("TimesLeft3", False) Else k.SetValue("TimesLeft3", timesLeft)
+        End Using
+        FrDBConstants.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+        f = New FormMain
+        f.Show()
+        Pump(500)
+        Return f
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If f Is Nothing Then Return
+        f.myStatus.AppExiting = True
+        Dim seen = Dialog(AddressOf f.Close, Nothing, 0)
+        f.Dispose()
+        Assert.Null(seen)
+    End Sub
+
+    ''' <summary>Runs the message loop for ms milliseconds or until the condition holds.</summary>
+    Private Shared Sub Pump(ByVal ms As Integer, Optional ByVal until As Func(Of Boolean) = Nothing)
+        Dim t = Now.AddMilliseconds(ms), ctx As New ApplicationContext, tm As New Timer With {.Interval = 50}
+        AddHandler tm.Tick, Sub()
+                                If Now >= t OrElse (until IsNot Nothing AndAlso until()) Then tm.Stop() : ctx.ExitThread()
+                            End Sub
+        tm.Start()
+        Application.Run(ctx)
+    End Sub
+
+    Private Function Run(ByVal name As String, ParamArray args As Object()) As Object
+        Return GetType(FormMain).GetMethods(Flags).First(Function(m) m.Name = name AndAlso m.GetParameters.Length = args.Length).Invoke(f, args)
+    End Function
+
+    Private Function Field(ByVal name As String) As Object
+        Return GetType(FormMain).GetField(name, Flags).GetValue(f)
+    End Function
+
+    Private Sub Key(ByVal k As Keys)
+        Run("FrmMain_KeyDown", f, New KeyEventArgs(k))
+        Pump(300)
+    End Sub
+
+    ''' <summary>Follows a link of the page as a click does.</summary>
+    Private Sub Link(ByVal url As String)
+        Run("Html_BeforeNavigate", f.htmlViewer, New BeforeNavigateEventArgs(url))
+        Pump(300)
+    End Sub
+
+    ''' <summary>A click on a tool bar button or menu item.</summary>
+    Private Sub Bar(ByVal name As String)
+        Run("ToolBar2_ItemClick", New DevComponents.DotNetBar.ButtonItem(name), EventArgs.Empty)
+        Pump(300)
+    End Sub
+
+    Private Sub Typed(ByVal text As String)
+        CType(Field("cbSearch"), DevComponents.DotNetBar.ComboBoxItem).Text = text
+        Pump(300)
+    End Sub
+
+    Private Function PageText() As String
+        f.htmlViewer.SelectAll()
+        Return f.htmlViewer.SelectedText
+    End Function
+
+    Private Function Rows(Optional ByVal n As Aga.Controls.Tree.Node = Nothing) As List(Of LbLeftNode)
+        If n Is Nothing Then n = f.LbLeft.Model.Root
+        Dim l As New List(Of LbLeftNode)
+        For Each c As LbLeftNode In n.Nodes
+            l.Add(c)
+            l.AddRange(Rows(c))
+        Next
+        Return l
+    End Function
+
+    Private Sub Sel(ByVal n As Aga.Controls.Tree.Node)
+        Dim find As Func(Of Aga.Controls.Tree.TreeNodeAdv, Aga.Controls.Tree.TreeNodeAdv) = Nothing
+        find = Function(a) If(a.Tag Is n, a, a.Nodes.Select(find).FirstOrDefault(Function(x) x IsNot Nothing))
+        find(f.LbLeft.Root).IsSelected = True
+        Pump(300)
+    End Sub
+
+    ''' <summary>Runs the action; each modal window it opens is closed (after onShown); returns their type names.</summary>
+    Private Shared Function Dialog(ByVal action As Action, Optional ByVal onShown As Action(Of Form) = Nothing, Optional ByVal waitMs As Integer = 3000) As String
+        Dim seen As String = Nothing
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each w As Form In Application.OpenForms
+                                   If w.Modal AndAlso w.Visible Then
+                                       seen &= w.GetType.Name & " "
+                                       If onShown IsNot Nothing Then onShown(w)
+                                       If w.Visible Then w.DialogResult = DialogResult.Cancel
+                                       Exit For
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        action()
+        Pump(waitMs, Function() seen IsNot Nothing)
+        t.Stop()
+        Return seen
+    End Function
+
+    <Fact> Public Sub StartsWithTheWelcomePage()
+        Start()
+        Pump(5000, Function() Not f.htmlViewer.GetInnerText("elQod").Contains("请稍候"))
+        Assert.NotEqual("", f.htmlViewer.GetInnerText("elQod").Trim)
+        Assert.Contains("每日提示", PageText)
+    End Sub
+
+    <Fact> Public Sub TypedWordGivesCandidatesAndItsExplanationWithSectionRows()
+        Start()
+        Typed("all")
+        Assert.Contains("aller", Rows.Select(Function(r) r.Text))
+        Key(Keys.Enter)
+        Run("BeginSearch")
+        Pump(500)
+        Assert.Equal("aller", f.myStatus.CurrentIdx.Word)
+        Assert.Contains("去", PageText)
+        Dim word = Rows.First(Function(r) r.Text = "aller")
+        Assert.Contains(TreeNodeCategories.DicItemExplainSection, word.Nodes.Cast(Of LbLeftNode).Select(Function(r) r.Category))
+    End Sub
+
+    <Fact> Public Sub WildcardAndDistanceSearch()
+        Start()
+        Typed("c*t")
+        Assert.Contains("chat", Rows.Select(Function(r) r.Text))
+        Typed("chst")
+        Run("AdvanceSearch", 2)
+        Dim root = Rows.First(Function(r) r.Text = "模糊搜索")
+        Assert.Contains("chat", root.Nodes.Cast(Of LbLeftNode).Select(Function(r) r.Text))
+    End Sub
+
+    <Fact> Public Sub F3ShowsTheConjugationOfATypedForm()
+        Start()
+        f.NavigateDic("allons")
+        Pump(300)
+        Key(Keys.F3)
+        Assert.Equal(FrmMainStatus.btnStatuses.CG, f.myStatus.BtnStatus)
+        Assert.Contains("nous allons", PageText)
+        Assert.True(Rows.Count > 10)
+    End Sub
+
+    <Fact> Public Sub F4ShowsTheReferenceTreeAndWikipediaTitles()
+        Start()
+        Key(Keys.F4)
+        Assert.Contains("在线百科", Rows.Select(Function(r) r.Text))
+        Typed("Paris")
+        Pump(5000, Function() Rows.Any(Function(r) r.Category = TreeNodeCategories.WikiText))
+        Dim title = Rows.First(Function(r) r.Category = TreeNodeCategories.WikiText)
+        Sel(title)
+        Pump(5000, Function() PageText.Contains(title.Text))
+        Assert.Contains(title.Text, PageText)
+    End Sub
+
+    <Fact> Public Sub TranslationTabTranslatesTheText()
+        Start()
+        f.myStatus.config.Trans_OrgText = "bonjour"
+        CType(Field("ribbonTabTrans"), DevComponents.DotNetBar.RibbonTabItem).RaiseClick()
+        Pump(300)
+        Link("cmd://dotrans")
+        Pump(5000, Function() PageText.Contains("] bonjour"))
+        Assert.Contains("] bonjour", PageText)
+    End Sub
+
+    <Fact> Public Sub StudyListAddRateListSortFilterDeleteAndCategories()
+        Start()
+        f.NavigateDic("maison")
+        Pump(300)
+        Run("btnAddToStudyList", f.myCustomize.CurrentDefaultStudyCategory)
+        Link("cmd://studyflag4")
+        Assert.Equal(4, f.myCustomize.SqlGetStudyListItemRating(f.myStatus.CurrentIdx))
+        Key(Keys.F5)
+        f.myStatus.config.System_LeftListSortType = 2
+        f.lbFillList(True)
+        Assert.Contains("maison", Rows.First(Function(r) r.Text.StartsWith("4 ")).Nodes.Cast(Of LbLeftNode).Select(Function(r) r.Text))
+        Typed("mai")
+        Assert.Contains("maison", Rows.Select(Function(r) r.Text))
+        Sel(Rows.First(Function(r) r.Text = "maison"))
+        Run("lp_btnDel_Click", Nothing, EventArgs.Empty)
+        f.lbFillList(True)
+        Assert.DoesNotContain("maison", Rows.Select(Function(r) r.Text))
+        Assert.Contains("frmCategory", Dialog(Sub() Bar("mnuAddStudyCatSet")))
+    End Sub
+
+    <Fact> Public Sub NoteAndHighlightAreKept()
+        Start()
+        f.NavigateDic("livre")
+        Pump(300)
+        f.htmlViewer.SelectAll()
+        Run("AddHighLight", False)
+        Assert.Contains("livre", f.myCustomize.GetSortedList(CustomizeSQL.CustomizeListType.TodayList, 1).Select(Function(i) i.Word))
+        Assert.Contains("frmAnnoAdd", Dialog(Sub() Link("cmd://addnote")))
+    End Sub
+
+    <Fact> Public Sub HistoryGoesBackAndForward()
+        Start()
+        f.NavigateDic("ami")
+        f.NavigateDic("faire")
+        Pump(300)
+        Key(Keys.Control Or Keys.Left)
+        Assert.Equal("ami", f.myStatus.CurrentIdx.Word)
+        Key(Keys.Control Or Keys.Right)
+        Assert.Equal("faire", f.myStatus.CurrentIdx.Word)
+    End Sub
+
+    <Fact> Public Sub SpeakReadsTheWord()
+        Start()
+        f.NavigateDic("bonjour")
+        Pump(300)
+        f.SpeakWordBtnClicked()
+        Assert.True(CType(Field("TTSSpeech"), SpeechClass).Speaking)
+    End Sub
+
+    <Fact> Public Sub FontSizeIsAppliedAndKept()
+        Start()
+        Bar("btnFont_0")
+        Assert.Equal(13, f.myStatus.config.System_FontSize)
+        Assert.Equal(13.0F, CType(f.htmlViewer.Controls(0), Browser.PageView).BaseFontSize)
+    End Sub
+
+    <Fact> Public Sub DialogsOpenFromTheirButtons()
+        Start()
+        f.NavigateDic("chat")
+        Pump(300)
+        Dim click = Sub(name As String) Run("Ribbon_ItemClick", New DevComponents.DotNetBar.ButtonItem(name), EventArgs.Empty)
+        Assert.Contains("DialogForm", Dialog(Sub() Bar("btnSave"))) ' the save dialog
+        Assert.Contains("frmBackup", Dialog(Sub() click("btnBackup")))
+        Assert.Contains("frmSync", Dialog(Sub() click("btnSyncList")))
+        Assert.Contains("frmAbout", Dialog(Sub() click("btnAbout")))
+        Assert.Contains("FrmWebUpdate", Dialog(Sub() click("btnUpdate")))
+    End Sub
+
+    <Fact> Public Sub RegistrationRefusesAKey()
+        Start()
+        Registry.CurrentUser.CreateSubKey(CustomerKey).SetValue("SerialCode", "ABCDE-FGHIJ-KLMNO-PQRST")
+        f.FakeTimeleft = 820710
+        Dim ok As Boolean = True
+        Dialog(Sub() ok = CBool(Run("CheckREG")))
+        Assert.False(ok)
+        Registry.CurrentUser.OpenSubKey(CustomerKey, True).DeleteValue("SerialCode")
+    End Sub
+
+    <Fact> Public Sub UpdateCheckFindsTheNewVersion()
+        Start()
+        Dim u As New WebUpdate With {.CurrentDicVer = f.DicFetch.DatabaseVersion}
+        Assert.True(u.GetInfo())
+        Registry.CurrentUser.CreateSubKey("Software\Francophonie\Peldatia\Update").SetValue("EnableAutoUpdte", "True")
+        Registry.CurrentUser.CreateSubKey("Software\Francophonie\Peldatia\Update").SetValue("LastMonth", "-1")
+        Run("CheckAutoUpdate")
+        Pump(5000, Function() Equals(f.myNotifyIcon.Tag, 2))
+        Assert.Equal(2, f.myNotifyIcon.Tag)
+    End Sub
+
+    <Fact> Public Sub ErrorReporterShowsAnUnhandledError()
+        Dim su = GetType(FormMain).Assembly.GetType("Peldatia.Startup")
+        Assert.Contains("frmErrorReporter", Dialog(Sub() su.GetMethod("OnThreadException", Flags).Invoke(Nothing, {Nothing, New Threading.ThreadExceptionEventArgs(New Exception("test"))})))
+    End Sub
+
+    <Fact> Public Sub ThumbnailChosenIsSavedForTheWord()
+        Start()
+        f.NavigateDic("chat")
+        Pump(300)
+        Dim file = IO.Path.Combine(FrDBConstants.myUserAppDataPath, "thumbs", "chat")
+        IO.File.Delete(file)
+        Dim pick = Sub(w As Form)
+                       If Not TypeOf w Is ThumbnailSelector Then Return
+                       Dim pb = w.Controls.OfType(Of FlowLayoutPanel).First.Controls.OfType(Of PictureBox).First
+                       GetType(Control).GetMethod("OnClick", Flags).Invoke(pb, {EventArgs.Empty})
+                   End Sub
+        Assert.Contains("ThumbnailSelector", Dialog(Sub() Link("cmd://thumbnail_select"), pick))
+        Assert.True(IO.File.Exists(file))
+    End Sub
+
+    <Fact> Public Sub QuavefenOnTheCommandLineOpensTheInstallDialog()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "test.quavefen")
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "tests", "data", "proverbes.quavefen"), file, True)
+        Dim su = GetType(FormMain).Assembly.GetType("Peldatia.Startup")
+        Assert.Contains("frmAddDict", Dialog(Sub() su.GetMethod("Main", Flags).Invoke(Nothing, {New String() {file}})))
+    End Sub
+
+    <Fact> Public Sub TrialCounterLowersAndForcesRegistrationBelow30()
+        Dim seen = Dialog(Sub() Start(29))
+        Assert.Contains("frmREG", seen)
+        Assert.Equal(28, CInt(Registry.CurrentUser.OpenSubKey(CustomerKey).GetValue("TimesLeft3")))
+    End Sub
+End Class
