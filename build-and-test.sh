@@ -18,9 +18,9 @@ trap '[ -n "$web" ] && kill "$web" 2>/dev/null' EXIT
 log=$(mktemp)
 xvfb-run -a dotnet test tests/Peldatia.Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" --blame-hang-timeout 5min 2>&1 | tee "$log"
 rc=${PIPESTATUS[0]}
-line=$(grep -E 'Failed: +[0-9]+, Passed: +[0-9]+' "$log" | tail -1)
-passed=$(sed -E 's/.*Passed: +([0-9]+).*/\1/' <<<"$line")
-failed=$(sed -E 's/.*Failed: +([0-9]+).*/\1/' <<<"$line")
+line=$(grep -E '^Total tests: +[0-9]+' "$log" | tail -1)
+passed=$(grep -oE '^ +Passed: +[0-9]+' "$log" | tail -1 | grep -oE '[0-9]+')
+failed=$(grep -oE '^ +Failed: +[0-9]+' "$log" | tail -1 | grep -oE '[0-9]+')
 echo "${passed:-0} passed, ${failed:-0} failed"
 [ -n "$line" ] || rc=1
 exit $rc
