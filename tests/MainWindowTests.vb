@@ -221,6 +221,20 @@ Public Class MainWindowTests
         Assert.Equal("faire", f.myStatus.CurrentIdx.Word)
     End Sub
 
+    ''' <summary>What the reciter's add and view leave for the main program, read at its next start.</summary>
+    <Fact> Public Sub ReciterAddAndViewReachTheNextStart()
+        Const Misc As String = "Software\Francophonie\Peldatia\Miscellaneous"
+        Call New CustomizeSQL().SqlDeleteStudyListItem(New DBIndex(DBEnums.RecordItem_TYPE.DIC_Item, "chat"))
+        SystemCtrl.RegWriteData_User(Misc, "WordList_RevAdded", "1")
+        IO.File.WriteAllText(FrDBConstants.myUserAppDataPath & "\RevWLTmp.dic", "chat@n.m. 猫" & vbCrLf)
+        SystemCtrl.RegWriteData_User(Misc, "rev_request", "chat")
+        Start()
+        Assert.Equal("chat", f.myStatus.CurrentIdx.Word)
+        Assert.Equal("", SystemCtrl.RegReadData_User(Misc, "rev_request", "x"))
+        Key(Keys.F5)
+        Assert.Contains("chat", Rows.Select(Function(r) r.Text))
+    End Sub
+
     <Fact> Public Sub SpeakReadsTheWord()
         Start()
         f.NavigateDic("bonjour")
