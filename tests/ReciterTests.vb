@@ -200,6 +200,8 @@ Public Class ReciterTests
                                                  request = SystemCtrl.RegReadData_User(Misc, "rev_request", "")
                                              End Sub))
         Assert.Equal("aller", request)
+        ' A request the ended child did not read yet must not reach the next test's main window.
+        SystemCtrl.RegWriteData_User(Misc, "rev_request", "")
     End Sub
 
     <Fact> Public Sub ScreenKeyboardAndAbout()
