@@ -409,7 +409,7 @@ Namespace Aga.Controls.Tree
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             MyBase.OnPaint(e)
             Layout()
-            If bar.Visible <> (tops(tops.Count - 1) > ClientSize.Height) Then BeginInvoke(New Action(Sub() ScrollTo(_scroll)))
+            If Visible AndAlso bar.Visible <> (tops(tops.Count - 1) > ClientSize.Height) Then BeginInvoke(New Action(Sub() ScrollTo(_scroll)))
             Dim g = e.Graphics
             For i As Integer = 0 To rows.Count - 1
                 Dim y As Integer = tops(i) - _scroll
