@@ -8,14 +8,16 @@ Imports Xunit
 Public Class OptionsDialogTests
     Private Const UpdateKey As String = "Software\Francophonie\Peldatia\Update"
 
-    ''' <summary>Shows frmConfiguration(c, dl, Nothing, loadTab) modally, runs act once it is up, then presses OK or Cancel.</summary>
-    Private Shared Function Dialog(ByVal c As Configuration, ByVal loadTab As String, ByVal ok As Boolean, ByVal act As Action(Of frmConfiguration), Optional ByVal dl As FrDataBase.DicLibsWindows = Nothing) As DialogResult
-        Dim f As New frmConfiguration(c, dl, Nothing, loadTab)
-        Dim failure As Exception = Nothing
+    Private Shared failure As Exception
+
+    ''' <summary>Answers the next options dialog to open: runs act once it is up, then presses OK or Cancel.</summary>
+    Private Shared Sub Answer(ByVal ok As Boolean, ByVal act As Action(Of frmConfiguration))
+        failure = Nothing
         Dim tm As New Timer With {.Interval = 100}
         AddHandler tm.Tick, Sub()
-            If Not f.Visible Then Return
-            tm.Stop()
+            Dim f = Application.OpenForms.OfType(Of frmConfiguration).FirstOrDefault(Function(x) x.Visible)
+            If f Is Nothing Then Return
+            tm.Dispose()
             Try
                 act(f)
             Catch ex As Exception
@@ -24,11 +26,20 @@ Public Class OptionsDialogTests
             If ok AndAlso failure Is Nothing Then f.Button1.PerformClick() Else f.Button2.PerformClick()
         End Sub
         tm.Start()
-        Dim r = f.ShowDialog()
-        tm.Dispose()
-        f.Dispose()
+    End Sub
+
+    Private Shared Sub Check()
         If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
-        Return r
+    End Sub
+
+    ''' <summary>Shows frmConfiguration(c, dl, Nothing, loadTab) modally and answers it.</summary>
+    Private Shared Function Dialog(ByVal c As Configuration, ByVal loadTab As String, ByVal ok As Boolean, ByVal act As Action(Of frmConfiguration), Optional ByVal dl As FrDataBase.DicLibsWindows = Nothing) As DialogResult
+        Answer(ok, act)
+        Using f As New frmConfiguration(c, dl, Nothing, loadTab)
+            Dim r = f.ShowDialog()
+            Check()
+            Return r
+        End Using
     End Function
 
     ''' <summary>The panel on show: the one opened with the dialog, or the one a click on the tab named shows.</summary>
@@ -193,5 +204,42 @@ Public Class OptionsDialogTests
         dl2.LoadLibs()
         Assert.Equal({order(1), order(0)}, dl2.ExpOrderList.Take(2))
         Assert.DoesNotContain(order(2), dl2.ExpOrderList)
+    End Sub
+
+    <Fact> Public Sub MainWindowOpensTheDialogFromItsMenuAndLinkAndAppliesWhatOkSaves()
+        Dim file = FrDataBase.FrDBConstants.myUserAppDataPath & "\Configuration.xml"
+        Dim saved = If(IO.File.Exists(file), IO.File.ReadAllBytes(file), Nothing)
+        Registry.CurrentUser.CreateSubKey("Software\Francophonie\Peldatia\Customer Info").DeleteValue("TimesLeft3", False)
+        FrDataBase.FrDBConstants.ApplicationPath = Path.GetDirectoryName(New Uri(GetType(FormMain).Assembly.CodeBase).LocalPath)
+        Dim m As New FormMain
+        Try
+            m.Show()
+            Application.DoEvents()
+            ' Tools > Options: no tab chosen; tooltips off, the capture window see-through.
+            Answer(True, Sub(f)
+                Panel(Of optSystem)(f, "btnSystem").cbShowToolTip.Checked = False
+                Panel(Of optMouse)(f, "btnMouse").cbMouseTans.Checked = True
+            End Sub)
+            GetType(FormMain).GetMethod("Ribbon_ItemClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m, {New DevComponents.DotNetBar.ButtonItem("btnOption", ""), EventArgs.Empty})
+            Check()
+            Assert.False(CType(GetType(FormMain).GetProperty("ToolBar2", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(m), DevComponents.DotNetBar.Bar).ShowToolTips)
+            Assert.Equal(0.8, m.mouseCaption.Opacity, 2)
+            Dim c As Configuration = Nothing
+            Configuration.LoadConfiguration(c)
+            Assert.False(c.System_ShowToolTip)
+            ' The page's "more dictionaries" link opens it on the online list; Cancel keeps the settings.
+            Answer(False, Sub(f)
+                Assert.Equal(2, Panel(Of optDicLibs)(f).Tabs.SelectedIndex)
+                Panel(Of optSystem)(f, "btnSystem").cbShowToolTip.Checked = True
+            End Sub)
+            GetType(FormMain).GetMethod("Html_BeforeNavigate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m, {m.htmlViewer, New Html.BeforeNavigateEventArgs("cmd://extradic")})
+            Check()
+            Assert.False(m.myStatus.config.System_ShowToolTip)
+        Finally
+            m.myStatus.AppExiting = True
+            m.Close()
+            m.Dispose()
+            If saved Is Nothing Then IO.File.Delete(file) Else IO.File.WriteAllBytes(file, saved)
+        End Try
     End Sub
 End Class
