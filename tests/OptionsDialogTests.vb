@@ -124,6 +124,7 @@ Public Class OptionsDialogTests
         Dim file = FrDataBase.FrDBConstants.myUserAppDataPath & "\Configuration.xml"
         Dim saved = If(IO.File.Exists(file), IO.File.ReadAllBytes(file), Nothing)
         Try
+            c.ScreenKey_EnableShortCut = False ' no key filter left behind for the tests that follow
             Configuration.SaveConfiguration(c)
             Using k As New FrmFrkey
                 k.Show()
@@ -211,6 +212,7 @@ Public Class OptionsDialogTests
         Dim saved = If(IO.File.Exists(file), IO.File.ReadAllBytes(file), Nothing)
         Registry.CurrentUser.CreateSubKey("Software\Francophonie\Peldatia\Customer Info").DeleteValue("TimesLeft3", False)
         FrDataBase.FrDBConstants.ApplicationPath = Path.GetDirectoryName(New Uri(GetType(FormMain).Assembly.CodeBase).LocalPath)
+        Dim known = Application.OpenForms.Cast(Of Form).ToList()
         Dim m As New FormMain
         Try
             m.Show()
@@ -239,6 +241,12 @@ Public Class OptionsDialogTests
             m.myStatus.AppExiting = True
             m.Close()
             m.Dispose()
+            ' The windows it made (the capture pop-up…) and its store's connection go with it.
+            For Each w In Application.OpenForms.Cast(Of Form).Except(known).ToList()
+                w.Dispose()
+            Next
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
             If saved Is Nothing Then IO.File.Delete(file) Else IO.File.WriteAllBytes(file, saved)
         End Try
     End Sub
