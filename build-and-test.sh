@@ -15,12 +15,17 @@ fi
 # if this run started it.
 web=$(bash stubs/WebServer/start.sh) || exit 1
 trap '[ -n "$web" ] && kill "$web" 2>/dev/null' EXIT
-log=$(mktemp)
-xvfb-run -a dotnet test tests/Peldatia.Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" --blame-hang-timeout 5min 2>&1 | tee "$log"
-rc=${PIPESTATUS[0]}
-line=$(grep -E '^Total tests: +[0-9]+' "$log" | tail -1)
-passed=$(grep -oE '^ +Passed: +[0-9]+' "$log" | tail -1 | grep -oE '[0-9]+')
-failed=$(grep -oE '^ +Failed: +[0-9]+' "$log" | tail -1 | grep -oE '[0-9]+')
-echo "${passed:-0} passed, ${failed:-0} failed"
-[ -n "$line" ] || rc=1
+# Each test class runs in a test host and display of its own, so that windows, timers and hooks one
+# class leaves behind cannot slow or disturb another.
+rc=0 passed=0 failed=0
+for class in $(sed -nE 's/^Public Class ([A-Za-z]+Tests)$/\1/p' tests/*.vb); do
+  log=$(mktemp)
+  xvfb-run -a dotnet test tests/Peldatia.Tests.vbproj --no-build -nologo --filter "FullyQualifiedName~Peldatia.Tests.$class." \
+    --logger "console;verbosity=normal" --blame-hang-timeout 5min 2>&1 | tee "$log"
+  [ "${PIPESTATUS[0]}" = 0 ] || rc=1
+  grep -qE '^Total tests: +[0-9]+' "$log" || { echo "$class: no test summary"; rc=1; }
+  passed=$((passed + $(grep -oE '^ +Passed: +[0-9]+' "$log" | tail -1 | grep -oE '[0-9]+' || echo 0)))
+  failed=$((failed + $(grep -oE '^ +Failed: +[0-9]+' "$log" | tail -1 | grep -oE '[0-9]+' || echo 0)))
+done
+echo "$passed passed, $failed failed"
 exit $rc

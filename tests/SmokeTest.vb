@@ -1,6 +1,0 @@
-Imports Xunit
-Public Class SmokeTest
-    <Fact> Public Sub Runs()
-        Assert.True(True)
-    End Sub
-End Class
