@@ -22,6 +22,7 @@ Public Class MousePopupTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Cursor.Position = Point.Empty
         f.myStatus.config = New Configuration
         f.myStatus.AppExiting = True
         f.Close()
@@ -80,17 +81,17 @@ Public Class MousePopupTests
     <Fact> Public Sub RestingOnAWordInThePageShowsItAndStepsThroughTheMouseDictionaries()
         f.NavigateDic("aller")
         Pump(300)
-        ' "venir" begins a line of the page (the antonym note of the synonym section).
+        ' The headword begins the page's first line.
         Dim view = f.htmlViewer.Controls(0)
-        Dim p = Enumerable.Range(0, view.Height \ 4).SelectMany(Function(y) Enumerable.Range(1, 8).Select(Function(x) view.PointToScreen(New Point(x * 5, y * 4)))).First(Function(s) WordCapture.ScreenCapture.CaptureAt(s, Nothing).Word = "venir")
+        Dim p = Enumerable.Range(1, 8).SelectMany(Function(y) Enumerable.Range(1, 8).Select(Function(x) view.PointToScreen(New Point(x * 5, y * 4)))).First(Function(s) WordCapture.ScreenCapture.CaptureAt(s, Nothing).Word = "aller")
         Rest(p)
         Assert.True(Popup.Visible)
-        Assert.Contains("来", PopupText)
+        Assert.Contains("去，走", PopupText)
         Popup.btnNext.PerformClick()
-        Assert.Contains("arriver", PopupText)
-        Assert.DoesNotContain("来", PopupText)
+        Assert.Contains("venir", PopupText)
+        Assert.DoesNotContain("去，走", PopupText)
         Popup.btnPrev.PerformClick()
-        Assert.Contains("来", PopupText)
+        Assert.Contains("去，走", PopupText)
     End Sub
 
     <Fact> Public Sub OffShowsNothingAndWithAModifierOnlyWhileItIsHeld()
