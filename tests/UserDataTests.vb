@@ -69,16 +69,19 @@ Public Class UserDataTests
 
     <Fact> Public Sub RatingChangedIsStoredAndShown()
         Dim s As New CustomizeSQL, h = View("<p>chat</p><a href=""cmd://studyflag1"">x</a><a href=""cmd://studyflag2"">x</a><a href=""cmd://studyflag3"">x</a>")
+        ' (An entry not yet in a list would be added with a tray balloon; Mono keeps that balloon as an open form.)
+        s.AddStudyListItem(Entry("chat"), 1, 1)
         Using tray As New NotifyIcon
-            s.UpdateStudyListRating(Entry("chat"), 2, h, tray)
-            s.SqlDeleteStudyListItem(Entry("chat"))
-            Assert.Equal(0, s.SqlGetStudyListItemRating(Entry("chat")))
             s.UpdateStudyListRating(Entry("chat"), 3, h, tray)
             s.UpdateStudyListRating(Entry("chat"), 2, h, tray)
+            h.SelectAll()
+            Assert.Equal("chat" & vbLf & "★★☆", h.SelectedText.Trim())
+            s.UpdateStudyListRating(Entry("chien"), 0, h, tray)
         End Using
         Assert.Equal(2, s.SqlGetStudyListItemRating(Entry("chat")))
-        h.SelectAll()
-        Assert.Equal("chat" & vbLf & "★★☆", h.SelectedText.Trim())
+        Assert.Equal(1, s.StudyListCount(1))
+        s.SqlDeleteStudyListItem(Entry("chat"))
+        Assert.Equal(0, s.SqlGetStudyListItemRating(Entry("chat")))
     End Sub
 
     <Fact> Public Sub NoteAndHighlightShownAgainOnReturnToTheEntry()
@@ -189,13 +192,16 @@ Public Class UserDataTests
         Dim s As New CustomizeSQL, c As New Configuration With {.Sync_UserName = "quelqu'un"}, bak = IO.Path.GetTempFileName()
         s.PerformBackup(bak)
         s.AddStudyListItem(Entry("chat"), 1, 1)
-        Dim b As New frmBackup(s, c, False), f As New frmSync(s, c, False)
-        Dim closed = Answering(Sub()
+        Dim closed As Integer, result As DialogResult
+        Using b As New frmBackup(s, c, False), f As New frmSync(s, c, False)
+            closed = Answering(Sub()
                                    GetType(frmBackup).GetMethod("btnRestore_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {Nothing, EventArgs.Empty})
                                    GetType(frmSync).GetMethod("btnStart_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty})
                                End Sub, Sub(x) x.Close())
+            result = b.DialogResult
+        End Using
         Assert.Equal(2, closed)
-        Assert.NotEqual(DialogResult.Retry, b.DialogResult)
+        Assert.NotEqual(DialogResult.Retry, result)
         Assert.Equal(1, s.StudyListCount(1))
         Assert.Equal("", c.Sync_Token)
     End Sub
