@@ -67,6 +67,23 @@ Public Class UserDataTests
         Assert.True(first.CategoryTag.Contains(s.CurrentDefaultStudyCategory) AndAlso first.dbidx.LazyLoad AndAlso (Now - first.ItemAddtime).TotalMinutes < 1)
     End Sub
 
+    <Fact> Public Sub ListRowsResolvedToTheirEntriesWhenSelected()
+        Dim outDir = IO.Path.GetDirectoryName(New Uri(GetType(CustomizeSQL).Assembly.CodeBase).LocalPath), exe = IO.Path.Combine(outDir, "Peldatia.exe")
+        FrDBConstants.ApplicationPath = outDir
+        Dim dl As New DicLibsWindows(exe, True), cg As New ConjugaisonFetchPC(outDir & "\dic\cg.bin", exe)
+        dl.LoadLibs()
+        Dim verb = cg.FindCG("venir")
+        verb.WhichCg = 3
+        Dim s As New CustomizeSQL
+        s.AddStudyListItem(Entry("été"), 1, 1)
+        s.AddStudyListItem(verb, 0, 1)
+        Dim rows = s.GetSortedList(CustomizeSQL.CustomizeListType.StudyList, 1).Select(Function(x) x.dbidx).ToList()
+        CustomizeSQL.GetRealDbIdx(rows(0), dl, cg)
+        CustomizeSQL.GetRealDbIdx(rows(1), dl, cg)
+        Assert.Equal("été 1 False|venir 3 False", String.Join("|", rows.Select(Function(r) r.Word & " " & If(r.IsCg, r.WhichCg, r.LibID) & " " & r.LazyLoad)))
+        Assert.True(rows(0).RecordId > 0 AndAlso rows(1).RecordId > 0)
+    End Sub
+
     <Fact> Public Sub RatingChangedIsStoredAndShown()
         Dim s As New CustomizeSQL, h = View("<p>chat</p><a href=""cmd://studyflag1"">x</a><a href=""cmd://studyflag2"">x</a><a href=""cmd://studyflag3"">x</a>")
         ' (An entry not yet in a list would be added with a tray balloon; Mono keeps that balloon as an open form.)
