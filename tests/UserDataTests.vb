@@ -67,18 +67,38 @@ Public Class UserDataTests
         Assert.True(first.CategoryTag.Contains(s.CurrentDefaultStudyCategory) AndAlso first.dbidx.LazyLoad AndAlso (Now - first.ItemAddtime).TotalMinutes < 1)
     End Sub
 
+    <Fact> Public Sub ListRowsResolvedToTheirEntriesWhenSelected()
+        Dim outDir = IO.Path.GetDirectoryName(New Uri(GetType(CustomizeSQL).Assembly.CodeBase).LocalPath), exe = IO.Path.Combine(outDir, "Peldatia.exe")
+        FrDBConstants.ApplicationPath = outDir
+        Dim dl As New DicLibsWindows(exe, True), cg As New ConjugaisonFetchPC(outDir & "\dic\cg.bin", exe)
+        dl.LoadLibs()
+        Dim verb = cg.FindCG("venir")
+        verb.WhichCg = 3
+        Dim s As New CustomizeSQL
+        s.AddStudyListItem(Entry("été"), 1, 1)
+        s.AddStudyListItem(verb, 0, 1)
+        Dim rows = s.GetSortedList(CustomizeSQL.CustomizeListType.StudyList, 1).Select(Function(x) x.dbidx).ToList()
+        CustomizeSQL.GetRealDbIdx(rows(0), dl, cg)
+        CustomizeSQL.GetRealDbIdx(rows(1), dl, cg)
+        Assert.Equal("été 1 False|venir 3 False", String.Join("|", rows.Select(Function(r) r.Word & " " & If(r.IsCg, r.WhichCg, r.LibID) & " " & r.LazyLoad)))
+        Assert.True(rows(0).RecordId > 0 AndAlso rows(1).RecordId > 0)
+    End Sub
+
     <Fact> Public Sub RatingChangedIsStoredAndShown()
         Dim s As New CustomizeSQL, h = View("<p>chat</p><a href=""cmd://studyflag1"">x</a><a href=""cmd://studyflag2"">x</a><a href=""cmd://studyflag3"">x</a>")
+        ' (An entry not yet in a list would be added with a tray balloon; Mono keeps that balloon as an open form.)
+        s.AddStudyListItem(Entry("chat"), 1, 1)
         Using tray As New NotifyIcon
-            s.UpdateStudyListRating(Entry("chat"), 2, h, tray)
-            s.SqlDeleteStudyListItem(Entry("chat"))
-            Assert.Equal(0, s.SqlGetStudyListItemRating(Entry("chat")))
             s.UpdateStudyListRating(Entry("chat"), 3, h, tray)
             s.UpdateStudyListRating(Entry("chat"), 2, h, tray)
+            h.SelectAll()
+            Assert.Equal("chat" & vbLf & "★★☆", h.SelectedText.Trim())
+            s.UpdateStudyListRating(Entry("chien"), 0, h, tray)
         End Using
         Assert.Equal(2, s.SqlGetStudyListItemRating(Entry("chat")))
-        h.SelectAll()
-        Assert.Equal("chat" & vbLf & "★★☆", h.SelectedText.Trim())
+        Assert.Equal(1, s.StudyListCount(1))
+        s.SqlDeleteStudyListItem(Entry("chat"))
+        Assert.Equal(0, s.SqlGetStudyListItemRating(Entry("chat")))
     End Sub
 
     <Fact> Public Sub NoteAndHighlightShownAgainOnReturnToTheEntry()
@@ -189,13 +209,16 @@ Public Class UserDataTests
         Dim s As New CustomizeSQL, c As New Configuration With {.Sync_UserName = "quelqu'un"}, bak = IO.Path.GetTempFileName()
         s.PerformBackup(bak)
         s.AddStudyListItem(Entry("chat"), 1, 1)
-        Dim b As New frmBackup(s, c, False), f As New frmSync(s, c, False)
-        Dim closed = Answering(Sub()
+        Dim closed As Integer, result As DialogResult
+        Using b As New frmBackup(s, c, False), f As New frmSync(s, c, False)
+            closed = Answering(Sub()
                                    GetType(frmBackup).GetMethod("btnRestore_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {Nothing, EventArgs.Empty})
                                    GetType(frmSync).GetMethod("btnStart_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty})
                                End Sub, Sub(x) x.Close())
+            result = b.DialogResult
+        End Using
         Assert.Equal(2, closed)
-        Assert.NotEqual(DialogResult.Retry, b.DialogResult)
+        Assert.NotEqual(DialogResult.Retry, result)
         Assert.Equal(1, s.StudyListCount(1))
         Assert.Equal("", c.Sync_Token)
     End Sub
