@@ -75,6 +75,13 @@ Public Class MainWindowTests
         Pump(300)
     End Sub
 
+    ''' <summary>Keys pressed on the test display (xdotool), the pointer resting on the window's page.</summary>
+    Private Sub Press(ByVal keys As String)
+        Cursor.Position = f.PointToScreen(New Point(f.ClientSize.Width - 10, f.ClientSize.Height - 10))
+        Process.Start("xdotool", "key " & keys).WaitForExit()
+        Pump(500)
+    End Sub
+
     Private Function PageText() As String
         f.htmlViewer.SelectAll()
         Return f.htmlViewer.SelectedText
@@ -148,6 +155,17 @@ Public Class MainWindowTests
         Assert.Contains("chat", root.Nodes.Cast(Of LbLeftNode).Select(Function(r) r.Text))
     End Sub
 
+    <Fact> Public Sub FullTextSearchFromTheSearchRow()
+        Start()
+        Typed("Paris")
+        Sel(Rows.First(Function(r) r.Category = TreeNodeCategories.Search))
+        Dim root = Rows.First(Function(r) r.Text = "全文检索")
+        Assert.Equal({"à", "aller"}, root.Nodes.Cast(Of LbLeftNode).Select(Function(r) r.Text).ToArray())
+        Sel(root.Nodes(1))
+        Assert.Equal("aller", f.myStatus.CurrentIdx.Word)
+        Assert.Contains("去", PageText)
+    End Sub
+
     <Fact> Public Sub F3ShowsTheConjugationOfATypedForm()
         Start()
         f.NavigateDic("allons")
@@ -210,15 +228,33 @@ Public Class MainWindowTests
         Assert.Contains("frmAnnoAdd", Dialog(Sub() Link("cmd://addnote")))
     End Sub
 
-    <Fact> Public Sub HistoryGoesBackAndForward()
+    <Fact> Public Sub HistoryStepsOneEntryPerKeyFromTheSearchBoxAndThePage()
         Start()
-        f.NavigateDic("ami")
-        f.NavigateDic("faire")
+        For Each w In {"chat", "maison", "finir", "parler"}
+            f.NavigateDic(w)
+        Next
         Pump(300)
-        Key(Keys.Control Or Keys.Left)
-        Assert.Equal("ami", f.myStatus.CurrentIdx.Word)
-        Key(Keys.Control Or Keys.Right)
-        Assert.Equal("faire", f.myStatus.CurrentIdx.Word)
+        CType(Field("cbSearch"), DevComponents.DotNetBar.ComboBoxItem).ComboBoxEx.Focus()
+        Press("ctrl+Left")
+        Assert.Equal("finir", f.myStatus.CurrentIdx.Word)
+        f.htmlViewer.Focus()
+        Press("ctrl+Left")
+        Assert.Equal("maison", f.myStatus.CurrentIdx.Word)
+        f.htmlViewer.Focus()
+        Press("ctrl+Right")
+        Assert.Equal("finir", f.myStatus.CurrentIdx.Word)
+    End Sub
+
+    <Fact> Public Sub CtrlVPastesIntoTheTranslationBox()
+        Start()
+        Clipboard.SetText("Je vais à Paris demain.")
+        CType(Field("ribbonTabTrans"), DevComponents.DotNetBar.RibbonTabItem).RaiseClick()
+        Pump(300)
+        f.htmlViewer.Controls(0).Controls.OfType(Of TextBox).First.Focus()
+        Press("ctrl+v")
+        Link("cmd://dotrans")
+        Pump(5000, Function() PageText.Contains("] Je vais"))
+        Assert.Contains("] Je vais à Paris demain.", PageText)
     End Sub
 
     ''' <summary>What the reciter's add and view leave for the main program, read at its next start.</summary>

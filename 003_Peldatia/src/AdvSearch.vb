@@ -1,7 +1,8 @@
 Imports Peldatia.FrDataBase
 
 ''' <summary>
-''' The dictionary's fuzzy search ("模糊搜索"): the entries nearest to a word by edit distance.
+''' The dictionary's fuzzy search ("模糊搜索"): the entries nearest to a word by edit distance;
+''' and its full-text search.
 ''' </summary>
 Public Class AdvSearch
     Private Const DefaultLimit As Integer = 20
@@ -21,6 +22,24 @@ Public Class AdvSearch
             If d <= maxDist Then found.Add(New KeyValuePair(Of Integer, DBIndex)(d, rec))
         Next
         Return found.OrderBy(Function(f) f.Key).Take(limit).Select(Function(f) f.Value).ToList()
+    End Function
+
+    ''' <summary>
+    ''' The full-text search ("全文检索"): the entries of db, in their order, whose explanation
+    ''' (every section, as plain text) holds the text, case aside; limit -1: 20.
+    ''' </summary>
+    Public Shared Function PerformFullTextSearch(ByVal text As String, ByVal db As DictionaryFetchBase, ByVal limit As Integer) As IEnumerable(Of DBIndex)
+        If limit < 0 Then limit = DefaultLimit
+        text = text.Trim
+        Dim found As New List(Of DBIndex)
+        For i As Integer = 1 To db.TotalRecordCount
+            If found.Count >= limit Then Exit For
+            Dim rec As DBIndex = db.GetDicIdx(i)
+            Dim d As DicData = db.Database.ReadData(rec)
+            Dim exp As String = DicData.FilteHTML(String.Join(vbLf, d.Exp, d.ExpFC, d.ExpFF, d.ExpFE, d.ExpSyn, d.ExpSpec, d.ExpLJ), True)
+            If exp.IndexOf(text, StringComparison.OrdinalIgnoreCase) >= 0 Then found.Add(rec)
+        Next
+        Return found
     End Function
 
     ''' <summary>

@@ -170,7 +170,21 @@ Partial Public Class FormMain
 
         Select Case Mode
             Case 1
-
+                ' Built as the distance search below. The pages of the found entries highlight
+                ' the text (FullTxtStr).
+                myStatus.RefreshingList = True
+                LbLeft.BeginUpdate()
+                LbLeftModel_dicList.Nodes.Clear()
+                Dim newrootnode As New LbLeftNode(FrResource.GetText("FrmMain.AdvSearch2"))
+                CType(newrootnode, Node).IsExpanded = True
+                For Each item As DBIndex In AdvSearch.PerformFullTextSearch(cbSearchTmp, DicFetch.MainDataBase, -1)
+                    LBLeftAddNew(item, -1, newrootnode)
+                Next
+                myStatus.FullTxtStr = cbSearchTmp
+                myStatus.BtnStatus = FrmMainStatus.btnStatuses.DIC_FullTxt
+                LbLeftModel_dicList.Nodes.Add(newrootnode)
+                LbLeft.EndUpdate()
+                myStatus.RefreshingList = False
             Case 2
                 ' The list is rebuilt inside BeginUpdate/EndUpdate with RefreshingList set.
                 ' The root is added to the model only after it has been filled, so the tree

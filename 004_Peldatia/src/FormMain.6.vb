@@ -77,6 +77,10 @@ Partial Public Class FormMain
                     End If
 
                 End With
+            Case TreeNodeCategories.Search
+                ' The "搜索 <text>" row runs the full-text search for its word.
+                cbSearchTmp = sNode.dbIdx.Word
+                AdvanceSearch(1)
             Case TreeNodeCategories.CgCategory
                 CGCategoryClicked(LbLeft.SelectedNode.Index)
             Case TreeNodeCategories.GrammaireCategory, TreeNodeCategories.ConjuGrange, TreeNodeCategories.VerbDetail, TreeNodeCategories.ConjuDiscription
@@ -486,9 +490,11 @@ Partial Public Class FormMain
                         Me.cbSearch.Focus()
                         cbSearch.SelectionStart = cbSearch.Text.Length
                         Me.ShowLeftPanel()
+                        ' Handled only here: in the search box and the translation tab the key
+                        ' goes on to the text box, which pastes.
+                        e.Handled = True
                     End If
                 End If
-                e.Handled = True
             ' Select Case tests cases in order, so a configured shortcut equal to an earlier case
             ' such as Ctrl+C never reaches its own branch.
             Case myStatus.config.ShortCut_MiniMainFrm

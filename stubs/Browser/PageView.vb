@@ -340,7 +340,9 @@ Namespace Browser
         End Sub
 
         Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
-            Return (keyData And Keys.KeyCode) = Keys.Up OrElse (keyData And Keys.KeyCode) = Keys.Down OrElse MyBase.IsInputKey(keyData)
+            ' The arrows are the page's own keys, so Ctrl+Left/Right reach the form as KeyDown
+            ' instead of moving the focus.
+            Return {Keys.Up, Keys.Down, Keys.Left, Keys.Right}.Contains(keyData And Keys.KeyCode) OrElse MyBase.IsInputKey(keyData)
         End Function
 
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)

@@ -339,9 +339,15 @@ End Namespace
 
 Namespace DevComponents.DotNetBar.Controls
 
-    ' The combo box of a ComboBoxItem. Wheel events reach handlers as HandledMouseEventArgs.
+    ' The combo box of a ComboBoxItem. Wheel events reach handlers as HandledMouseEventArgs. A key
+    ' reaches the form's KeyPreview once: Mono's combo box passes each key on, then hands it to its
+    ' inner text box, whose preview would pass it a second time.
     Public Class ComboBoxEx
         Inherits ComboBox
+
+        Protected Overrides Function ProcessKeyPreview(ByRef m As Message) As Boolean
+            Return False
+        End Function
 
         Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
             If TypeOf e Is HandledMouseEventArgs Then
