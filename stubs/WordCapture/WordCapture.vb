@@ -48,6 +48,8 @@ Namespace WordCapture
                 Return New CapturedText With {.Text = v.PageText, .Index = v.CharIndexAt(p), .SelectedText = v.SelectedText}
             ElseIf TypeOf c Is TextBoxBase Then
                 Dim tb = CType(c, TextBoxBase)
+                ' An empty box has no word under the pointer (and no character position to ask for).
+                If tb.TextLength = 0 Then Return New CapturedText
                 Dim i = tb.GetCharIndexFromPosition(p)
                 Dim at = tb.GetPositionFromCharIndex(i)
                 If p.X < at.X AndAlso i > 0 Then i -= 1 : at = tb.GetPositionFromCharIndex(i)
