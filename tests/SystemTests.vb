@@ -24,6 +24,24 @@ Public Class SystemTests
         Assert.Equal("法语词典：这个单词的解释", s)
     End Sub
 
+    <Fact> Public Sub RunOnceSeesOnlyThisUsersCopy()
+        ' A running copy (here a child process) recorded in the machine's shared temp folder is another
+        ' user's and does not stop this start (-1); recorded in this user's data folder it is found.
+        Dim other As Process = Process.Start(New ProcessStartInfo("sleep", "30") With {.UseShellExecute = False})
+        Dim record As String = other.Id & " " & other.StartTime.Ticks
+        Dim inTemp As String = IO.Path.Combine(IO.Path.GetTempPath(), "Peldatia.RunOnceTest.run")
+        Dim inUserData As String = FrDataBase.FrDBConstants.myUserAppDataPath & "\Peldatia.RunOnceTest.run"
+        Try
+            IO.File.WriteAllText(inTemp, record)
+            Assert.Equal(-1, SystemCtrl.CheckRunOnce(Nothing, "RunOnceTest"))
+            IO.File.WriteAllText(inUserData, record)
+            Assert.Equal(other.Id, SystemCtrl.CheckRunOnce(Nothing, "RunOnceTest"))
+        Finally
+            other.Kill()
+            IO.File.Delete(inTemp) : IO.File.Delete(inUserData)
+        End Try
+    End Sub
+
     <Fact> Public Sub LicenceKeyRefused()
         Dim machine As String = SystemCtrl.getMachineCode()
         Assert.NotEqual("00000000", machine)

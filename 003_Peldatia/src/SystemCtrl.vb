@@ -418,14 +418,14 @@ Partial Public Module SystemCtrl
     ''' <summary>
     ''' -1 when no other copy of the program with this window title runs, else the handle of its
     ''' window (in this process) or the other process's id. A copy records itself in a file in the
-    ''' temporary folder: its process id and start time.
+    ''' user's data folder, so each user has one copy: its process id and start time.
     ''' </summary>
     Public Function CheckRunOnce(ByVal className As String, ByVal windowTitle As String) As Integer
         For Each f As Form In Application.OpenForms
             If f.Text = windowTitle Then Return f.Handle.ToInt32()
         Next
         Dim me_ As Process = Process.GetCurrentProcess()
-        Dim runFile As String = Path.Combine(Path.GetTempPath(), "Peldatia." & windowTitle.Trim() & ".run")
+        Dim runFile As String = FrDataBase.FrDBConstants.myUserAppDataPath & "\Peldatia." & windowTitle.Trim() & ".run"
         Try
             Dim parts As String() = File.ReadAllText(runFile).Split(" "c)
             Dim other As Process = Process.GetProcessById(CInt(parts(0)))
