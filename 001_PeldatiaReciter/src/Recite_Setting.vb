@@ -25,4 +25,11 @@ Public Class Recite_Setting
             cb.Text = w
         Next
     End Sub
+
+    ''' <summary>A word typed into a range box selects it in its list, as picking it there does: the caller compares the range with SelectedItem.</summary>
+    Private Sub Recite_Setting_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+        For Each cb As ComboBox In {cbBeginWord, cbEndWord}
+            If cb.FindStringExact(cb.Text) >= 0 Then cb.SelectedIndex = cb.FindStringExact(cb.Text)
+        Next
+    End Sub
 End Class
