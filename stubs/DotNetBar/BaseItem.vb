@@ -114,9 +114,12 @@ Namespace DevComponents.DotNetBar
             End Get
         End Property
 
-        ' Brings the shown item up to date with this one.
+        ' Brings the shown item up to date with this one and lays its bar out again, as Mono's tool
+        ' strip does not when an item it left out is shown or an item is resized.
         Friend Sub Changed()
-            If View IsNot Nothing Then ApplyTo(View)
+            If View Is Nothing Then Return
+            ApplyTo(View)
+            If View.Owner IsNot Nothing Then View.Owner.PerformLayout()
         End Sub
 
         Friend Sub Restructure()
