@@ -101,6 +101,17 @@ Public Class UserDataTests
         Assert.Equal(0, s.SqlGetStudyListItemRating(Entry("chat")))
     End Sub
 
+    <Fact> Public Sub RatingAddsToTheDefaultListOnlyAnEntryInNoList()
+        Dim s As New CustomizeSQL, h = View("<a href=""cmd://studyflag1"">x</a>")
+        s.AddStudyListItem(Entry("maison"), 1, s.AddStudyCategory("animaux"))
+        Using tray As New NotifyIcon
+            s.UpdateStudyListRating(Entry("maison"), 3, h, tray)
+            s.UpdateStudyListRating(Entry("chat"), 2, h, tray)
+        End Using
+        Assert.Equal("chat", Words(s.GetSortedList(CustomizeSQL.CustomizeListType.StudyList, 1).Where(Function(x) x.CategoryTag.Contains(1)).ToList()))
+        Assert.Equal(3, s.SqlGetStudyListItemRating(Entry("maison")))
+    End Sub
+
     <Fact> Public Sub NoteAndHighlightShownAgainOnReturnToTheEntry()
         Dim page = "<p>le chat noir</p><div id=""elCustomNoteChild""></div>"
         Dim s As New CustomizeSQL, h = View(page), idx = Entry("chat")
