@@ -200,6 +200,56 @@ Public Class MainWindowTests
         Assert.Contains("frmCategory", Dialog(Sub() Bar("mnuAddStudyCatSet")))
     End Sub
 
+    <Fact> Public Sub GroupRowSelectedDeletesNoEntry()
+        Start()
+        f.NavigateDic("maison")
+        Pump(300)
+        Run("btnAddToStudyList", f.myCustomize.CurrentDefaultStudyCategory)
+        Key(Keys.F5)
+        Sel(Rows.First(Function(r) r.Nodes.Cast(Of LbLeftNode).Any(Function(c) c.Text = "maison")))
+        Run("lp_btnDel_Click", Nothing, EventArgs.Empty)
+        f.lbFillList(True)
+        Assert.Contains("maison", Rows.Select(Function(r) r.Text))
+    End Sub
+
+    <Fact> Public Sub StudyListDeleteAndSortButtonsShownAtTheFirstWidth()
+        Start()
+        Key(Keys.F5)
+        Dim bar = CType(Field("_LeftPanelBar"), Control), items = CType(bar.Controls(0), ToolStrip).Items
+        For Each i In {items(1), items(2)}
+            Assert.Equal(ToolStripItemPlacement.Main, i.Placement)
+            Assert.InRange(bar.Left + i.Bounds.Right, 1, f.panelLeftFrame.Width)
+        Next
+    End Sub
+
+    <Fact> Public Sub DeletedWordsPageShowsNoStars()
+        Start()
+        f.NavigateDic("maison")
+        Pump(300)
+        Run("btnAddToStudyList", f.myCustomize.CurrentDefaultStudyCategory)
+        Link("cmd://studyflag3")
+        Key(Keys.F5)
+        Typed("maison")
+        Sel(Rows.First(Function(r) r.Text = "maison"))
+        Assert.Contains("★", PageText)
+        Run("lp_btnDel_Click", Nothing, EventArgs.Empty)
+        Assert.DoesNotContain("★", PageText)
+    End Sub
+
+    ''' <summary>An unregistered user's saved account is not synced weekly, as frmSync does not sync it.</summary>
+    <Fact> Public Sub WeeklySyncStaysBehindTheRegistration()
+        Dim user = "u" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        SystemCtrl.DownloadWebDataString(SyncManager.SyncRoot.Replace("sync/", "NewAccount.aspx?user=" & user & "&pass=pw"))
+        Start()
+        f.myStatus.config.Sync_UserName = user
+        f.myStatus.config.Sync_Pass = "pw"
+        Dim t As New Threading.Thread(Sub() Run("WeeklySync"))
+        t.Start()
+        Assert.True(t.Join(20000))
+        Assert.Equal("", f.myStatus.config.Sync_Token)
+        f.myStatus.config.Sync_UserName = ""
+    End Sub
+
     <Fact> Public Sub NoteAndHighlightAreKept()
         Start()
         f.NavigateDic("livre")

@@ -197,6 +197,23 @@ Partial Public Class FormMain
     End Sub
     Private Sub WeeklySync()
         Try
+            ' frmSync, made with FakeTimeleft = 820710 as its registration, syncs only for a
+            ' registered user; so does the weekly sync, quietly.
+            If FakeTimeleft <> 820710 Then Exit Sub
+            Dim done As New ManualResetEvent(False)
+            Dim syncMng As New SyncManager(myCustomize, myStatus.config)
+            AddHandler syncMng.LoginCompleted, Sub(success As Boolean, err As String)
+                                                   If success Then syncMng.DoSync() Else done.Set()
+                                               End Sub
+            AddHandler syncMng.SyncCompleted, Sub(success As Boolean, err As String) done.Set()
+            ' As in frmSync, the saved token is used when there is one.
+            If String.IsNullOrEmpty(myStatus.config.Sync_Token) OrElse String.IsNullOrEmpty(myStatus.config.Sync_UserId) Then
+                syncMng.DoLogin(myStatus.config.Sync_UserName, myStatus.config.Sync_Pass)
+            Else
+                syncMng.DoSync()
+            End If
+            ' The requests run on pool threads; this thread keeps a closing program alive until they end.
+            done.WaitOne()
         Catch
         End Try
     End Sub

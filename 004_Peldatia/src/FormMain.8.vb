@@ -100,8 +100,9 @@ Partial Public Class FormMain
     Private Sub lp_btnDel_Click(sender As Object, e As EventArgs)
         If LbLeft.SelectedNode Is Nothing Then Exit Sub
         Dim node As LbLeftNode = LbLeft.SelectedNode.Tag
-        ' Nodes whose category ranks above Whole are never deleted.
-        If node.Category > TreeNodeCategories.Whole Then Return
+        ' Nodes whose category ranks above Whole are never deleted, nor group rows, which hold
+        ' no entry.
+        If node.Category > TreeNodeCategories.Whole OrElse node.dbIdx Is Nothing Then Return
 
         Dim item As CustomizeListItem = Nothing
         ' Which store the entry is removed from depends on the list the main window currently
@@ -112,6 +113,8 @@ Partial Public Class FormMain
             Case FrmMainStatus.btnStatuses.StudyList
 
                 myCustomize.SqlDeleteStudyListItem(node.dbIdx)
+                ' The page shown may be the removed word's: its stars follow the store.
+                htmlViewer.SetStudyRating(myCustomize.SqlGetStudyListItemRating(myStatus.CurrentIdx))
             Case FrmMainStatus.btnStatuses.CustomList
                 myCustomize.RemoveCuswordItem(node.dbIdx.Word)
             Case FrmMainStatus.btnStatuses.CG
