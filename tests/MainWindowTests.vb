@@ -304,7 +304,8 @@ Public Class MainWindowTests
     End Sub
 
     <Fact> Public Sub QuavefenOnTheCommandLineOpensTheInstallDialog()
-        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "test.quavefen")
+        ' A package downloaded to a folder whose name holds capitals.
+        Dim file = IO.Path.Combine(IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "Downloads")).FullName, "Proverbes.quavefen")
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "tests", "data", "proverbes.quavefen"), file, True)
         Dim su = GetType(FormMain).Assembly.GetType("Peldatia.Startup")
         Assert.Contains("frmAddDict", Dialog(Sub() su.GetMethod("Main", Flags).Invoke(Nothing, {New String() {file}})))

@@ -48,8 +48,9 @@ Public Class frmAddDict
         ' throws; only a successful add and save returns OK.
         DialogResult = Windows.Forms.DialogResult.Cancel
         Try
-            ' A library is built from MotherExePath when the caller passed none.
-            If motherLib Is Nothing Then motherLib = New FrDataBase.DicLibsWindows(MotherExePath, True)
+            ' A library is built from MotherExePath when the caller passed none. Its libraries are
+            ' loaded before AddLib copies the package in, or they would hold the package already.
+            If motherLib Is Nothing Then motherLib = New FrDataBase.DicLibsWindows(MotherExePath, True) : motherLib.LoadLibs()
             If motherLib.AddLib(sourceDicInfo, cbMain.Checked, cbMouse.Checked) Then
                 motherLib.SaveLibConfig()
                 DialogResult = Windows.Forms.DialogResult.OK

@@ -30,15 +30,16 @@ Module Startup
                 Const WM_MC_ENABLEMOUSE As Integer = 1024 + 4
                 SystemCtrl.SendMessage(hwnd, WM_MC_ENABLEMOUSE, 0, 0)
             Else
-                ' Paths are compared in lower case. A .quavefen file from outside both the dic
-                ' folder and the user data folder opens the install dialog, and the process then
-                ' ends without a main window.
-                Dim arg1 As String = Args(0).Trim(""""c).ToLower
+                ' Paths are compared in lower case; the file is opened by the path as given. A
+                ' .quavefen file from outside both the dic folder and the user data folder opens
+                ' the install dialog, and the process then ends without a main window.
+                Dim szFile As String = Args(0).Trim(""""c)
+                Dim arg1 As String = szFile.ToLower
                 If arg1.EndsWith(".quavefen") Then
                     Dim szPath As String = IO.Path.GetDirectoryName(arg1)
-                    If IO.File.Exists(arg1) AndAlso Not szPath = Peldatia.FrDataBase.FrDBConstants.ApplicationPath.ToLower & "\dic" AndAlso _
+                    If IO.File.Exists(szFile) AndAlso Not szPath = Peldatia.FrDataBase.FrDBConstants.ApplicationPath.ToLower & "\dic" AndAlso _
                         Not szPath = Peldatia.FrDataBase.FrDBConstants.myUserAppDataPath.ToLower Then
-                        Dim frmA As New frmAddDict(arg1, Application.ExecutablePath, Nothing)
+                        Dim frmA As New frmAddDict(szFile, Application.ExecutablePath, Nothing)
                         frmA.ShowDialog()
                         Return
                     End If
