@@ -197,14 +197,41 @@ Public Class OptionsDialogTests
             p.Tabs.SelectedIndex = 0
             p.cbDicList.Items(1).Selected = True
             p.ToolStrip1.Items(0).PerformClick()
-            ' The visibility boxes sit on the inner control Mono draws the rows on.
-            Dim rows = CType(GetType(ListView).GetField("item_control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(p.cbDicList), Control)
-            rows.Controls.OfType(Of CheckBox).First(Function(b) CInt(b.Tag) = 2).Checked = False
+            Box(p, 2).Checked = False
         End Sub, dl)
         Dim dl2 As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
         dl2.LoadLibs()
         Assert.Equal({order(1), order(0)}, dl2.ExpOrderList.Take(2))
         Assert.DoesNotContain(order(2), dl2.ExpOrderList)
+    End Sub
+
+    ''' <summary>The visibility box drawn on a row of the dictionary list.</summary>
+    Private Shared Function Box(ByVal p As optDicLibs, ByVal row As Integer) As CheckBox
+        Application.DoEvents()
+        ' The boxes sit on the inner control Mono draws the rows on.
+        Dim rows = CType(GetType(ListView).GetField("item_control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(p.cbDicList), Control)
+        Return rows.Controls.OfType(Of CheckBox).Single(Function(b) b.Visible AndAlso b.Top = p.cbDicList.Items(row).Bounds.Top)
+    End Function
+
+    <Fact> Public Sub DictionaryPanelHidesTheDictionaryShownInTheRowAfterAMove()
+        Dim outDir = Path.GetDirectoryName(New Uri(GetType(Configuration).Assembly.CodeBase).LocalPath)
+        FrDataBase.FrDBConstants.ApplicationPath = outDir
+        File.Delete(FrDataBase.FrDBConstants.myUserAppDataPath & "\libcfg.xml")
+        Dim dl As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
+        dl.LoadLibs()
+        Dim order = dl.ExpOrderList.ToList()
+        Dialog(New Configuration, Nothing, True, Sub(f)
+            Dim p = Panel(Of optDicLibs)(f, "btnDicLibs")
+            ' The third dictionary moved to the top; the first, now in the second row, unticked.
+            p.cbDicList.Items(2).Selected = True
+            p.ToolStrip1.Items(0).PerformClick()
+            p.ToolStrip1.Items(0).PerformClick()
+            Box(p, 1).Checked = False
+        End Sub, dl)
+        Dim dl2 As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
+        dl2.LoadLibs()
+        Assert.Equal({order(2), order(1)}, dl2.ExpOrderList.Take(2))
+        Assert.DoesNotContain(order(0), dl2.ExpOrderList)
     End Sub
 
     <Fact> Public Sub MainWindowOpensTheDialogFromItsMenuAndLinkAndAppliesWhatOkSaves()

@@ -94,9 +94,9 @@ Public Class optDicLibs
 
     Private Sub cbVisible_Clicked(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim cb As CheckBox = CType(sender, CheckBox)
-        Dim idx As Integer = CType(cb.Tag, Integer)
-        ' This writes into expOrder or mouseOrder through the alias, and UnLoadMe saves it.
-        Me.currentOrder(idx).IsVisible = cb.Checked
+        ' Tag holds the row's dictionary, which moves with the row. It is an entry of expOrder or
+        ' mouseOrder, and UnLoadMe saves it.
+        CType(cb.Tag, FrDataBase.DicInfo).IsVisible = cb.Checked
     End Sub
     Private Sub Tabs_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Tabs.SelectedIndexChanged
         GetCurrentOrder()
@@ -148,7 +148,7 @@ Public Class optDicLibs
                 Dim libitem As New EXControls.EXListViewItem
                 Dim clicks As New EXControls.EXControlListViewSubItem
                 Dim cbVisible As New CheckBox
-                cbVisible.Tag = i
+                cbVisible.Tag = Me.currentOrder(i)
                 cbVisible.Checked = Me.currentOrder(i).IsVisible
                 AddHandler cbVisible.CheckedChanged, AddressOf cbVisible_Clicked
                 libitem.SubItems.Add(clicks)
