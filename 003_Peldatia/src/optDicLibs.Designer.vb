@@ -59,6 +59,7 @@ Partial Class optDicLibs
         Me.ToolStrip1.Dock = DockStyle.None
         Me.ToolStrip1.GripStyle = ToolStripGripStyle.Hidden
         Me.ToolStrip1.Location = New Point(8, 24)
+        Me.ToolStrip1.Size = New Size(460, 25)
         btnUp = New ToolStripButton(FrResource.GetText("Config.DicLib.btnUp"), FrResource.GetImage("mouse_up.png"), AddressOf Me.btnUp_Click)
         Me.ToolStrip1.Items.Add(btnUp)
         btnDown = New ToolStripButton(FrResource.GetText("Config.DicLib.btnDown"), FrResource.GetImage("mouse_down.png"), AddressOf Me.btnDown_Click)
