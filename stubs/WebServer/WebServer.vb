@@ -238,7 +238,8 @@ Public Module Server
             Case "/update/info.aspx"
                 Send(res, SiteText("update.txt"), "text/plain")
             Case "/update/setup.exe"
-                Send(res, Encoding.ASCII.GetBytes("stand-in installer " & SiteText("update.txt")), "application/octet-stream")
+                ' The installer stand-in (stubs/Setup), built into webstub/.
+                Send(res, File.ReadAllBytes(Path.Combine(SiteDir, "setup.exe")), "application/octet-stream")
             Case "/extdic.aspx"
                 Send(res, SiteText("extdic.xml"), "text/xml")
             Case "/rss/news.xml"
