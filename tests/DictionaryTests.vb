@@ -34,7 +34,7 @@ Public Class DictionaryTests
         Assert.Contains(9, dl.ExpOrderList)
         Assert.Contains(20001, dl.ExpOrderList)
         Dim cfg = File.ReadAllText(FrDBConstants.myUserAppDataPath & "\libcfg.xml")
-        Assert.Contains("<item libID=""9"" path=""" & OutDir & "\dic", cfg.Replace("/dic", "\dic"))
+        Assert.Contains("<item libID=""9"" path=""" & OutDir & "\dic", cfg.Replace(OutDir & "/dic", OutDir & "\dic"))
     End Sub
 
     <Fact> Public Sub WordFoundExactlyAccentInsensitivelyAndMissGivesFollowing()
