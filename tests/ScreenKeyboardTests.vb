@@ -7,8 +7,9 @@ Imports Xunit
 
 ''' <summary>
 ''' The screen keyboard used as a user would: the mouse and the keys go through xdotool to the
-''' display the tests run on, into a window of this program that has a text box. The user's
-''' settings file is put back afterwards.
+''' display the tests run on, into a window of this program that has a text box, or, as it runs,
+''' as Peldatia.FrKey.exe beside the main window of another process. The user's settings file is
+''' put back afterwards.
 ''' </summary>
 Public Class ScreenKeyboardTests
     Implements IDisposable
@@ -18,6 +19,7 @@ Public Class ScreenKeyboardTests
     Private ReadOnly editor As New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(50, 200)}
     Private ReadOnly box As New TextBox With {.Dock = DockStyle.Fill, .Multiline = True}
     Private kb As FrmFrkey
+    Private main As FormMain, keyboard As Process
 
     ''' <summary>
     ''' A first start with these settings; then the user clicks in the text box of another window
@@ -98,21 +100,97 @@ Public Class ScreenKeyboardTests
         Return CType(popup.Controls(0), ListBox).Items.Cast(Of String).ToArray()
     End Function
 
-    <Fact> Public Sub ClickedLetterGoesIntoTheFocusedWindowInCapitalsWhenCapIsOn()
-        Start()
-        ClickKey("233")
-        ClickKey("btnCap")
-        ClickKey("231")
-        Assert.Equal("éÇ", box.Text)
+    ''' <summary>
+    ''' The two programs as a user starts them: the main window (FormMain, here in the test's
+    ''' process) and Peldatia.FrKey.exe, a process of its own, with these settings; then the user
+    ''' clicks in the main window's search box. Gives the screen points of the keyboard's buttons,
+    ''' as a keyboard shown here first with the same settings lays them out.
+    ''' </summary>
+    Private Function StartTwoPrograms(ByVal setup As Action(Of Configuration)) As Dictionary(Of String, Point)
+        Dim outDir As String = Path.GetDirectoryName(New Uri(GetType(FrmFrkey).Assembly.CodeBase).LocalPath), c As Configuration = Nothing
+        FrDataBase.FrDBConstants.ApplicationPath = outDir
+        Configuration.LoadConfiguration(c)
+        c.ScreenKey_Position = New Point(300, 20)
+        c.ScreenKey_EnableShortCut = False
+        Configuration.SaveConfiguration(c)
+        Dim twin As New FrmFrkey, bar As ToolStrip = CType(twin.Controls(1).Controls(0), ToolStrip), keys As New Dictionary(Of String, Point)
+        twin.Show()
+        Wait(500)
+        For Each item As ToolStripItem In bar.Items
+            keys(item.Name) = bar.PointToScreen(New Point(item.Bounds.X + item.Bounds.Width \ 2, item.Bounds.Y + item.Bounds.Height \ 2))
+        Next
+        twin.Close()
+        c.ScreenKey_EnableShortCut = True
+        setup(c)
+        Configuration.SaveConfiguration(c)
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Francophonie\Peldatia\Customer Info").DeleteValue("TimesLeft3", False)
+        main = New FormMain
+        main.Show()
+        keyboard = Process.Start(New ProcessStartInfo("mono", "Peldatia.FrKey.exe") With {.WorkingDirectory = outDir, .UseShellExecute = False})
+        Dim t As Date = Date.Now.AddSeconds(60)
+        While X11.Desktop.Windows().Length < 2 AndAlso Date.Now < t
+            Wait(200)
+        End While
+        Wait(1000)
+        Click(SearchBox)
+        Return keys
+    End Function
+
+    Private ReadOnly Property SearchBox As ComboBox
+        Get
+            Return CType(GetType(FormMain).GetField("cbSearch", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(main), DevComponents.DotNetBar.ComboBoxItem).ComboBoxEx
+        End Get
+    End Property
+
+    ''' <summary>The text of the main window's search box, once it is the one expected or a few seconds on.</summary>
+    Private Function SearchText(ByVal expected As String) As String
+        Dim t As Date = Date.Now.AddSeconds(5)
+        While SearchBox.Text <> expected AndAlso Date.Now < t
+            Wait(100)
+        End While
+        Return SearchBox.Text
+    End Function
+
+    Private Sub ClickKey(ByVal p As Point)
+        Xdo("mousemove " & p.X & " " & p.Y + 30 & " mousemove " & p.X & " " & p.Y & " sleep 0.3 click 1")
     End Sub
 
-    <Fact> Public Sub CtrlDigitSendsTheConfiguredString()
-        Start(Sub(c)
-                  c.Screenkey_ShortCutStr1 = "Ça va ? "
-                  c.Screenkey_ShortCutStr4 = "Très bien."
-              End Sub)
-        Xdo("key ctrl+1 ctrl+4")
-        Assert.Equal("Ça va ? Très bien.", box.Text)
+    <Fact> Public Sub LettersAndCtrlDigitStringsGoIntoTheMainWindowOfAnotherProcess()
+        Dim keys = StartTwoPrograms(Sub(c)
+                                        c.Screenkey_ShortCutStr1 = "Ça va ? "
+                                        c.Screenkey_ShortCutStr4 = "Très bien."
+                                    End Sub)
+        Xdo("type caf")
+        Xdo("key Home")
+        ClickKey(keys("224"))
+        Assert.Equal("àcaf", SearchText("àcaf"))
+        Xdo("key End")
+        ClickKey(keys("233"))
+        Assert.Equal("àcafé", SearchText("àcafé"))
+        ClickKey(keys("btnCap"))
+        ClickKey(keys("231"))
+        Assert.Equal("àcaféÇ", SearchText("àcaféÇ"))
+        ClickKey(keys("btnCap"))
+        Xdo("key ctrl+1")
+        Assert.Equal("àcaféÇÇa va ? ", SearchText("àcaféÇÇa va ? "))
+        Xdo("key ctrl+4")
+        Assert.Equal("àcaféÇÇa va ? Très bien.", SearchText("àcaféÇÇa va ? Très bien."))
+    End Sub
+
+    <Fact> Public Sub IntelliInputFollowsWhatIsTypedInTheMainWindowOfAnotherProcess()
+        Dim keys = StartTwoPrograms(Sub(c) c.Screenkey_InputType = 0)
+        Xdo("key ctrl+alt+i")
+        Xdo("type fen")
+        Xdo("key Down Return")
+        Assert.Equal("fenêtre", SearchText("fenêtre"))
+        ClickKey(keys("btnIntel"))
+        Click(SearchBox)
+        Xdo("key End")
+        Xdo("type ' fen'")
+        Xdo("key Escape")
+        Assert.Equal("fenêtre fen", SearchText("fenêtre fen"))
+        ' No list took Escape: it reached the main window, which leaves the search box for the page.
+        Assert.False(SearchBox.ContainsFocus)
     End Sub
 
     <Fact> Public Sub IntelliInputOffersMatchingWordsAndIsTurnedOnAndOff()
@@ -163,10 +241,18 @@ Public Class ScreenKeyboardTests
 
     ''' <summary>The program would end here: the keys it listens to are let go, its windows closed.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        CType(Field("MyHotkey"), SystemKeyHookClass)?.UnregisterAll()
-        CType(Field("myIntelliInput"), frmIntelliInput)?.UnhookKeyboard()
-        CType(Field("myIntelliInput"), frmIntelliInput)?.Close()
-        If Not kb.IsDisposed Then kb.Close()
+        If keyboard IsNot Nothing Then
+            keyboard.Kill()
+            keyboard.WaitForExit()
+            main.myStatus.AppExiting = True
+            main.Close()
+            main.Dispose()
+        Else
+            CType(Field("MyHotkey"), SystemKeyHookClass)?.UnregisterAll()
+            CType(Field("myIntelliInput"), frmIntelliInput)?.UnhookKeyboard()
+            CType(Field("myIntelliInput"), frmIntelliInput)?.Close()
+            If Not kb.IsDisposed Then kb.Close()
+        End If
         editor.Close()
         If saved Is Nothing Then File.Delete(cfgFile) Else File.WriteAllBytes(cfgFile, saved)
     End Sub

@@ -5,7 +5,8 @@ Imports Microsoft.Win32
 ''' System services shared by every part: registry, starting programs and pages, the licence
 ''' checks, character helpers, and the window calls. The Windows API is not there under Mono, so
 ''' the window calls act in managed code on this program's own windows (a handle is an Integer,
-''' as the callers pass Handle.ToInt32). The web members are in SystemCtrl.Web.vb.
+''' as the callers pass Handle.ToInt32), and on other programs' windows through the X server
+''' (stubs/X11). The web members are in SystemCtrl.Web.vb.
 ''' </summary>
 Partial Public Module SystemCtrl
     Public Const SW_HIDE As Integer = 0
@@ -263,7 +264,7 @@ Partial Public Module SystemCtrl
     End Sub
 #End Region
 
-#Region "Windows (managed, this program's own windows)"
+#Region "Windows (managed for this program's own windows, X for other programs')"
     Private Function FromHwnd(ByVal hwnd As Integer) As Control
         If hwnd = 0 OrElse hwnd = -1 Then Return Nothing
         Return Control.FromHandle(New IntPtr(hwnd))
@@ -346,14 +347,35 @@ Partial Public Module SystemCtrl
         Return Nothing
     End Function
 
+    ''' <summary>Whether a top-level X window holds one of this program's forms (a form's Handle is the X id of a window it holds).</summary>
+    Private Function IsOwnWindow(ByVal window As Integer) As Boolean
+        Return Application.OpenForms.Cast(Of Form).Any(Function(f) f.IsHandleCreated AndAlso X11.Desktop.TopLevel(f.Handle.ToInt32()) = window)
+    End Function
+
+    ''' <summary>The window of another program that has the keyboard focus (from the X server); 0 when this program's has it.</summary>
+    Public Function OtherProgramsFocus() As Integer
+        Dim w As Integer = X11.Desktop.FocusWindow()
+        Return If(IsOwnWindow(w), 0, w)
+    End Function
+
+    ''' <summary>
+    ''' The window of another program that has the focus, or, while this program's has it, the
+    ''' highest one of another program on view: a window of this program that takes no focus, as
+    ''' the screen keyboard, leaves the foreground there. With none, this program's foreground form.
+    ''' </summary>
     Public Function GetForegroundWindow() As Integer
+        Dim w As Integer = OtherProgramsFocus()
+        If w = 0 Then w = X11.Desktop.Windows().FirstOrDefault(Function(x) Not IsOwnWindow(x))
+        If w <> 0 Then Return w
         Dim f As Form = ForegroundForm()
         If f Is Nothing Then Return 0
         Return f.Handle.ToInt32()
     End Function
 
+    ''' <summary>Brings a form of this program to the front, or gives the keyboard focus to another program's window.</summary>
     Public Sub SetForegroundWindow(ByVal hWnd As Integer)
         Dim frm As Form = TryCast(FromHwnd(hWnd), Form)
+        If frm Is Nothing AndAlso hWnd <> 0 AndAlso hWnd <> -1 Then X11.Desktop.Focus(hWnd)
         If frm Is Nothing Then Return
         mFront = frm
         mActiveThen = Form.ActiveForm
@@ -373,17 +395,29 @@ Partial Public Module SystemCtrl
         End If
     End Sub
 
-    ''' <summary>Ctrl+V: pastes the clipboard text into the focused text box.</summary>
+    ''' <summary>Ctrl+V: pastes the clipboard text into the focused text box; in another program's window, Ctrl+V is pressed through the X server.</summary>
     Public Sub SendPasteKey()
-        If Clipboard.ContainsText() Then TypeText(Clipboard.GetText())
+        If OtherProgramsFocus() <> 0 Then
+            ' Mono sends the clipboard's new owner to the X server when it next looks for events:
+            ' that is done first, so the other program asks this one for the text just put there.
+            Application.DoEvents()
+            X11.Desktop.PressKeys(Keys.ControlKey, Keys.V)
+        ElseIf Clipboard.ContainsText() Then
+            TypeText(Clipboard.GetText())
+        End If
     End Sub
 
     ''' <summary>
     ''' Replays a key press (letters, digits, the number pad and the punctuation keys) into the
-    ''' focused text box; a letter is a capital while Shift is held.
+    ''' focused text box; a letter is a capital while Shift is held. In another program's window the
+    ''' key itself is pressed, through the X server.
     ''' </summary>
     Public Sub keybd_event(ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Integer, ByVal dwExtraInfo As Integer)
         Dim k As Keys = CType(bVk, Keys)
+        If OtherProgramsFocus() <> 0 Then
+            X11.Desktop.PressKeys(k)
+            Return
+        End If
         Dim ch As String = Nothing
         If (k >= Keys.A AndAlso k <= Keys.Z) Then
             ch = ChrW(AscW("a"c) + k - Keys.A)

@@ -486,9 +486,11 @@ Partial Public Class FormMain
                         Me.cbSearch.Focus()
                         cbSearch.SelectionStart = cbSearch.Text.Length
                         Me.ShowLeftPanel()
+                        ' Only the paste done here is handled: under Mono a handled Ctrl+V would not
+                        ' reach the focused box, which pastes for itself.
+                        e.Handled = True
                     End If
                 End If
-                e.Handled = True
             ' Select Case tests cases in order, so a configured shortcut equal to an earlier case
             ' such as Ctrl+C never reaches its own branch.
             Case myStatus.config.ShortCut_MiniMainFrm
