@@ -94,6 +94,13 @@ Public Class HtmlControlTests
         Assert.Equal("maison", word)
     End Sub
 
+    <Fact> Public Sub PictureFromTheWebIsShownAtItsSize()
+        Dim h = NewView()
+        h.LoadHtml("<p>avant <img src=""http://api.wordimages.example/api/v2/dicts/image/file?id=1&amp;word=livre""> après</p>")
+        Dim pic = Engine(h).Runs.Single(Function(r) r.Picture IsNot Nothing).Picture
+        Assert.Equal(New Size(120, 90), pic.Size)
+    End Sub
+
     <Fact> Public Sub JumpToAnchorScrollsToTheSection()
         Dim h = NewView()
         h.LoadHtml("<p>" & String.Join("<br>", Enumerable.Repeat("ligne", 80)) & "</p><div id=""FC"">section</div>")

@@ -64,6 +64,25 @@ Public Class MainWindowTests
         Pump(300)
     End Sub
 
+    ''' <summary>A mouse click on the page where the last piece (text or picture) linking to href is drawn, in its right-hand part.</summary>
+    Private Sub ClickLink(ByVal href As String)
+        Dim at As Point
+        For Each l In CType(GetType(Browser.PageView).GetField("lines", Flags).GetValue(Engine), IEnumerable)
+            For Each fr In l.Frags
+                ' 8: the page's left margin
+                If fr.Run.Href = href Then at = New Point(CInt(8 + fr.X + fr.W * 3 / 4), CInt(l.Top + l.Height - 3) + Engine.AutoScrollPosition.Y)
+            Next
+        Next
+        For Each m In {"OnMouseDown", "OnMouseUp"}
+            GetType(Browser.PageView).GetMethod(m, Flags).Invoke(Engine, {New MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0)})
+        Next
+        Pump(300)
+    End Sub
+
+    Private Function Engine() As Browser.PageView
+        Return CType(f.htmlViewer.Controls(0), Browser.PageView)
+    End Function
+
     ''' <summary>A click on a tool bar button or menu item.</summary>
     Private Sub Bar(ByVal name As String)
         Run("ToolBar2_ItemClick", New DevComponents.DotNetBar.ButtonItem(name), EventArgs.Empty)
@@ -97,23 +116,25 @@ Public Class MainWindowTests
         Pump(300)
     End Sub
 
-    ''' <summary>Runs the action; each modal window it opens is closed (after onShown); returns their type names.</summary>
+    ''' <summary>Runs the action; each modal window it opens is closed (after onShown, unless that closed it); returns their type names.</summary>
     Private Shared Function Dialog(ByVal action As Action, Optional ByVal onShown As Action(Of Form) = Nothing, Optional ByVal waitMs As Integer = 3000) As String
-        Dim seen As String = Nothing
+        Dim seen As String = Nothing, closedAt As Date
         Dim t As New Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()
                                For Each w As Form In Application.OpenForms
                                    If w.Modal AndAlso w.Visible Then
                                        seen &= w.GetType.Name & " "
                                        If onShown IsNot Nothing Then onShown(w)
-                                       If w.Visible Then w.DialogResult = DialogResult.Cancel
+                                       If w.Visible AndAlso w.DialogResult = DialogResult.None Then w.DialogResult = DialogResult.Cancel
+                                       closedAt = Now
                                        Exit For
                                    End If
                                Next
                            End Sub
         t.Start()
         action()
-        Pump(waitMs, Function() seen IsNot Nothing)
+        ' A while after the window is closed: a loop ended while the window's own loop still runs would end that one instead.
+        Pump(waitMs, Function() seen IsNot Nothing AndAlso Now > closedAt.AddMilliseconds(300))
         t.Stop()
         Return seen
     End Function
@@ -288,19 +309,79 @@ Public Class MainWindowTests
         Assert.Contains("frmErrorReporter", Dialog(Sub() su.GetMethod("OnThreadException", Flags).Invoke(Nothing, {Nothing, New Threading.ThreadExceptionEventArgs(New Exception("test"))})))
     End Sub
 
+    ''' <summary>The word's picture is drawn in its page; a click on it opens the picker; the one chosen is saved, shown and weighted.</summary>
     <Fact> Public Sub ThumbnailChosenIsSavedForTheWord()
         Start()
         f.NavigateDic("chat")
-        Pump(300)
+        Dim shown = Function() Engine.Runs.FirstOrDefault(Function(r) r.Picture IsNot Nothing AndAlso r.Href = "cmd://thumbnail_select")
+        Pump(5000, Function() shown() IsNot Nothing)
         Dim file = IO.Path.Combine(FrDBConstants.myUserAppDataPath, "thumbs", "chat")
         IO.File.Delete(file)
+        Dim pb As PictureBox = Nothing
         Dim pick = Sub(w As Form)
                        If Not TypeOf w Is ThumbnailSelector Then Return
-                       Dim pb = w.Controls.OfType(Of FlowLayoutPanel).First.Controls.OfType(Of PictureBox).First
+                       pb = w.Controls.OfType(Of FlowLayoutPanel).First.Controls.OfType(Of PictureBox).Last
                        GetType(Control).GetMethod("OnClick", Flags).Invoke(pb, {EventArgs.Empty})
                    End Sub
-        Assert.Contains("ThumbnailSelector", Dialog(Sub() Link("cmd://thumbnail_select"), pick))
+        Assert.Contains("ThumbnailSelector", Dialog(Sub() ClickLink("cmd://thumbnail_select"), pick))
         Assert.True(IO.File.Exists(file))
+        Assert.Equal(CType(pb.Image, Bitmap).GetPixel(2, 2), CType(shown().Picture, Bitmap).GetPixel(2, 2))
+        Dim weights = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "webstate", "imageweights.txt")
+        Dim weighted = Function() IO.File.Exists(weights) AndAlso IO.File.ReadAllText(weights).Contains("chat" & vbTab & pb.Tag.ToString() & vbTab)
+        Pump(5000, weighted)
+        Assert.True(weighted())
+    End Sub
+
+    <Fact> Public Sub EveryClickOnARatingStarIsStored()
+        Start()
+        f.NavigateDic("rue")
+        Pump(300)
+        For i = 1 To 5
+            ClickLink("cmd://studyflag" & i)
+            Assert.Equal(i, f.myCustomize.SqlGetStudyListItemRating(f.myStatus.CurrentIdx))
+        Next
+    End Sub
+
+    <Fact> Public Sub CtrlFFindsEachMatchInThePage()
+        Start()
+        f.NavigateDic("livre")
+        Pump(300)
+        ' The X input focus on the window, as a window manager gives it: SendKeys sends to it.
+        Process.Start("xdotool", "windowfocus --sync " & f.Handle.ToInt64()).WaitForExit()
+        Dim found As New List(Of Integer), said As String = Nothing
+        Dim find = Sub(w As Form)
+                       w.Controls.OfType(Of TextBox).First.Text = "LIVRE"
+                       For i = 1 To 3
+                           w.AcceptButton.PerformClick()
+                           found.Add(Engine.SelectionStart)
+                       Next
+                       w.Controls.OfType(Of TextBox).First.Text = "chaise"
+                       w.AcceptButton.PerformClick()
+                       said = w.Controls.OfType(Of Label).First.Text
+                   End Sub
+        ' The find window opens when Dialog's message loop handles the keys SendKeys queued.
+        Dialog(Sub() Run("FrmMain_KeyDown", f, New KeyEventArgs(Keys.Control Or Keys.F)), find)
+        Dim text = Engine.PageText, first = text.IndexOf("livre")
+        Assert.Equal({first, text.IndexOf("livre", first + 1), first}, found)
+        Assert.Contains("chaise", said)
+    End Sub
+
+    <Fact> Public Sub ReferenceFoldersOpenByDoubleClickAndArrowKeys()
+        Start()
+        Key(Keys.F4)
+        Dim folder = Rows.First(Function(r) r.Nodes.Count > 0 AndAlso Not r.IsExpanded)
+        Dim shown = CType(GetType(Aga.Controls.Tree.TreeViewAdv).GetField("rows", Flags).GetValue(f.LbLeft), List(Of Aga.Controls.Tree.Node))
+        Dim y = Enumerable.Range(0, f.LbLeft.Height).First(Function(py) f.LbLeft.IndexFromY(py) = shown.IndexOf(folder))
+        Dim input = Sub(name As String, e As EventArgs) GetType(Aga.Controls.Tree.TreeViewAdv).GetMethod(name, Flags).Invoke(f.LbLeft, {e})
+        input("OnMouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, 100, y, 0))
+        Assert.True(folder.IsExpanded)
+        input("OnMouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, 100, y, 0))
+        Assert.False(folder.IsExpanded)
+        Sel(folder)
+        input("OnKeyDown", New KeyEventArgs(Keys.Right))
+        Assert.True(folder.IsExpanded)
+        input("OnKeyDown", New KeyEventArgs(Keys.Left))
+        Assert.False(folder.IsExpanded)
     End Sub
 
     <Fact> Public Sub QuavefenOnTheCommandLineOpensTheInstallDialog()

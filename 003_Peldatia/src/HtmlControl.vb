@@ -41,6 +41,7 @@ Namespace Html
         Private doc As New HtmlDocument
         Private baseUrl As String
         Private hls As New List(Of String)
+        Private pictures As New Dictionary(Of String, Image)
 
         ' A text node as shown: where its text starts in the page text, and for each shown
         ' character its index in the node's decoded text (whitespace is collapsed when shown).
@@ -73,6 +74,7 @@ Namespace Html
             doc.LoadHtml(html)
             baseUrl = url
             hls.Clear()
+            pictures.Clear()
             Render(False)
             RaiseEvent ReadyStateComplete(Me, EventArgs.Empty)
         End Sub
@@ -296,7 +298,7 @@ Namespace Html
         End Function
 
         Private Sub Break()
-            If sb.Length > 0 AndAlso sb(sb.Length - 1) <> vbLf Then Add(vbLf, New PageRun)
+            If (sb.Length > 0 AndAlso sb(sb.Length - 1) <> vbLf) OrElse (runs.Count > 0 AndAlso runs(runs.Count - 1).Picture IsNot Nothing) Then Add(vbLf, New PageRun)
         End Sub
 
         Private Sub Add(ByVal text As String, ByVal st As PageRun)
@@ -346,6 +348,7 @@ Namespace Html
                 Case "script", "style", "head", "title", "noscript", "option" : Exit Sub
                 Case "br" : Add(vbLf, st) : Exit Sub
                 Case "input", "textarea", "select" : AddField(n) : Exit Sub
+                Case "img" : AddPicture(Resolve(n.GetAttributeValue("src", "")), st.Href) : Exit Sub
                 Case "b", "strong", "th" : st.Bold = True
                 Case "i", "em", "cite" : st.Italic = True
                 Case "u" : st.Underline = True
@@ -388,6 +391,25 @@ Namespace Html
             If baseUrl IsNot Nothing AndAlso Not href.Contains("://") AndAlso Uri.TryCreate(New Uri(baseUrl), href, u) Then Return u.ToString()
             Return href
         End Function
+
+        ' An img element's picture at its size: a file address (its query ignored) is read from the
+        ' disk, an http one fetched from the web, once a page; one that cannot be had is left out.
+        Private Sub AddPicture(ByVal src As String, ByVal href As String)
+            If Not pictures.ContainsKey(src) Then
+                pictures(src) = Nothing
+                Try
+                    If src.StartsWith("file://", StringComparison.OrdinalIgnoreCase) Then
+                        pictures(src) = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(Uri.UnescapeDataString(src.Substring(7).Split("?"c)(0)))))
+                    ElseIf src.StartsWith("http", StringComparison.OrdinalIgnoreCase) Then
+                        Using wc As New System.Net.WebClient
+                            pictures(src) = New Bitmap(New IO.MemoryStream(wc.DownloadData(src)))
+                        End Using
+                    End If
+                Catch ex As Exception
+                End Try
+            End If
+            If pictures(src) IsNot Nothing Then runs.Add(New PageRun With {.Picture = pictures(src), .Href = href})
+        End Sub
 
         ' A form field is shown as a real control; what the user enters goes into the DOM.
         Private Sub AddField(ByVal n As HtmlNode)

@@ -1,6 +1,7 @@
 ' Stand-in for the Aga.Controls.Tree tree view (a customised TreeViewAdv with its TreeModel, Node,
 ' TreeNodeAdv and node controls): draws the model's nodes as rows with the node controls it is
-' given, with expand glyphs, selection, keyboard and mouse navigation and tooltips.
+' given, with expand glyphs, selection, keyboard and mouse navigation and tooltips; a double-click or
+' Right/Left opens or closes a row.
 Imports System.Collections.ObjectModel
 
 Namespace Aga.Controls.Tree
@@ -459,6 +460,13 @@ Namespace Aga.Controls.Tree
             End If
         End Sub
 
+        ' A double-click on a row with children (off its expand glyph, which a click already toggles) opens or closes it.
+        Protected Overrides Sub OnMouseDoubleClick(ByVal e As MouseEventArgs)
+            MyBase.OnMouseDoubleClick(e)
+            Dim i As Integer = IndexFromY(e.Y)
+            If i >= 0 AndAlso rows(i).Nodes.Count > 0 AndAlso e.X >= _offsetX + (levels(i) + 1) * Indent Then rows(i).IsExpanded = Not rows(i).IsExpanded
+        End Sub
+
         Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
             MyBase.OnMouseWheel(e)
             ScrollTo(_scroll - e.Delta \ 4)
@@ -485,7 +493,7 @@ Namespace Aga.Controls.Tree
         End Sub
 
         Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
-            Return keyData = Keys.Up OrElse keyData = Keys.Down OrElse MyBase.IsInputKey(keyData)
+            Return keyData = Keys.Up OrElse keyData = Keys.Down OrElse keyData = Keys.Left OrElse keyData = Keys.Right OrElse MyBase.IsInputKey(keyData)
         End Function
 
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
@@ -493,6 +501,8 @@ Namespace Aga.Controls.Tree
             If e.Handled Then Return
             If e.KeyCode = Keys.Down Then Navigate(1)
             If e.KeyCode = Keys.Up Then Navigate(-1)
+            ' Right opens the selected row, Left closes it.
+            If (e.KeyCode = Keys.Right OrElse e.KeyCode = Keys.Left) AndAlso Selected IsNot Nothing AndAlso Selected.Nodes.Count > 0 Then Selected.IsExpanded = e.KeyCode = Keys.Right
         End Sub
     End Class
 

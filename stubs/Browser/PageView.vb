@@ -1,10 +1,10 @@
 ' Stand-in for the web-browser engine (the IE WebBrowser control) behind Peldatia.Html.HtmlControl.
 ' Mono has no browser engine here, so this plain view shows a page as styled text runs: word-wrapped
-' text, links that raise LinkClicked with their target, form fields as real controls, mouse and
-' keyboard selection, scrolling. It has no script engine and no layout beyond lines of text.
+' text, pictures, links that raise LinkClicked with their target, form fields as real controls, mouse and
+' keyboard selection, scrolling, find in page (Ctrl+F). It has no script engine and no layout beyond lines.
 Namespace Browser
 
-    ''' <summary>One piece of the page: text in one style, or a form control (Field).</summary>
+    ''' <summary>One piece of the page: text in one style, a form control (Field) or a picture.</summary>
     Public Class PageRun
         Public Text As String = ""
         Public Href As String
@@ -13,6 +13,7 @@ Namespace Browser
         Public ForeColor As Color = Color.Black
         Public BackColor As Color = Color.Empty
         Public Field As Control
+        Public Picture As Image
         Public Start As Integer
     End Class
 
@@ -45,6 +46,7 @@ Namespace Browser
         Private dragging As Boolean
         Private downHref As String
         Private _base As Single = 10
+        Private findText As String = ""
 
         Public Sub New()
             DoubleBuffered = True
@@ -121,6 +123,45 @@ Namespace Browser
             Invalidate()
         End Sub
 
+        ''' <summary>Selects the next match of the text (any case) after the selection's start, from the top
+        ''' again after the last, and scrolls to it; False when the page has none.</summary>
+        Private Function FindNext(ByVal what As String) As Boolean
+            If what = "" Then Return False
+            Dim p = _text.IndexOf(what, Math.Min(selStart + If(selLen > 0, 1, 0), _text.Length), StringComparison.OrdinalIgnoreCase)
+            If p < 0 Then p = _text.IndexOf(what, StringComparison.OrdinalIgnoreCase)
+            If p < 0 Then Return False
+            SelectRange(p, what.Length)
+            ScrollToChar(p)
+            Return True
+        End Function
+
+        ' The browser's find (Ctrl+F): asks for a text; each Enter or "find next" selects the next match.
+        Private Sub ShowFind()
+            Using dlg As New Form With {.Text = "查找", .FormBorderStyle = FormBorderStyle.FixedToolWindow, .ShowInTaskbar = False, .StartPosition = FormStartPosition.Manual, .ClientSize = New Size(330, 64)}
+                Dim box As New TextBox With {.Bounds = New Rectangle(8, 8, 220, 22), .Text = findText}
+                Dim btnNext As New Button With {.Text = "查找下一个", .Bounds = New Rectangle(234, 6, 90, 25)}
+                Dim btnClose As New Button With {.Text = "取消", .Bounds = New Rectangle(234, 34, 90, 25), .DialogResult = DialogResult.Cancel}
+                Dim msg As New Label With {.Bounds = New Rectangle(8, 38, 220, 18)}
+                AddHandler btnNext.Click, Sub()
+                                              findText = box.Text
+                                              msg.Text = If(FindNext(box.Text), "", "找不到：" & box.Text)
+                                              box.Focus()
+                                          End Sub
+                dlg.Controls.AddRange({box, btnNext, btnClose, msg})
+                dlg.AcceptButton = btnNext
+                dlg.CancelButton = btnClose
+                dlg.Location = PointToScreen(New Point(Math.Max(0, ClientSize.Width - dlg.Width - 20), Math.Max(0, ClientSize.Height - dlg.Height - 10)))
+                dlg.ShowDialog(Me)
+            End Using
+            Focus()
+        End Sub
+
+        Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+            If keyData <> (Keys.Control Or Keys.F) Then Return MyBase.ProcessCmdKey(msg, keyData)
+            ShowFind()
+            Return True
+        End Function
+
         Public Sub ScrollBy(ByVal dy As Integer)
             AutoScrollPosition = New Point(0, -AutoScrollPosition.Y + dy)
             PlaceFields()
@@ -163,11 +204,12 @@ Namespace Browser
                           End Sub
             For Each r In Runs
                 Dim f = GetFont(r)
-                If r.Field IsNot Nothing Then
-                    If x > 0 AndAlso x + r.Field.Width > width Then newLine()
-                    line.Frags.Add(New Frag With {.X = x, .W = r.Field.Width, .Start = r.Start, .Text = "", .Run = r, .F = f})
-                    line.Height = Math.Max(line.Height, r.Field.Height + 2)
-                    x += r.Field.Width + 4
+                If r.Field IsNot Nothing OrElse r.Picture IsNot Nothing Then
+                    Dim sz = If(r.Field IsNot Nothing, r.Field.Size, r.Picture.Size)
+                    If x > 0 AndAlso x + sz.Width > width Then newLine()
+                    line.Frags.Add(New Frag With {.X = x, .W = sz.Width, .Start = r.Start, .Text = "", .Run = r, .F = f})
+                    line.Height = Math.Max(line.Height, sz.Height + 2)
+                    x += sz.Width + 4
                     Continue For
                 End If
                 Dim i = 0
@@ -219,6 +261,7 @@ Namespace Browser
                 For Each l In lines
                     If l.Top + l.Height + AutoScrollPosition.Y < 0 OrElse l.Top + AutoScrollPosition.Y > ClientSize.Height Then Continue For
                     For Each fr In l.Frags
+                        If fr.Run.Picture IsNot Nothing Then pg.DrawImage(fr.Run.Picture, fr.X, l.Top + l.Height - fr.Run.Picture.Height - 1, fr.W, fr.Run.Picture.Height)
                         If fr.Text.Length = 0 Then Continue For
                         Dim h = fr.F.GetHeight()
                         Dim top = l.Top + l.Height - h
@@ -273,9 +316,14 @@ Namespace Browser
             Return -1
         End Function
 
-        Private Function RunAt(ByVal index As Integer) As PageRun
-            For Each r In Runs
-                If index >= r.Start AndAlso index < r.Start + r.Text.Length Then Return r
+        ' The link of the text or picture under a point of the client area, or Nothing.
+        Private Function HrefAt(ByVal p As Point) As String
+            Dim y = p.Y - AutoScrollPosition.Y, x = p.X - Pad
+            For Each l In lines
+                If y < l.Top OrElse y >= l.Top + l.Height Then Continue For
+                For Each fr In l.Frags
+                    If x >= fr.X AndAlso x < fr.X + fr.W Then Return fr.Run.Href
+                Next
             Next
             Return Nothing
         End Function
@@ -285,8 +333,7 @@ Namespace Browser
             Focus()
             If e.Button <> MouseButtons.Left OrElse e.Clicks > 1 Then Exit Sub
             anchor = HitTest(e.Location)
-            Dim r = RunAt(anchor)
-            downHref = If(r Is Nothing, Nothing, r.Href)
+            downHref = HrefAt(e.Location)
             SelectRange(anchor, 0)
             dragging = True
         End Sub
@@ -297,8 +344,7 @@ Namespace Browser
             If dragging Then
                 SelectRange(Math.Min(i, anchor), Math.Abs(i - anchor))
             Else
-                Dim r = RunAt(i)
-                Cursor = If(r IsNot Nothing AndAlso r.Href IsNot Nothing, Cursors.Hand, Cursors.IBeam)
+                Cursor = If(HrefAt(e.Location) IsNot Nothing, Cursors.Hand, Cursors.IBeam)
             End If
         End Sub
 
@@ -306,8 +352,7 @@ Namespace Browser
             MyBase.OnMouseUp(e)
             If Not dragging Then Exit Sub
             dragging = False
-            Dim r = RunAt(HitTest(e.Location))
-            If selLen = 0 AndAlso downHref IsNot Nothing AndAlso r IsNot Nothing AndAlso r.Href = downHref Then RaiseEvent LinkClicked(downHref)
+            If selLen = 0 AndAlso downHref IsNot Nothing AndAlso HrefAt(e.Location) = downHref Then RaiseEvent LinkClicked(downHref)
         End Sub
 
         Protected Overrides Sub OnMouseDoubleClick(ByVal e As MouseEventArgs)
