@@ -118,23 +118,22 @@ Public Class MainWindowTests
 
     ''' <summary>Runs the action; each modal window it opens is closed (after onShown, unless that closed it); returns their type names.</summary>
     Private Shared Function Dialog(ByVal action As Action, Optional ByVal onShown As Action(Of Form) = Nothing, Optional ByVal waitMs As Integer = 3000) As String
-        Dim seen As String = Nothing, closedAt As Date
+        Dim seen As String = Nothing
         Dim t As New Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()
                                For Each w As Form In Application.OpenForms
                                    If w.Modal AndAlso w.Visible Then
                                        seen &= w.GetType.Name & " "
+                                       Dim before = w.DialogResult
                                        If onShown IsNot Nothing Then onShown(w)
-                                       If w.Visible AndAlso w.DialogResult = DialogResult.None Then w.DialogResult = DialogResult.Cancel
-                                       closedAt = Now
+                                       If w.Visible AndAlso w.DialogResult = before Then w.DialogResult = DialogResult.Cancel
                                        Exit For
                                    End If
                                Next
                            End Sub
         t.Start()
         action()
-        ' A while after the window is closed: a loop ended while the window's own loop still runs would end that one instead.
-        Pump(waitMs, Function() seen IsNot Nothing AndAlso Now > closedAt.AddMilliseconds(300))
+        Pump(waitMs, Function() seen IsNot Nothing)
         t.Stop()
         Return seen
     End Function
@@ -348,19 +347,29 @@ Public Class MainWindowTests
         Pump(300)
         ' The X input focus on the window, as a window manager gives it: SendKeys sends to it.
         Process.Start("xdotool", "windowfocus --sync " & f.Handle.ToInt64()).WaitForExit()
-        Dim found As New List(Of Integer), said As String = Nothing
-        Dim find = Sub(w As Form)
-                       w.Controls.OfType(Of TextBox).First.Text = "LIVRE"
-                       For i = 1 To 3
-                           w.AcceptButton.PerformClick()
-                           found.Add(Engine.SelectionStart)
-                       Next
-                       w.Controls.OfType(Of TextBox).First.Text = "chaise"
-                       w.AcceptButton.PerformClick()
-                       said = w.Controls.OfType(Of Label).First.Text
-                   End Sub
-        ' The find window opens when Dialog's message loop handles the keys SendKeys queued.
-        Dialog(Sub() Run("FrmMain_KeyDown", f, New KeyEventArgs(Keys.Control Or Keys.F)), find)
+        Dim found As New List(Of Integer), said As String = Nothing, closedAt As Date? = Nothing
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               Dim w = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Modal AndAlso x.Visible)
+                               If w Is Nothing Then Return
+                               t.Stop()
+                               w.Controls.OfType(Of TextBox).First.Text = "LIVRE"
+                               For i = 1 To 3
+                                   w.AcceptButton.PerformClick()
+                                   found.Add(Engine.SelectionStart)
+                               Next
+                               w.Controls.OfType(Of TextBox).First.Text = "chaise"
+                               w.AcceptButton.PerformClick()
+                               said = w.Controls.OfType(Of Label).First.Text
+                               w.Close()
+                               closedAt = Now
+                           End Sub
+        t.Start()
+        Run("FrmMain_KeyDown", f, New KeyEventArgs(Keys.Control Or Keys.F))
+        ' The find window opens inside this loop, which handles the keys SendKeys queued; the loop
+        ' ends a while after the window is closed, once the window's own loop is over.
+        Pump(5000, Function() closedAt.HasValue AndAlso Now > closedAt.Value.AddMilliseconds(300))
+        t.Stop()
         Dim text = Engine.PageText, first = text.IndexOf("livre")
         Assert.Equal({first, text.IndexOf("livre", first + 1), first}, found)
         Assert.Contains("chaise", said)
