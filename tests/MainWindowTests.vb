@@ -431,8 +431,6 @@ Public Class MainWindowTests
         Start()
         f.NavigateDic("livre")
         Pump(300)
-        ' The X input focus on the window, as a window manager gives it: SendKeys sends to it.
-        Process.Start("xdotool", "windowfocus --sync " & f.Handle.ToInt64()).WaitForExit()
         Dim found As New List(Of Integer), said As String = Nothing, closedAt As Date? = Nothing
         Dim t As New Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()

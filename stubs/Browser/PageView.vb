@@ -328,6 +328,16 @@ Namespace Browser
             Return Nothing
         End Function
 
+        ' On Windows a focused page makes its window the active one, to which SendKeys sends (the main
+        ' window's find focuses the page, then sends Ctrl+F). With no window manager no window is
+        ' active here: the page's window holds the X focus until the keys are sent.
+        Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
+            MyBase.OnGotFocus(e)
+            If FindForm() Is Nothing OrElse Not X11.Desktop.FocusFollowsPointer() Then Return
+            X11.Desktop.Focus(X11.Desktop.TopLevel(FindForm().Handle.ToInt32()))
+            BeginInvoke(Sub() X11.Desktop.Focus(1))
+        End Sub
+
         Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
             MyBase.OnMouseDown(e)
             Focus()

@@ -164,6 +164,14 @@ Namespace X11
             Return TopLevel(w.ToInt32())
         End Function
 
+        ''' <summary>Whether no window holds the keyboard focus (none, the pointer root or the root), which then follows the pointer: no window manager gives it.</summary>
+        Public Shared Function FocusFollowsPointer() As Boolean
+            If Display() = IntPtr.Zero Then Return False
+            Dim w As IntPtr, revert As Integer
+            XGetInputFocus(dpy, w, revert)
+            Return w.ToInt64() <= 1 OrElse w = XDefaultRootWindow(dpy)
+        End Function
+
         ''' <summary>The top-level windows on view (menus and tips left out), the highest first.</summary>
         Public Shared Function Windows() As Integer()
             If Display() = IntPtr.Zero Then Return New Integer() {}
