@@ -185,11 +185,8 @@ Public Class OptionsDialogTests
     End Sub
 
     <Fact> Public Sub DictionaryPanelOpenedOnTheOnlineListSavesOrderAndVisibility()
-        Dim outDir = Path.GetDirectoryName(New Uri(GetType(Configuration).Assembly.CodeBase).LocalPath)
-        FrDataBase.FrDBConstants.ApplicationPath = outDir
         File.Delete(FrDataBase.FrDBConstants.myUserAppDataPath & "\libcfg.xml")
-        Dim dl As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
-        dl.LoadLibs()
+        Dim dl = Libs()
         Dim order = dl.ExpOrderList.ToList()
         Dialog(New Configuration, "btnDicLibs", True, Sub(f)
             Dim p = Panel(Of optDicLibs)(f)
@@ -199,11 +196,19 @@ Public Class OptionsDialogTests
             p.ToolStrip1.Items(0).PerformClick()
             Box(p, 2).Checked = False
         End Sub, dl)
-        Dim dl2 As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
-        dl2.LoadLibs()
+        Dim dl2 = Libs()
         Assert.Equal({order(1), order(0)}, dl2.ExpOrderList.Take(2))
         Assert.DoesNotContain(order(2), dl2.ExpOrderList)
     End Sub
+
+    ''' <summary>The libraries of the output folder, as libcfg.xml has them.</summary>
+    Private Shared Function Libs() As FrDataBase.DicLibsWindows
+        Dim outDir = Path.GetDirectoryName(New Uri(GetType(Configuration).Assembly.CodeBase).LocalPath)
+        FrDataBase.FrDBConstants.ApplicationPath = outDir
+        Dim dl As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
+        dl.LoadLibs()
+        Return dl
+    End Function
 
     ''' <summary>The visibility box drawn on a row of the dictionary list.</summary>
     Private Shared Function Box(ByVal p As optDicLibs, ByVal row As Integer) As CheckBox
@@ -214,11 +219,8 @@ Public Class OptionsDialogTests
     End Function
 
     <Fact> Public Sub DictionaryPanelHidesTheDictionaryShownInTheRowAfterAMove()
-        Dim outDir = Path.GetDirectoryName(New Uri(GetType(Configuration).Assembly.CodeBase).LocalPath)
-        FrDataBase.FrDBConstants.ApplicationPath = outDir
         File.Delete(FrDataBase.FrDBConstants.myUserAppDataPath & "\libcfg.xml")
-        Dim dl As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
-        dl.LoadLibs()
+        Dim dl = Libs()
         Dim order = dl.ExpOrderList.ToList()
         Dialog(New Configuration, Nothing, True, Sub(f)
             Dim p = Panel(Of optDicLibs)(f, "btnDicLibs")
@@ -228,8 +230,7 @@ Public Class OptionsDialogTests
             p.ToolStrip1.Items(0).PerformClick()
             Box(p, 1).Checked = False
         End Sub, dl)
-        Dim dl2 As New FrDataBase.DicLibsWindows(Path.Combine(outDir, "Peldatia.exe"), True)
-        dl2.LoadLibs()
+        Dim dl2 = Libs()
         Assert.Equal({order(2), order(1)}, dl2.ExpOrderList.Take(2))
         Assert.DoesNotContain(order(0), dl2.ExpOrderList)
     End Sub
