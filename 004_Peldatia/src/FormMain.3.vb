@@ -169,35 +169,22 @@ Partial Public Class FormMain
         cbSearch.Items.Insert(0, cbSearchTmp)
 
         Select Case Mode
-            Case 1
-                ' Built as the distance search below. The pages of the found entries highlight
-                ' the text (FullTxtStr).
-                myStatus.RefreshingList = True
-                LbLeft.BeginUpdate()
-                LbLeftModel_dicList.Nodes.Clear()
-                Dim newrootnode As New LbLeftNode(FrResource.GetText("FrmMain.AdvSearch2"))
-                CType(newrootnode, Node).IsExpanded = True
-                For Each item As DBIndex In AdvSearch.PerformFullTextSearch(cbSearchTmp, DicFetch.MainDataBase, -1)
-                    LBLeftAddNew(item, -1, newrootnode)
-                Next
-                myStatus.FullTxtStr = cbSearchTmp
-                myStatus.BtnStatus = FrmMainStatus.btnStatuses.DIC_FullTxt
-                LbLeftModel_dicList.Nodes.Add(newrootnode)
-                LbLeft.EndUpdate()
-                myStatus.RefreshingList = False
-            Case 2
+            Case 1, 2
                 ' The list is rebuilt inside BeginUpdate/EndUpdate with RefreshingList set.
                 ' The root is added to the model only after it has been filled, so the tree
-                ' draws the result once.
+                ' draws the result once. The pages of the entries a full-text search (1) finds
+                ' highlight the text (FullTxtStr).
                 myStatus.RefreshingList = True
                 LbLeft.BeginUpdate()
                 LbLeftModel_dicList.Nodes.Clear()
-                Dim newrootnode As New LbLeftNode("模糊搜索")
+                Dim newrootnode As New LbLeftNode(If(Mode = 1, FrResource.GetText("FrmMain.AdvSearch2"), "模糊搜索"))
                 CType(newrootnode, Node).IsExpanded = True
-                For Each item As DBIndex In AdvSearch.PerformDistanceSearch(cbSearchTmp, DicFetch.MainDataBase, -1)
+                Dim found As IEnumerable(Of DBIndex) = If(Mode = 1, AdvSearch.PerformFullTextSearch(cbSearchTmp, DicFetch.MainDataBase, -1), AdvSearch.PerformDistanceSearch(cbSearchTmp, DicFetch.MainDataBase, -1))
+                For Each item As DBIndex In found
                     LBLeftAddNew(item, -1, newrootnode)
                 Next
-                myStatus.BtnStatus = FrmMainStatus.btnStatuses.DIC_Blur
+                If Mode = 1 Then myStatus.FullTxtStr = cbSearchTmp
+                myStatus.BtnStatus = If(Mode = 1, FrmMainStatus.btnStatuses.DIC_FullTxt, FrmMainStatus.btnStatuses.DIC_Blur)
                 LbLeftModel_dicList.Nodes.Add(newrootnode)
                 LbLeft.EndUpdate()
                 myStatus.RefreshingList = False
