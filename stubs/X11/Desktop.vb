@@ -157,19 +157,24 @@ Namespace X11
             If Display() = IntPtr.Zero Then Return 0
             Dim w, root, child As IntPtr, revert, x, y, wx, wy, mask As Integer
             XGetInputFocus(dpy, w, revert)
-            If w.ToInt64() <= 1 Then
+            If FollowsPointer(w) Then
                 XQueryPointer(dpy, XDefaultRootWindow(dpy), root, child, x, y, wx, wy, mask)
                 Return child.ToInt32()
             End If
             Return TopLevel(w.ToInt32())
         End Function
 
-        ''' <summary>Whether no window holds the keyboard focus (none, the pointer root or the root), which then follows the pointer: no window manager gives it.</summary>
+        ''' <summary>Whether no window holds the keyboard focus, which then follows the pointer: no window manager gives it.</summary>
         Public Shared Function FocusFollowsPointer() As Boolean
             If Display() = IntPtr.Zero Then Return False
             Dim w As IntPtr, revert As Integer
             XGetInputFocus(dpy, w, revert)
-            Return w.ToInt64() <= 1 OrElse w = XDefaultRootWindow(dpy)
+            Return FollowsPointer(w)
+        End Function
+
+        ' A focus of none, the pointer root or the root window goes to the window under the pointer.
+        Private Shared Function FollowsPointer(ByVal focus As IntPtr) As Boolean
+            Return focus.ToInt64() <= 1 OrElse focus = XDefaultRootWindow(dpy)
         End Function
 
         ''' <summary>The top-level windows on view (menus and tips left out), the highest first.</summary>
