@@ -327,6 +327,28 @@ Public Class MainWindowTests
         Assert.Contains("] Je vais à Paris demain.", PageText)
     End Sub
 
+    <Fact> Public Sub CtrlCCopiesTheSelectionOfTheSearchBoxTheTranslationBoxAndThePage()
+        Start()
+        Typed("maison")
+        Dim search = CType(Field("cbSearch"), DevComponents.DotNetBar.ComboBoxItem)
+        search.Focus()
+        search.SelectionStart = 2 : search.SelectionLength = 3
+        Press("ctrl+c")
+        Assert.Equal("iso", Clipboard.GetText())
+        f.htmlViewer.Focus()
+        Engine.SelectRange(0, 6)
+        Press("ctrl+c")
+        Assert.Equal(Engine.SelectedText, Clipboard.GetText())
+        CType(Field("ribbonTabTrans"), DevComponents.DotNetBar.RibbonTabItem).RaiseClick()
+        Pump(300)
+        Dim box = f.htmlViewer.Controls(0).Controls.OfType(Of TextBox).First
+        box.Focus()
+        box.Text = "bonjour"
+        box.SelectAll()
+        Press("ctrl+c")
+        Assert.Equal("bonjour", Clipboard.GetText())
+    End Sub
+
     ''' <summary>What the reciter's add and view leave for the main program, read at its next start.</summary>
     <Fact> Public Sub ReciterAddAndViewReachTheNextStart()
         Const Misc As String = "Software\Francophonie\Peldatia\Miscellaneous"

@@ -480,8 +480,10 @@ Partial Public Class FormMain
                 If myStatus.BtnStatus <> FrmMainStatus.btnStatuses.Translation Then
 
                     htmlViewer.Copy()
+                    ' Handled only here: in the translation tab, and for text selected in the search
+                    ' box (whose own copy follows the page's), the key goes on to the box, which copies.
+                    If Not (Me.cbSearch.Focused AndAlso cbSearch.SelectionLength > 0) Then e.Handled = True
                 End If
-                e.Handled = True
             Case Keys.Control Or Keys.V
                 If myStatus.BtnStatus <> FrmMainStatus.btnStatuses.Translation Then
                     If Not (Me.cbSearch.Focused OrElse myStatus.BtnStatus = FrmMainStatus.btnStatuses.Translation) Then
