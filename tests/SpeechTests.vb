@@ -161,6 +161,9 @@ Public Class SpeechTests
 
     <Fact> Public Sub TranslatesTheTextAndTheSelection()
         Using f = Open()
+            ' An empty text is not sent: the message saying so stays.
+            Item(f, "btnTrans").PerformClick()
+            Assert.False(WaitFor(Function() f.tbTrans.Text <> Peldatia.FrResource.GetText("Parler.TransNull"), 2))
             f.tbContent.Text = "le chat noir"
             Item(f, "btnTrans").PerformClick()
             Assert.True(WaitFor(Function() f.tbTrans.Text.Contains("le chat noir")))

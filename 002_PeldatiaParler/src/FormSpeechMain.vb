@@ -420,7 +420,10 @@ Public Class FormSpeechMain
 
     Private myTrans As Translation
     Private Sub StartTranslation(ByVal t As String)
-        If t = Nothing Then tbTrans.Text = FrResource.GetText("Parler.TransNull")
+        If t = Nothing Then
+            tbTrans.Text = FrResource.GetText("Parler.TransNull")
+            Exit Sub
+        End If
         If myTrans Is Nothing Then
             myTrans = New Translation
             AddHandler myTrans.OnGotExplainAsync, New Translation.OnGotExplainAsyncEventHandler(AddressOf GotExplainAsync)
