@@ -220,6 +220,11 @@ Namespace DevComponents.DotNetBar
                 strip.Items.Add(v)
             Next
             strip.ResumeLayout()
+            ' Mono counts an image in an item's width only while the strip holds the item as placed,
+            ' which the Clear above undid: each item is measured again now that the strip has placed it.
+            For Each v As ToolStripItem In strip.Items
+                v.AutoSize = v.AutoSize
+            Next
         End Sub
 
         Private Sub Changed()
