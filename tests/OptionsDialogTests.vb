@@ -191,6 +191,12 @@ Public Class OptionsDialogTests
         Dialog(New Configuration, "btnDicLibs", True, Sub(f)
             Dim p = Panel(Of optDicLibs)(f)
             Assert.Equal(2, p.Tabs.SelectedIndex)
+            ' The online list is drawn when it comes in from the web stand-in.
+            Dim sw = Stopwatch.StartNew()
+            While p.cbDicList.Items.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+                Application.DoEvents()
+            End While
+            Assert.Equal(2, p.cbDicList.Items.Count)
             p.Tabs.SelectedIndex = 0
             p.cbDicList.Items(1).Selected = True
             p.ToolStrip1.Items(0).PerformClick()
