@@ -249,6 +249,8 @@ Namespace X11
         Public Shared Sub HookKeys(ByVal keyDown As Action(Of Keys))
             hook = keyDown
             If recordContext <> IntPtr.Zero OrElse Display() = IntPtr.Zero Then Return
+            ' A modifier let go while nobody listened was not heard: listening begins with none held.
+            held = Keys.None
             recordDpy = XOpenDisplay(IntPtr.Zero)
             Dim range As IntPtr = XRecordAllocRange()
             ' device_events (first, last) of XRecordRange: KeyPress to KeyRelease.
