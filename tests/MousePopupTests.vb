@@ -84,8 +84,14 @@ Public Class MousePopupTests
         ' The headword begins the page's first line.
         Dim view = f.htmlViewer.Controls(0)
         Dim p = Enumerable.Range(1, 8).SelectMany(Function(y) Enumerable.Range(1, 8).Select(Function(x) view.PointToScreen(New Point(x * 5, y * 4)))).First(Function(s) WordCapture.ScreenCapture.CaptureAt(s, Nothing).Word = "aller")
+        Dim search = CType(GetType(FormMain).GetField("cbSearch", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f), DevComponents.DotNetBar.ComboBoxItem)
+        search.Focus()
+        search.SelectionStart = search.Text.Length
         Rest(p)
         Assert.True(Popup.Visible)
+        ' The pop-up leaves the keyboard focus where it was: a letter typed now lands in the search box.
+        Xdo("type x")
+        Assert.Equal("allerx", search.Text)
         Assert.Contains("去，走", PopupText)
         Popup.btnNext.PerformClick()
         Assert.Contains("venir", PopupText)

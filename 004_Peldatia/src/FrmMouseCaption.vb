@@ -40,6 +40,14 @@ Public Class FrmMouseCaption
             End Get
         End Property
 
+        ' Mono gives the focus to every form it shows, ShowWithoutActivation or not, but not to a
+        ' disabled one: the focus stays where the user left it, as on Windows.
+        Protected Overrides Sub SetVisibleCore(ByVal value As Boolean)
+            Enabled = False
+            MyBase.SetVisibleCore(value)
+            Enabled = True
+        End Sub
+
         ''' <summary>Hides the pop-up (the main window moved or resized).</summary>
         Public Sub FormHidden()
             HiddenByMain = Visible
