@@ -264,8 +264,14 @@ Public Class MainWindowTests
         Start()
         f.NavigateDic("maison")
         Pump(300)
-        Run("btnAddToStudyList", f.myCustomize.CurrentDefaultStudyCategory)
+        Dim search = CType(Field("cbSearch"), DevComponents.DotNetBar.ComboBoxItem)
+        search.Focus()
+        search.SelectionStart = search.Text.Length
+        Press("ctrl+d")
         Link("cmd://studyflag3")
+        ' The balloon of Ctrl+D leaves the keyboard focus and the caret in the search box.
+        Press("x")
+        Assert.Equal("maisonx", search.Text)
         Key(Keys.F5)
         Typed("maison")
         Sel(Rows.First(Function(r) r.Text = "maison"))

@@ -250,7 +250,7 @@ Partial Public Class CustomizeSQL
         If idx Is Nothing Then Exit Sub
         Dim cat As Long = CurrentDefaultStudyCategory
         If rating > 0 AndAlso Scalar("SELECT Word FROM StudyList WHERE Word=@p0 AND Kind=@p1 AND Tombstone=0", idx.Word, Kind(idx)) Is Nothing AndAlso AddStudyListItem(idx, Kind(idx), cat) Then
-            tray.ShowBalloonTip(5000, FrResource.GetText("FrmMain.Ballon.StudyTitle"), String.Format(FrResource.GetText("FrmMain.Ballon.Study"), idx.Word, StudyListCount(cat)), ToolTipIcon.Info)
+            ShowNoActivate(Sub() tray.ShowBalloonTip(5000, FrResource.GetText("FrmMain.Ballon.StudyTitle"), String.Format(FrResource.GetText("FrmMain.Ballon.Study"), idx.Word, StudyListCount(cat)), ToolTipIcon.Info))
         End If
         Exec("UPDATE StudyList SET Rating=@p2, ModTime=@p3 WHERE Word=@p0 AND Kind=@p1", idx.Word, Kind(idx), rating, Stamp())
         view.SetStudyRating(SqlGetStudyListItemRating(idx))

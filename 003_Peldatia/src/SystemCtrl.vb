@@ -382,12 +382,31 @@ Partial Public Module SystemCtrl
         frm.Activate()
     End Sub
 
-    ''' <summary>Types the text into the text box or combo box that has the focus, at its caret.</summary>
-    Private Sub TypeText(ByVal text As String)
+    ''' <summary>The control of the foreground form that has the focus.</summary>
+    Private Function FocusedControl() As Control
         Dim c As Control = ForegroundForm()
         While TypeOf c Is ContainerControl AndAlso CType(c, ContainerControl).ActiveControl IsNot Nothing
             c = CType(c, ContainerControl).ActiveControl
         End While
+        Return c
+    End Function
+
+    ''' <summary>
+    ''' Shows a window (show does it) as Windows shows a pop-up or a balloon, without activation:
+    ''' Mono gives the focus to every form it shows, so the control that held it gets it back (a
+    ''' combo box with its selection: Mono's selects all its text when it gets the focus).
+    ''' </summary>
+    Public Sub ShowNoActivate(ByVal show As Action)
+        Dim had As Control = FocusedControl(), box As ComboBox = TryCast(had, ComboBox)
+        Dim start As Integer = If(box Is Nothing, 0, box.SelectionStart), length As Integer = If(box Is Nothing, 0, box.SelectionLength)
+        show()
+        If had IsNot Nothing Then had.Focus()
+        If box IsNot Nothing Then box.Select(start, length)
+    End Sub
+
+    ''' <summary>Types the text into the text box or combo box that has the focus, at its caret.</summary>
+    Private Sub TypeText(ByVal text As String)
+        Dim c As Control = FocusedControl()
         If TypeOf c Is TextBoxBase Then
             CType(c, TextBoxBase).SelectedText = text
         ElseIf TypeOf c Is ComboBox Then

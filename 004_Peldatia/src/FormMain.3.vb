@@ -147,10 +147,10 @@ Partial Public Class FormMain
         ' The success balloon shows for 5000 ms, the failure balloon for 1000 ms. Both show
         ' the category's current item count.
         If addseccess Then
-            myNotifyIcon.ShowBalloonTip(5000, FrResource.GetText("FrmMain.Ballon.StudyTitle"), String.Format(FrResource.GetText("FrmMain.Ballon.Study"), myStatus.CurrentIdx.Word, myCustomize.StudyListCount(category).ToString), ToolTipIcon.Info)
+            ShowNoActivate(Sub() myNotifyIcon.ShowBalloonTip(5000, FrResource.GetText("FrmMain.Ballon.StudyTitle"), String.Format(FrResource.GetText("FrmMain.Ballon.Study"), myStatus.CurrentIdx.Word, myCustomize.StudyListCount(category).ToString), ToolTipIcon.Info))
             htmlViewer.SetStudyRating(1)
         Else
-            myNotifyIcon.ShowBalloonTip(1000, FrResource.GetText("FrmMain.Ballon.StudyTitle"), String.Format(FrResource.GetText("FrmMain.Ballon.Study1"), myCustomize.StudyListCount(category).ToString), ToolTipIcon.Info)
+            ShowNoActivate(Sub() myNotifyIcon.ShowBalloonTip(1000, FrResource.GetText("FrmMain.Ballon.StudyTitle"), String.Format(FrResource.GetText("FrmMain.Ballon.Study1"), myCustomize.StudyListCount(category).ToString), ToolTipIcon.Info))
         End If
 
     End Sub
