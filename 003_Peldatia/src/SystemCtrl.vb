@@ -392,7 +392,7 @@ Partial Public Module SystemCtrl
     End Function
 
     ''' <summary>
-    ''' Shows a window (show does it) as Windows shows a pop-up or a balloon, without activation:
+    ''' Shows a window (show does it) as Windows shows a tray balloon, without activation:
     ''' Mono gives the focus to every form it shows, so the control that held it gets it back (a
     ''' combo box with its selection: Mono's selects all its text when it gets the focus).
     ''' </summary>
