@@ -47,6 +47,9 @@ Public Class DictionaryTests
         Assert.True(dl.GetDicIdx("Eleve", True, idx, False))
         Assert.Equal("élève", idx.Word)
         idx = Nothing
+        Assert.True(dl.GetDicIdx("A", True, idx, False))
+        Assert.Equal("à", idx.Word)
+        idx = Nothing
         Assert.False(dl.GetDicIdx("livret", False, idx, False))
         Assert.Equal("maison", idx.Word)
     End Sub

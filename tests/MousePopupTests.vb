@@ -98,6 +98,10 @@ Public Class MousePopupTests
         Assert.DoesNotContain("去，走", PopupText)
         Popup.btnPrev.PerformClick()
         Assert.Contains("去，走", PopupText)
+        ' With every mouse dictionary hidden in the options, a step finds none and stays put.
+        f.DicFetch.MouseExpOrderList.Clear()
+        Popup.btnNext.PerformClick()
+        Assert.Contains("去，走", PopupText)
     End Sub
 
     <Fact> Public Sub OffShowsNothingAndWithAModifierOnlyWhileItIsHeld()

@@ -230,6 +230,14 @@ Public Class OptionsDialogTests
         Dim order = dl.ExpOrderList.ToList()
         Dialog(New Configuration, Nothing, True, Sub(f)
             Dim p = Panel(Of optDicLibs)(f, "btnDicLibs")
+            ' The online tab, opened while its list is still being fetched, is drawn when it comes in.
+            p.Tabs.SelectedIndex = 2
+            Dim sw = Stopwatch.StartNew()
+            While p.cbDicList.Items.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+                Application.DoEvents()
+            End While
+            Assert.Equal(2, p.cbDicList.Items.Count)
+            p.Tabs.SelectedIndex = 0
             ' The third dictionary moved to the top; the first, now in the second row, unticked.
             p.cbDicList.Items(2).Selected = True
             p.ToolStrip1.Items(0).PerformClick()

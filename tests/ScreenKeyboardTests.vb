@@ -175,6 +175,22 @@ Public Class ScreenKeyboardTests
         Assert.Equal("àcaféÇÇa va ? ", SearchText("àcaféÇÇa va ? "))
         Xdo("key ctrl+4")
         Assert.Equal("àcaféÇÇa va ? Très bien.", SearchText("àcaféÇÇa va ? Très bien."))
+        ' Ctrl+1 in a third program's window, one the pointer never left for the bar, types there.
+        Dim parler = Process.Start(New ProcessStartInfo("mono", "Parler.exe") With {.WorkingDirectory = Path.GetDirectoryName(New Uri(GetType(FrmFrkey).Assembly.CodeBase).LocalPath), .UseShellExecute = False})
+        Dim t As Date = Date.Now.AddSeconds(60)
+        While X11.Desktop.Windows().Length < 3 AndAlso Date.Now < t
+            Wait(200)
+        End While
+        Wait(1000)
+        ' Clicked, it takes the keyboard, as a window manager would give it (the test display has none).
+        X11.Desktop.Focus(X11.Desktop.Windows()(0))
+        Xdo("mousemove 640 400 click 1 type x")
+        Xdo("key ctrl+1")
+        Xdo("key ctrl+a ctrl+c")
+        Dim copied = Clipboard.GetText()
+        parler.Kill()
+        Assert.Equal("xÇa va ? ", copied)
+        Assert.Equal("àcaféÇÇa va ? Très bien.", SearchBox.Text)
     End Sub
 
     <Fact> Public Sub IntelliInputFollowsWhatIsTypedInTheMainWindowOfAnotherProcess()

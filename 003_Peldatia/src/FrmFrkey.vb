@@ -223,7 +223,7 @@ Public Class FrmFrkey
 
     ''' <summary>
     ''' The text goes in by replacing the clipboard contents and sending a paste to the window
-    ''' recorded on mouse enter. Whatever the clipboard held before is lost.
+    ''' recorded on mouse enter or hot key. Whatever the clipboard held before is lost.
     ''' </summary>
     Private Sub DoSend(ByVal CharToSend As String, ByVal AltCode As String)
         SetForegroundWindow(Me.ForGroundWnd)
@@ -253,6 +253,8 @@ Public Class FrmFrkey
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         Const WM_HOTKEY As Integer = &H312
         If m.Msg = WM_HOTKEY Then
+            ' A hot key is pressed where the user types, so that window takes the text.
+            Me.ForGroundWnd = GetForegroundWindow()
             Select Case m.WParam.ToInt32
                 Case MyHotkey.HotKeyList(0)
                     DoSend(config.Screenkey_ShortCutStr1, Nothing)

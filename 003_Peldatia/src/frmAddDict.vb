@@ -15,8 +15,9 @@ Public Class frmAddDict
     End Sub
 
     Private Sub frmAddDict_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim dicFetch As FrDataBase.DictionaryFetchPC = Nothing
         Try
-            Dim dicFetch As New FrDataBase.DictionaryFetchPC(DictFileName, MotherExePath)
+            dicFetch = New FrDataBase.DictionaryFetchPC(DictFileName, MotherExePath)
             sourceDicInfo = dicFetch.Database.GetDicInfo
             lbTxt.Text = sourceDicInfo.GetInfoTxt
             ' Only dictionaries whose header names AllProducts or Peldatia are accepted.
@@ -38,6 +39,7 @@ Public Class frmAddDict
             End If
             dicFetch.Dispose()
         Catch ex As Exception
+            If dicFetch IsNot Nothing Then dicFetch.Dispose()
             MsgBox(FrResource.GetText("FrmAddDict.Msg2"), MsgBoxStyle.Exclamation, "法语助手 ")
             DialogResult = Windows.Forms.DialogResult.Cancel
         End Try
@@ -55,6 +57,7 @@ Public Class frmAddDict
                 motherLib.SaveLibConfig()
                 DialogResult = Windows.Forms.DialogResult.OK
             End If
+        Catch ex As Exception
         Finally
             Close()
         End Try

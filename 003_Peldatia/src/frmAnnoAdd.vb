@@ -21,6 +21,8 @@ Public Class frmAnnoAdd
             TextBox1.SelectionStart = 0
             TextBox1.SelectionLength = 0
         End If
+        ' The note as shown, so btnOK_Click can tell an edit, a clearing included.
+        myAnnoText = TextBox1.Text
         ' In VB an empty string equals Nothing, so an empty word also hides the report button.
         If CurrentWord = Nothing Then
             Button1.Visible = False

@@ -22,7 +22,6 @@ Public Class frmBackup
         Try
 
             If FolderBrowserDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                Me.DialogResult = System.Windows.Forms.DialogResult.OK
                 PeldatiaBak = FolderBrowserDialog1.SelectedPath
                 ' Gives names like "Peldatia_Backup_yyyy_MM_dd.EuBak", so there is one file
                 ' per day.
@@ -31,6 +30,7 @@ Public Class frmBackup
                 ' before PerformBackup runs.
                 If File.Exists(PeldatiaBak) Then File.Delete(PeldatiaBak)
                 If mCustomizeClass.PerformBackup(PeldatiaBak) Then
+                    Me.DialogResult = System.Windows.Forms.DialogResult.OK
                     MsgBox(FrResource.GetText("frmBackup.MsgOk") & PeldatiaBak, MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, "法语助手 ")
                     Me.Close()
                 End If

@@ -96,6 +96,8 @@ Public Class frmSync
     Private Sub btnStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
         If tbUser.Text.Trim() <> _config.Sync_UserName Then
             _config.Sync_UserName = tbUser.Text.Trim()
+            ' The old account's token goes, so StartSync logs the new name in.
+            _config.Sync_Token = String.Empty
             mCustomizeClass.Sync_LastSyncTime = 125911296000000000L
         End If
         If _config.Sync_SavePass Then

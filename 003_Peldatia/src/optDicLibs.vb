@@ -45,7 +45,7 @@ Public Class optDicLibs
             Me.needRefresh = True
         End If
         ' The online list is fetched on a thread-pool thread so the page does not wait on the
-        ' network. onlineOrder is filled from that thread.
+        ' network. onlineOrder is filled from that thread through Invoke.
         Dim meth As New System.Windows.Forms.MethodInvoker(AddressOf Me.StartGetOnlineLib)
         meth.BeginInvoke(Nothing, Nothing)
         Me.GetCurrentOrder()
@@ -79,9 +79,8 @@ Public Class optDicLibs
     End Sub
 
     Private Sub lnkDown_Clicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
-        ' Tag holds the row index set in RefreshLibList, which is also the index into onlineOrder.
-        Dim idx As Integer = CType(CType(sender, LinkLabel).Tag, Integer)
-        Dim path As String = Me.onlineOrder(idx).DicPath
+        ' Tag holds the row's dictionary, which moves with the row.
+        Dim path As String = CType(CType(sender, LinkLabel).Tag, FrDataBase.DicInfo).DicPath
         Dim link As Uri = Nothing
         ' Only absolute http or https links are opened. Any other text from the fetched list is
         ' ignored without a message.
@@ -99,6 +98,8 @@ Public Class optDicLibs
         CType(cb.Tag, FrDataBase.DicInfo).IsVisible = cb.Checked
     End Sub
     Private Sub Tabs_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Tabs.SelectedIndexChanged
+        ' As at load: shown before the background fetch ends, the online list is redrawn by it.
+        If Me.Tabs.SelectedIndex = 2 Then Me.needRefresh = True
         GetCurrentOrder()
         RefreshLibList()
     End Sub
@@ -124,7 +125,7 @@ Public Class optDicLibs
                 Dim clicks As New EXControls.EXControlListViewSubItem
                 Dim lnkDown As New LinkLabel
                 lnkDown.Text = "下载"
-                lnkDown.Tag = i
+                lnkDown.Tag = Me.currentOrder(i)
                 AddHandler lnkDown.LinkClicked, AddressOf lnkDown_Clicked
                 libitem.SubItems.Add(clicks)
                 Me.cbDicList.AddControlToSubItem(lnkDown, clicks)
@@ -224,12 +225,15 @@ Public Class optDicLibs
                         Else
                             AddedDic.Add(NewItem.LibID)
                             ' Entries with Product_Id 1 go to the front. Several of them end up in
-                            ' reverse order, so feed order A, B becomes B, A.
-                            If NewItem.Product_Id = 1 Then
-                                Me.onlineOrder.Insert(0, NewItem)
-                            Else
-                                Me.onlineOrder.Add(NewItem)
-                            End If
+                            ' reverse order, so feed order A, B becomes B, A. The list is added to
+                            ' on the UI thread, which draws and reads it.
+                            Me.Invoke(New System.Windows.Forms.MethodInvoker(Sub()
+                                If NewItem.Product_Id = 1 Then
+                                    Me.onlineOrder.Insert(0, NewItem)
+                                Else
+                                    Me.onlineOrder.Add(NewItem)
+                                End If
+                            End Sub))
                         End If
                     End If
                 Loop Until SearchPosi >= OnLineLibLib.Length - 20

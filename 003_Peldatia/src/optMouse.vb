@@ -23,8 +23,9 @@ Public Class optMouse
                     cbMouseAuto.Checked = True
                 Case Configuration.MouseCapStatuses.Manual
                     ' CheckedChanged fires only on a change, and cbMouseAuto starts unchecked, so
-                    ' Manual has to disable cbNoChinese here.
+                    ' Manual has to disable cbNoChinese and cbMouseTans here.
                     cbNoChinese.Enabled = False
+                    cbMouseTans.Enabled = False
             End Select
             cbCtrl.Checked = .Mouse_CapWhileCtrl
             cbAlt.Checked = .Mouse_CapWhileAlt

@@ -91,6 +91,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
                 End If
                 Dim num As Integer = frfetchbase.Database.Header.DICT_ID
                 If num = -999 Then
+                    frfetchbase.Dispose()
                     Return False
                 End If
                 If Not (frfetchbase.Database.Header.PRODUCT_ID = TalnoViaProducts.Peldatia OrElse frfetchbase.Database.Header.PRODUCT_ID = TalnoViaProducts.AllProducts) Then
@@ -109,6 +110,8 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
                     End If
                     dicId = num
                     result = True
+                Else
+                    frfetchbase.Dispose()
                 End If
             End If
             ' A failed load for a specific id drops that id from both orders, so the next save no
@@ -657,7 +660,8 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
         idx = Math.Max(0, idx)
         idx = Math.Min(idx, MouseExpOrderList.Count - 1)
 
-        If Forward Then
+        ' An empty mouse order leaves idx at -1, where neither loop reads the list.
+        If Forward AndAlso idx >= 0 Then
             For idx = idx To MouseExpOrderList.Count - 1
                 GetLibHtml(MouseExpOrderList(idx), dbidx, Mydat, DicHTMLLayout.ExpFrameStyle.MouseDicDiv)
                 If HTMLLayout.DicSections.Length > 0 Then Exit For

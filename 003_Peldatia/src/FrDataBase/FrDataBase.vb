@@ -103,9 +103,10 @@ Namespace FrDataBase
                 End If
             End Get
             Set(ByVal value As Boolean)
-                ' Only True is written; assigning False leaves field 3 unchanged.
                 If value = True Then
                     CgStructData(3) = "1"
+                Else
+                    CgStructData(3) = ""
                 End If
             End Set
         End Property
@@ -778,12 +779,12 @@ Namespace FrDataBase
         Public Overridable ReadOnly Property MainDataBase() As DictionaryFetchBase
             Get
                 ' The main database lives under key 1. When it is missing, the libraries are
-                ' reloaded, but this call still returns Nothing, so callers must handle Nothing.
+                ' reloaded, which puts it back or throws.
                 If Libs.ContainsKey(1) Then
                     Return Libs(1)
                 Else
                     LoadLibs(True)
-                    Return Nothing
+                    Return Libs(1)
                 End If
             End Get
 

@@ -200,7 +200,7 @@ Namespace FrDataBase
 
             str0 = str0.Replace("œ", "o\")
             str0 = str0.Replace("ß", "b\")
-            str0 = str0.Replace("ä", "a\")
+            str0 = str0.Replace("ä", "a:")
 
             Return str0
         End Function
@@ -280,7 +280,7 @@ Namespace FrDataBase
             str0 = str0.Replace("c\", "ç")
 
             str0 = str0.Replace("o\", "œ")
-            str0 = str0.Replace("a\", "ä")
+            str0 = str0.Replace("a:", "ä")
             str0 = str0.Replace("b\", "ß")
             str0 = str0.Replace("n~", "ñ")
 

@@ -54,7 +54,14 @@ Namespace FrDataBase
                 fci = Asc(fchar(0)) - 97
                 If (fci >= 0) AndAlso (fci <= 25) Then
                     thisRec = GetDicIdx(Database.GetSecondIdxRecordID(fci))
-                    Return (thisRec.Word.ToLower = WordToFind)
+                    If thisRec.Word Is Nothing Then
+                        Return False
+                    End If
+                    If FindByIdx Then
+                        Return thisRec.Idx = WordToFind
+                    Else
+                        Return (thisRec.Word.ToLower = WordToFind)
+                    End If
                 End If
 
             ElseIf WordToFind.Length = 2 Then
@@ -347,11 +354,14 @@ Namespace FrDataBase
                 Try
                     ' "@word" in the URL template is replaced by the word, URL-encoded in the
                     ' dictionary's own encoding. The same encoding is used to read the reply.
-                    olnData.webReq = WebRequest.Create(olnData.URL_GETExp.Replace("@word", HttpUtility.UrlEncode(data.Word, olnData.dataEncoding)))
-                    DirectCast(olnData.webReq, System.Net.HttpWebRequest).UserAgent = "Mozilla/5.0 (Windows; U; Windows NT 6.1; en-US) AppleWebKit/533.4 (KHTML, like Gecko) Chrome/5.0.375.38 Safari/533.4"
-                    olnData.webReq.Timeout = 5000 '5秒钟超时
+                    ' Each lookup keeps its own request; the shared field only lets Dispose abort the
+                    ' latest.
+                    Dim webReq As WebRequest = WebRequest.Create(olnData.URL_GETExp.Replace("@word", HttpUtility.UrlEncode(data.Word, olnData.dataEncoding)))
+                    olnData.webReq = webReq
+                    DirectCast(webReq, System.Net.HttpWebRequest).UserAgent = "Mozilla/5.0 (Windows; U; Windows NT 6.1; en-US) AppleWebKit/533.4 (KHTML, like Gecko) Chrome/5.0.375.38 Safari/533.4"
+                    webReq.Timeout = 5000 '5秒钟超时
 
-                    Using resp As System.Net.WebResponse = olnData.webReq.GetResponse()
+                    Using resp As System.Net.WebResponse = webReq.GetResponse()
                         Using rs As IO.Stream = resp.GetResponseStream()
                             Using tr As New IO.StreamReader(rs, olnData.dataEncoding)
                                 data.Explain = tr.ReadToEnd()

@@ -119,8 +119,8 @@ Namespace FrDataBase
                     Dim oldRec As IntellisenseDicIndex = thisRec
                     Do
                         CurVal -= 1
-                        If CurVal < 2 Then Exit Do
                         thisRec = oldRec
+                        If CurVal < 1 Then Exit Do
                         oldRec = Database.ReadIndex(CurVal)
                     Loop While (OrdCpr.Compare(oldRec.Idx, WordToFind) >= 0)
                     Return thisRec
@@ -134,7 +134,7 @@ Namespace FrDataBase
             ' On a miss, the record that sorts after the word is returned where possible, with no
             ' flag marking the miss.
             If OrdCpr.Compare(thisRec.Idx, WordToFind) < 0 Then
-                If CurVal < Me.Database.RecordCount - 1 Then
+                If CurVal < Me.Database.RecordCount Then
                     thisRec = Me.Database.ReadIndex(CurVal + 1)
                 End If
             End If
