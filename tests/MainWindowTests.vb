@@ -302,6 +302,37 @@ Public Class MainWindowTests
         Run("AddHighLight", False)
         Assert.Contains("livre", f.myCustomize.GetSortedList(CustomizeSQL.CustomizeListType.TodayList, 1).Select(Function(i) i.Word))
         Assert.Contains("frmAnnoAdd", Dialog(Sub() Link("cmd://addnote")))
+        ' A note written, then cleared: each is kept as OK leaves it.
+        For Each note In {"revoir", ""}
+            Dialog(Sub() Link("cmd://addnote"), Sub(w)
+                                                   CType(w, frmAnnoAdd).TextBox1.Text = note
+                                                   CType(w, frmAnnoAdd).btnOK.PerformClick()
+                                               End Sub)
+            Assert.Equal(note, f.htmlViewer.GetInnerText("elCustomNoteChild"))
+        Next
+    End Sub
+
+    <Fact> Public Sub ALinkToAWordOpensItAndAnEmptyOneDoesNothing()
+        Start()
+        f.NavigateDic("aller")
+        Link("dic://venir")
+        Assert.Equal("venir", f.myStatus.CurrentIdx.Word)
+        Link("dic://")
+        Assert.Equal("venir", f.myStatus.CurrentIdx.Word)
+    End Sub
+
+    <Fact> Public Sub ArrowKeysAndEnterOnAnEmptyListMoveNothing()
+        Start()
+        Run("Ribbon_ItemClick", New DevComponents.DotNetBar.ButtonItem("btnHis"), EventArgs.Empty)
+        Typed("zzz")
+        Assert.Empty(Rows)
+        ' Typed in the search box, then Up; Down in the page; Enter in the search box.
+        Run("cbSearch_KeyDown", Nothing, New KeyEventArgs(Keys.Z))
+        Run("cbSearch_KeyDown", Nothing, New KeyEventArgs(Keys.Up))
+        f.htmlViewer.Focus()
+        Key(Keys.Down)
+        Run("cbSearch_KeyDown", Nothing, New KeyEventArgs(Keys.Enter))
+        Assert.Equal(FrmMainStatus.btnStatuses.HISTORY, f.myStatus.BtnStatus)
     End Sub
 
     <Fact> Public Sub HistoryStepsOneEntryPerKeyFromTheSearchBoxAndThePage()

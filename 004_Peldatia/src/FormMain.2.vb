@@ -158,7 +158,17 @@ Partial Public Class FormMain
 
     Private Sub UpdateStartupContent(ByVal s As String, ByVal DivID As String)
         Try
-            Me.htmlViewer.SetInnerHTML(DivID, s)
+            ' The news, downloads and proverb come from the network: scripts, frames, event
+            ' handlers and script links are dropped before the markup goes into the page.
+            Dim doc As New HtmlAgilityPack.HtmlDocument
+            doc.LoadHtml(s)
+            For Each n In doc.DocumentNode.Descendants().ToList()
+                If {"script", "iframe", "frame", "object", "embed"}.Contains(n.Name) Then n.Remove()
+                For Each a In n.Attributes.ToList()
+                    If a.Name.StartsWith("on") OrElse a.Value.ToLower().Contains("script:") Then a.Remove()
+                Next
+            Next
+            Me.htmlViewer.SetInnerHTML(DivID, doc.DocumentNode.OuterHtml)
         Catch ex As Exception
         End Try
     End Sub
@@ -281,6 +291,7 @@ Partial Public Class FormMain
             btnMouseAuto1.Text = btnMouseAuto.Text
         ElseIf myStatus.config.Mouse_CapStatus = Configuration.MouseCapStatuses.AutoCap Then
             btnMouseAuto.Text = GetText("FrmMain.btnMouseAuto")
+            btnMouseAuto1.Text = btnMouseAuto.Text
         End If
     End Sub
     Public Sub TTSSpeak(ByVal s As String)

@@ -239,6 +239,7 @@ Partial Public Class FormMain
                     myStatus.AppExiting = True
                     Me.Close()
                 End If
+                BackupForm.Dispose()
 
 
             Case "btnKeyToolBar"
@@ -269,6 +270,7 @@ Partial Public Class FormMain
             Case "btnSyncList"
                 Dim SyncConfigForm As New frmSync(myCustomize, myStatus.config, FakeTimeleft = 820710)
                 SyncConfigForm.ShowDialog()
+                SyncConfigForm.Dispose()
             Case "btnReg", "btnRibbonReg"
                 Dim registerForm As New frmREG
                 registerForm.ShowDialog()
@@ -287,6 +289,7 @@ Partial Public Class FormMain
             Case "btnAbout"
                 Dim AboutForm As New frmAbout(DicFetch.DatabaseVersion)
                 AboutForm.ShowDialog()
+                AboutForm.Dispose()
             Case "btnMouseAuto"
 
                 If Not btnMouseAuto.Checked Then
@@ -378,6 +381,7 @@ Partial Public Class FormMain
             Case "mnuAddStudyCatSet"
                 Dim mng As New frmCategory(myCustomize)
                 mng.ShowDialog()
+                mng.Dispose()
                 ' The category dialog may add, rename or remove categories, so the menu is
                 ' rebuilt after it closes.
                 RefreshCatMenu()
@@ -456,6 +460,7 @@ Partial Public Class FormMain
                 ActiveMe(False)
                 Dim AboutForm As New frmAbout(DicFetch.DatabaseVersion)
                 AboutForm.ShowDialog()
+                AboutForm.Dispose()
             Case "btnOption"
                 ActiveMe(False)
                 btnOptionClickEvent(Nothing)

@@ -25,9 +25,8 @@ Partial Public Class FormMain
 
     'Type Bouton 2, handy function
     Private Function CreateStriptMenuItem(ByVal name As String, ByVal text As String, ByVal tooltip As String, ByVal IconResName As String, Optional ByVal checked As Boolean = False, Optional ByVal IsMenuItem As Boolean = False, Optional ByVal GroupName As String = Nothing) As ToolStripMenuItem
-        Dim Btn As ToolStripMenuItem
+        Dim Btn As New ToolStripMenuItem(text)
         If IsMenuItem Then
-            Btn = New ToolStripMenuItem(text)
             AddHandler Btn.Click, AddressOf Menu_ItemClicked
         End If
         Btn.Name = name

@@ -475,7 +475,7 @@ Partial Public Class FormMain
             Case FrmMainStatus.btnStatuses.CG
                 tbCGEnterPressed(True)
             Case FrmMainStatus.btnStatuses.HISTORY
-                If LbLeft.Root.Nodes(0).Nodes.Count > 0 Then LbLeft.Root.Nodes(0).Nodes(0).IsSelected = True
+                If LbLeft.Root.Nodes.Count > 0 AndAlso LbLeft.Root.Nodes(0).Nodes.Count > 0 Then LbLeft.Root.Nodes(0).Nodes(0).IsSelected = True
             Case Else
                 tbDicEnterPressed()
         End Select

@@ -422,7 +422,7 @@ Partial Public Class FormMain
                 ElseIf Me.panelLeftFrame.Visible Then
                     If myStatus.BtnStatus = FrmMainStatus.btnStatuses.CG Then
                         LbLeft.NavigateBackword(1)
-                    ElseIf LbLeft.Root.Nodes(0).Nodes.Count > 0 Then
+                    ElseIf LbLeft.Root.Nodes.Count > 0 AndAlso LbLeft.Root.Nodes(0).Nodes.Count > 0 Then
 
                         ' On the first child, Up calls DicList_GetPrevoius instead of moving
                         ' inside the tree.
@@ -506,7 +506,7 @@ Partial Public Class FormMain
                 If myStatus.EnableHtmlScroll Then
                     Me.htmlViewer.Focus()
                     e.Handled = True
-                ElseIf Me.panelLeftFrame.Visible AndAlso _
+                ElseIf Me.panelLeftFrame.Visible AndAlso LbLeft.Root.Nodes.Count > 0 AndAlso _
                 LbLeft.Root.Nodes(0).Nodes.Count > 0 Then
                     If e.KeyCode = Keys.Down Then
                         LbLeft.NavigateForward(1)

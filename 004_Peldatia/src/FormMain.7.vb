@@ -44,6 +44,8 @@ Partial Public Class FormMain
 
         url = url.Replace("about:", "").ToLower()
         If url.EndsWith("/") Then url = url.TrimEnd("/"c)
+        ' Checked again: "dic://" or "about:x" is shorter than a scheme once stripped.
+        If url.Length < 6 Then Exit Sub
         Select Case url.Substring(0, 6)
             Case "dic://"
                 NavigateDic(HttpUtility.UrlDecode(url.Substring(6)).Trim)
