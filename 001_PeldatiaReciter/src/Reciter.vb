@@ -22,7 +22,7 @@ Public Class Reciter
         Get
             Dim cp As CreateParams = MyBase.CreateParams
             Dim OS As OperatingSystem = System.Environment.OSVersion
-            If (OS.Version.ToString > "5.1") Then cp.ClassStyle = cp.ClassStyle Or CS_DROPSHADOW
+            If (OS.Version > New Version(5, 1)) Then cp.ClassStyle = cp.ClassStyle Or CS_DROPSHADOW
             Return cp
         End Get
     End Property

@@ -359,7 +359,7 @@ Public Class FormSpeechMain
                     Try
                         ' FileMode.Open fails if the file vanished after the dialog; the Catch
                         ' reports it.
-                        Dim SR As New System.IO.StreamReader(New System.IO.FileStream(fd.FileName, IO.FileMode.Open))
+                        Dim SR As New System.IO.StreamReader(New System.IO.FileStream(fd.FileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
 
                         tbContent.Text = SR.ReadToEnd()
                         SR.Close()
