@@ -191,12 +191,7 @@ Public Class OptionsDialogTests
         Dialog(New Configuration, "btnDicLibs", True, Sub(f)
             Dim p = Panel(Of optDicLibs)(f)
             Assert.Equal(2, p.Tabs.SelectedIndex)
-            ' The online list is drawn when it comes in from the web stand-in.
-            Dim sw = Stopwatch.StartNew()
-            While p.cbDicList.Items.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
-                Application.DoEvents()
-            End While
-            Assert.Equal(2, p.cbDicList.Items.Count)
+            Assert.Equal(2, OnlineRows(p))
             p.Tabs.SelectedIndex = 0
             p.cbDicList.Items(1).Selected = True
             p.ToolStrip1.Items(0).PerformClick()
@@ -206,6 +201,15 @@ Public Class OptionsDialogTests
         Assert.Equal({order(1), order(0)}, dl2.ExpOrderList.Take(2))
         Assert.DoesNotContain(order(2), dl2.ExpOrderList)
     End Sub
+
+    ''' <summary>The rows of the online list, once it is drawn as it comes in from the web stand-in, or five seconds on.</summary>
+    Private Shared Function OnlineRows(ByVal p As optDicLibs) As Integer
+        Dim sw = Stopwatch.StartNew()
+        While p.cbDicList.Items.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
+            Application.DoEvents()
+        End While
+        Return p.cbDicList.Items.Count
+    End Function
 
     ''' <summary>The libraries of the output folder, as libcfg.xml has them.</summary>
     Private Shared Function Libs() As FrDataBase.DicLibsWindows
@@ -230,13 +234,9 @@ Public Class OptionsDialogTests
         Dim order = dl.ExpOrderList.ToList()
         Dialog(New Configuration, Nothing, True, Sub(f)
             Dim p = Panel(Of optDicLibs)(f, "btnDicLibs")
-            ' The online tab, opened while its list is still being fetched, is drawn when it comes in.
+            ' The online tab, opened while its list is still being fetched.
             p.Tabs.SelectedIndex = 2
-            Dim sw = Stopwatch.StartNew()
-            While p.cbDicList.Items.Count = 0 AndAlso sw.ElapsedMilliseconds < 5000
-                Application.DoEvents()
-            End While
-            Assert.Equal(2, p.cbDicList.Items.Count)
+            Assert.Equal(2, OnlineRows(p))
             p.Tabs.SelectedIndex = 0
             ' The third dictionary moved to the top; the first, now in the second row, unticked.
             p.cbDicList.Items(2).Selected = True

@@ -54,14 +54,7 @@ Namespace FrDataBase
                 fci = Asc(fchar(0)) - 97
                 If (fci >= 0) AndAlso (fci <= 25) Then
                     thisRec = GetDicIdx(Database.GetSecondIdxRecordID(fci))
-                    If thisRec.Word Is Nothing Then
-                        Return False
-                    End If
-                    If FindByIdx Then
-                        Return thisRec.Idx = WordToFind
-                    Else
-                        Return (thisRec.Word.ToLower = WordToFind)
-                    End If
+                    Return thisRec.Word IsNot Nothing AndAlso If(FindByIdx, thisRec.Idx = WordToFind, thisRec.Word.ToLower = WordToFind)
                 End If
 
             ElseIf WordToFind.Length = 2 Then
