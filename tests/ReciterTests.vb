@@ -112,8 +112,8 @@ Public Class ReciterTests
         Assert.True(s.Visible AndAlso s.Height >= 20 AndAlso s.Width >= 200)
         Assert.Equal("à", s.currentWord)
         Assert.StartsWith("prép. 在", s.currentExp)
-        Assert.True(s.t.Enabled)
-        Assert.Equal(100, s.t.Interval)
+        Assert.True(s.ScrollTimer.Enabled)
+        Assert.Equal(100, s.ScrollTimer.Interval)
     End Sub
 
     <Fact> Public Sub ScrollsTheRangeInTheChosenOrderMethodAndSpeedSpeakingEachWord()
@@ -122,7 +122,7 @@ Public Class ReciterTests
                           c.Rev_SortType = 1 : c.Rev_ScrollMethod = 1 : c.Rev_ScrollSpeed = 190 : c.Rev_ReadWord = True
                       End Sub)
         Dim s = Strip(f)
-        Assert.Equal(10, s.t.Interval)
+        Assert.Equal(10, s.ScrollTimer.Interval)
         Dim seen As New List(Of String) From {s.currentWord}
         Dim sw = Stopwatch.StartNew()
         While seen.Count < 5 AndAlso sw.ElapsedMilliseconds < 8000
@@ -142,10 +142,10 @@ Public Class ReciterTests
         Click(f, "btnBackward")
         Assert.Equal("zéro", s.currentWord)
         Click(f, "btnPause")
-        Assert.False(s.t.Enabled)
+        Assert.False(s.ScrollTimer.Enabled)
         Assert.True(CType(Bar(f).Items("btnPause"), ToolStripButton).Checked)
         Click(f, "btnPause")
-        Assert.True(s.t.Enabled)
+        Assert.True(s.ScrollTimer.Enabled)
     End Sub
 
     <Fact> Public Sub SettingsChangeDictionaryRangeOrderMethodAndSpeedAndCancelChangesNothing()
@@ -163,7 +163,7 @@ Public Class ReciterTests
         Assert.Equal("avoir", s.currentWord)
         Click(f, "btnForward")
         Assert.Equal("faire", s.currentWord)
-        Assert.Equal(50, s.t.Interval)
+        Assert.Equal(50, s.ScrollTimer.Interval)
         WhenOpen(Of Recite_Setting)(Sub(d)
                                         Assert.Equal({"法语例句库", "avoir"}, {d.cbFile.Text, d.cbBeginWord.SelectedItem})
                                         d.cbFile.SelectedIndex = 0 : d.cbSortType.SelectedIndex = 0 : d.TrackBarSpeed.Value = 20 : d.cbSpeech.Checked = True
@@ -171,7 +171,7 @@ Public Class ReciterTests
                                     End Sub)
         Click(f, "btnSetting")
         Assert.Equal("faire", s.currentWord)
-        Assert.Equal(50, s.t.Interval)
+        Assert.Equal(50, s.ScrollTimer.Interval)
         f.Close()
         Dim c As Configuration_Reciter = Nothing
         Configuration_Reciter.LoadConfiguration(c)

@@ -21,8 +21,7 @@ Public Class Reciter
     Protected Overrides ReadOnly Property CreateParams() As System.Windows.Forms.CreateParams
         Get
             Dim cp As CreateParams = MyBase.CreateParams
-            Dim OS As OperatingSystem = System.Environment.OSVersion
-            If (OS.Version > New Version(5, 1)) Then cp.ClassStyle = cp.ClassStyle Or CS_DROPSHADOW
+            If (System.Environment.OSVersion.Version > New Version(5, 1)) Then cp.ClassStyle = cp.ClassStyle Or CS_DROPSHADOW
             Return cp
         End Get
     End Property
@@ -187,9 +186,8 @@ Public Class Reciter
             .cbSpeech.Checked = config.Rev_ReadWord
             .TrackBarSpeed.Value = config.Rev_ScrollSpeed
 
-            Dim res As DialogResult = .ShowDialog
             ' Cancelling leaves config untouched and skips the refresh.
-            If Not res = DialogResult.OK Then Return
+            If Not .ShowDialog = DialogResult.OK Then Return
             ' The dictionary is switched only when an entry was picked from the list. Otherwise
             ' the current one is kept.
             If Not (.cbFile.SelectedIndex = -1 OrElse .cbFile.Text = "") Then
@@ -209,7 +207,7 @@ Public Class Reciter
             config.Rev_ScrollSpeed = .TrackBarSpeed.Value
             config.Rev_ReadWord = .cbSpeech.Checked
             ' A higher speed gives a shorter interval: speed 150 gives 50.
-            ScrollWord.t.Interval = 200 - config.Rev_ScrollSpeed
+            ScrollWord.ScrollTimer.Interval = 200 - config.Rev_ScrollSpeed
             ScrollWord.RefreshDic()
         End With
     End Sub
@@ -238,7 +236,7 @@ Public Class Reciter
             Case "btnAbout"
                 ' A form shown with ShowDialog is only hidden on close, not disposed, so it is
                 ' disposed here.
-                Dim About As New frmAbout("") : Dim res As DialogResult = About.ShowDialog : About.Dispose()
+                Dim About As New frmAbout("") : About.ShowDialog() : About.Dispose()
             Case "btnRunPeldatia"
                 SearchInPeldatia(ScrollWord.currentWord)
             Case "btnRunScreenKey"

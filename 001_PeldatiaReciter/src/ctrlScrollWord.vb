@@ -4,14 +4,14 @@ Imports Peldatia.FrDataBase
 ''' The reciter's word strip: shows the words of the chosen dictionary (Rev_CurrentDicName, else
 ''' the Rev_CurrentDicType-th of DicList) from Rev_BeginLine to Rev_EndLine, each with its short
 ''' explanation, in the order Rev_SortType (0 dictionary order, 1 reverse, 2 random). Each tick
-''' of t moves the text: Rev_ScrollMethod 0 scrolls it from right to left, 1 slides each word up
+''' of ScrollTimer moves the text: Rev_ScrollMethod 0 scrolls it from right to left, 1 slides each word up
 ''' and holds it a while. A word is spoken as it comes when Rev_ReadWord is set. A line is known
 ''' by its word, the form Rev_LastViewedline keeps.
 ''' </summary>
 Public Class ctrlScrollWord
     Inherits Control
 
-    Public WithEvents t As New Timer
+    Public WithEvents ScrollTimer As New Timer
     Public currentWord As String = ""
     Public currentExp As String = ""
     Private config As Configuration_Reciter
@@ -31,9 +31,9 @@ Public Class ctrlScrollWord
         DoubleBuffered = True
         Size = New Size(230, 22)
         Font = New Font(SystemFonts.MenuFont.FontFamily, 9)
-        t.Interval = 200 - config.Rev_ScrollSpeed
+        ScrollTimer.Interval = 200 - config.Rev_ScrollSpeed
         RefreshDic()
-        t.Start()
+        ScrollTimer.Start()
     End Sub
 
     ''' <summary>The dictionaries with words, in the user's order: the main one, then each local library shown.</summary>
@@ -100,11 +100,11 @@ Public Class ctrlScrollWord
 
     ''' <summary>Stops the strip where it is; every caller passes False.</summary>
     Public Sub SuspendScroll(ByVal flag As Boolean)
-        t.Stop()
+        ScrollTimer.Stop()
     End Sub
 
     Public Sub ResumeScroll(ByVal flag As Boolean)
-        t.Start()
+        ScrollTimer.Start()
     End Sub
 
     ''' <param name="whole">True: shown at once where it is read (a step the user asked for); else it comes in.</param>
@@ -119,7 +119,7 @@ Public Class ctrlScrollWord
         End If
     End Sub
 
-    Private Sub t_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles t.Tick
+    Private Sub ScrollTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles ScrollTimer.Tick
         ticks += 1
         Dim done As Boolean
         If config.Rev_ScrollMethod = 0 Then
@@ -149,7 +149,7 @@ Public Class ctrlScrollWord
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
-            t.Dispose()
+            ScrollTimer.Dispose()
             If speech IsNot Nothing Then speech.StopSpeak()
         End If
         MyBase.Dispose(disposing)
