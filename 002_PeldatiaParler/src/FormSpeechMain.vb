@@ -58,11 +58,9 @@ Public Class FormSpeechMain
     Private Sub FormSpeechMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         ' Handled at form level because the designer sets KeyPreview, so these keys arrive before
         ' the focused text box sees them.
-        Dim t As String
         Select Case e.KeyData
             Case Keys.Control + Keys.Enter
-                t = tbContent.Text
-                Call StartTranslation(t)
+                Call StartTranslation(tbContent.Text)
             Case Keys.Control + Keys.P
                 Call btnSpeak.PerformClick()
             Case (Keys.Control + Keys.V)
@@ -85,11 +83,11 @@ Public Class FormSpeechMain
             Me.ClientSize = New Size(740, 530)
             Me.SplitContainer1.Size = New Size(640, 375)
         Else
-            Dim b() As Screen = Screen.AllScreens
+            Dim screens() As Screen = Screen.AllScreens
             ' Only the last screen is checked. Example: width 740, right edge 1920, X 1500 ends at
             ' 2240, past 1910, so X becomes 1180.
-            If (config.Parler_Bound.X + config.Parler_Bound.Width > b(b.Length - 1).Bounds.Right - 10) Then
-                config.Parler_Bound.X = b(b.Length - 1).Bounds.Right - config.Parler_Bound.Width
+            If (config.Parler_Bound.X + config.Parler_Bound.Width > screens(screens.Length - 1).Bounds.Right - 10) Then
+                config.Parler_Bound.X = screens(screens.Length - 1).Bounds.Right - config.Parler_Bound.Width
             End If
             Me.Bounds = config.Parler_Bound
             SplitContainer1.SplitterDistance = config.Parler_SplitterDistance
@@ -396,8 +394,7 @@ Public Class FormSpeechMain
                     MsgBox(FrResource.GetText("Parler.PasteFail"), MsgBoxStyle.Exclamation, Me.Text)
                 End If
             Case "btnTrans"
-                Dim t As String = tbContent.Text
-                Call StartTranslation(t)
+                Call StartTranslation(tbContent.Text)
             Case "btnTransSel"
                 '如果有选中部分，就翻译选中的部分，如果没有选中，就翻译所有
                 Dim t As String = tbContent.SelectedText
@@ -415,7 +412,7 @@ Public Class FormSpeechMain
         End Select
 
         SystemCtrl.RegWriteData_User("SOFTWARE\Microsoft\Speech\Voices\Tokens\FRTTS", "Frequency", "11")
-        Dim Tt As String = CStr(SystemCtrl.RegReadData_Machine("SOFTWARE\Microsoft\Speech\Voices\Tokens\FRTTS", "Frequency", "ab"))
+        SystemCtrl.RegReadData_Machine("SOFTWARE\Microsoft\Speech\Voices\Tokens\FRTTS", "Frequency", "ab")
     End Sub
 
     Private myTrans As Translation
@@ -442,10 +439,9 @@ Public Class FormSpeechMain
     Private Sub GotExplainUpdate(ByVal o As Object, ByVal e As EventArgs)
         Dim exp As OnlineDicData = CType(o, OnlineDicData)
         tbTrans.Text = exp.Explain
-        Dim tmp As Integer = tbTrans.TextLength
         tbTrans.Focus()
         ' Selects the whole translation so it can be copied straight away.
-        tbTrans.SelectionLength = tmp
+        tbTrans.SelectionLength = tbTrans.TextLength
         Me.Cursor = Cursors.Default
         StatusBar1.Text = FrResource.GetText("Parler.Status") + "（该解释未经过人工核对，仅供参考）"
     End Sub
