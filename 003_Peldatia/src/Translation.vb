@@ -25,12 +25,12 @@ Public Class Translation
     End Sub
 
     Public Sub StartTranslate(ByVal text As String, ByVal lang As TranslateLanguages)
-        StartTranslate(New OnlineDicData(-999, "文章翻译", text, False), lang)
+        StartTranslate(New OnlineDicData(UNKNOWN_DICID, "文章翻译", text, False), lang)
     End Sub
 
     ''' <summary>fromLang and toLang are language codes (fr, zh, en) or "auto".</summary>
     Public Sub StartTranslate(ByVal text As String, ByVal fromLang As String, ByVal toLang As String)
-        Start(New OnlineDicData(-999, "文章翻译", text, False), fromLang, toLang)
+        Start(New OnlineDicData(UNKNOWN_DICID, "文章翻译", text, False), fromLang, toLang)
     End Sub
 
     Private Sub Start(ByVal data As OnlineDicData, ByVal fromLang As String, ByVal toLang As String)

@@ -65,7 +65,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
         _LibInfos = New Dictionary(Of Integer, DicInfo)
         
         ' The main file must carry header id 1; any other id makes this throw.
-        If Not LoadLib(ApplicationPath & "\dic\combined.bin", 1) Then
+        If Not LoadLib(ApplicationPath & "\dic\combined.bin", DICT_MainDICFileID) Then
             Throw New Exception("主词库读取错误")
         End If
 
@@ -90,7 +90,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
                     Return False
                 End If
                 Dim num As Integer = frfetchbase.Database.Header.DICT_ID
-                If num = -999 Then
+                If num = UNKNOWN_DICID Then
                     frfetchbase.Dispose()
                     Return False
                 End If
@@ -101,7 +101,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
 
                 ' A second file with an already loaded header id is rejected, so the first one
                 ' loaded wins.
-                If (num = dicId OrElse dicId = -999) AndAlso (Not _Libs.ContainsKey(num)) Then
+                If (num = dicId OrElse dicId = UNKNOWN_DICID) AndAlso (Not _Libs.ContainsKey(num)) Then
                     Libs.Add(num, frfetchbase)
                     If frfetchbase.IsOnlineDict Then
                         ' Only online dictionaries raise async results, which LibGotExplainAsync
@@ -116,7 +116,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
             End If
             ' A failed load for a specific id drops that id from both orders, so the next save no
             ' longer lists it.
-            If (Not result) AndAlso (Not dicId = -999) Then
+            If (Not result) AndAlso (Not dicId = UNKNOWN_DICID) Then
                 ExpOrderList.Remove(dicId)
                 MouseExpOrderList.Remove(dicId)
             End If
@@ -132,7 +132,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
     ''' </summary>
     Public Function DeleteLib(ByVal DicId As Integer) As Boolean
         Dim ifo As DicInfo = GetDicInfo(DicId)
-        If ifo.LibID < 1 OrElse ifo.LibID = 1 OrElse ifo.LibID = -999 Then
+        If ifo.LibID < 1 OrElse ifo.LibID = DICT_MainDICFileID OrElse ifo.LibID = UNKNOWN_DICID Then
             Return False
         End If
         If ifo.DicPath.Contains(ApplicationPath) Then
@@ -223,7 +223,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
             For i As Integer = 0 To xmlitem.Count - 1
                 If Integer.TryParse(xmlitem.Item(i).Attributes("libID").Value, libID) Then
                     ' Skips -999 and duplicate ids, so each id appears at most once in an order.
-                    If libID <> -999 AndAlso (Not ExpOrderList.Contains(libID)) Then
+                    If libID <> UNKNOWN_DICID AndAlso (Not ExpOrderList.Contains(libID)) Then
                         ExpOrderList.Add(libID)
                     End If
                 End If
@@ -234,7 +234,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
             MouseExpOrderList = New List(Of Integer)
             For i As Integer = 0 To xmlitem.Count - 1
                 If Integer.TryParse(xmlitem.Item(i).Attributes("libID").Value, libID) Then
-                    If libID <> -999 AndAlso (Not MouseExpOrderList.Contains(libID)) Then
+                    If libID <> UNKNOWN_DICID AndAlso (Not MouseExpOrderList.Contains(libID)) Then
                         MouseExpOrderList.Add(libID)
                     End If
                 End If
@@ -266,7 +266,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
                         _LibInfos.Add(orgIfo.LibID, orgIfo)
                         orgIfo = GetDicInfo(orgIfo.LibID)
                         orgIfo.IsVisible = False
-                        If orgIfo.LibID <> -999 Then
+                        If orgIfo.LibID <> UNKNOWN_DICID Then
                             _LibInfos(orgIfo.LibID) = orgIfo
                         End If
                     End If
@@ -276,9 +276,9 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
             ' Id -6 is appended to the explanation order whenever the lib list lacks it and the
             ' order does not have it yet. This is why DisableImageDict keeps a hidden -6 entry
             ' instead of removing it.
-            If Not _LibInfos.ContainsKey(-6) Then
-                _LibInfos.Add(-6, GetDicInfo(-6))
-                If Not ExpOrderList.Contains(-6) Then ExpOrderList.Add(-6)
+            If Not _LibInfos.ContainsKey(MainDB.IMAGE) Then
+                _LibInfos.Add(MainDB.IMAGE, GetDicInfo(MainDB.IMAGE))
+                If Not ExpOrderList.Contains(MainDB.IMAGE) Then ExpOrderList.Add(MainDB.IMAGE)
             End If
             xmldoc = Nothing
             Return True
@@ -293,11 +293,11 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
     ''' re-add it to the explanation order.
     ''' </summary>
     Public Sub DisableImageDict()
-        ExpOrderList.Remove(-6)
-        If Not _LibInfos.ContainsKey(-6) Then
-            _LibInfos.Add(-6, GetDicInfo(-6))
+        ExpOrderList.Remove(MainDB.IMAGE)
+        If Not _LibInfos.ContainsKey(MainDB.IMAGE) Then
+            _LibInfos.Add(MainDB.IMAGE, GetDicInfo(MainDB.IMAGE))
         End If
-        _LibInfos(-6).IsVisible = False
+        _LibInfos(MainDB.IMAGE).IsVisible = False
         SaveLibConfig()
     End Sub
     Public Function SaveLibConfig() As Boolean
@@ -362,23 +362,23 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
         ' Fixed order for the main-data sections, followed by every loaded lib except 1. The mouse
         ' order gets no -6.
         ExpOrderList.Clear()
-        ExpOrderList.Add(-1)
-        ExpOrderList.Add(-5)
-        ExpOrderList.Add(-4)
-        ExpOrderList.Add(-2)
-        ExpOrderList.Add(-3)
-        ExpOrderList.Add(-6)
+        ExpOrderList.Add(MainDB.FC)
+        ExpOrderList.Add(MainDB.SPEC)
+        ExpOrderList.Add(MainDB.SYN)
+        ExpOrderList.Add(MainDB.FF)
+        ExpOrderList.Add(MainDB.FE)
+        ExpOrderList.Add(MainDB.IMAGE)
 
-        MouseExpOrderList.Add(-1)
-        MouseExpOrderList.Add(-5)
-        MouseExpOrderList.Add(-4)
-        MouseExpOrderList.Add(-2)
-        MouseExpOrderList.Add(-3)
+        MouseExpOrderList.Add(MainDB.FC)
+        MouseExpOrderList.Add(MainDB.SPEC)
+        MouseExpOrderList.Add(MainDB.SYN)
+        MouseExpOrderList.Add(MainDB.FF)
+        MouseExpOrderList.Add(MainDB.FE)
 
         For Each libID As Integer In Libs.Keys
             ' Id 1 is never listed; its content reaches the page through the negative section ids
             ' that GetLibHtml renders from the main data.
-            If libID = 1 Then
+            If libID = DICT_MainDICFileID Then
                 Continue For
             End If
 
@@ -446,7 +446,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
                     End If
                 Next
                 If Not dbLoaded Then
-                    Dim LibId As Integer = -999
+                    Dim LibId As Integer = UNKNOWN_DICID
                     If LoadLib(dbPaths(i), LibId) Then
                         If Not ExpOrderList.Contains(LibId) Then
                             ExpOrderList.Add(LibId)
@@ -480,34 +480,34 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
         Dim ifo As DicInfo
         For idx As Integer = 0 To ExpOrderList.Count - 1
             ifo = GetDicInfo(ExpOrderList(idx))
-            If ifo.LibID <> -999 Then
+            If ifo.LibID <> UNKNOWN_DICID Then
                 expOrder.Add(ifo)
             End If
         Next
         Dim mouseExp As DicInfo
         For idx As Integer = 0 To MouseExpOrderList.Count - 1
             mouseExp = GetDicInfo(MouseExpOrderList(idx))
-            If mouseExp.LibID <> -999 Then
+            If mouseExp.LibID <> UNKNOWN_DICID Then
                 mouseOrder.Add(mouseExp)
             End If
         Next
 
-        InsertInvisibleDicItem(-1, expOrder)
-        InsertInvisibleDicItem(-1, mouseOrder)
+        InsertInvisibleDicItem(MainDB.FC, expOrder)
+        InsertInvisibleDicItem(MainDB.FC, mouseOrder)
 
-        InsertInvisibleDicItem(-2, expOrder)
-        InsertInvisibleDicItem(-2, mouseOrder)
+        InsertInvisibleDicItem(MainDB.FF, expOrder)
+        InsertInvisibleDicItem(MainDB.FF, mouseOrder)
 
-        InsertInvisibleDicItem(-3, expOrder)
-        InsertInvisibleDicItem(-3, mouseOrder)
+        InsertInvisibleDicItem(MainDB.FE, expOrder)
+        InsertInvisibleDicItem(MainDB.FE, mouseOrder)
 
-        InsertInvisibleDicItem(-4, expOrder)
-        InsertInvisibleDicItem(-4, mouseOrder)
+        InsertInvisibleDicItem(MainDB.SYN, expOrder)
+        InsertInvisibleDicItem(MainDB.SYN, mouseOrder)
 
-        InsertInvisibleDicItem(-5, expOrder)
-        InsertInvisibleDicItem(-5, mouseOrder)
+        InsertInvisibleDicItem(MainDB.SPEC, expOrder)
+        InsertInvisibleDicItem(MainDB.SPEC, mouseOrder)
 
-        InsertInvisibleDicItem(-6, expOrder)
+        InsertInvisibleDicItem(MainDB.IMAGE, expOrder)
 
         For Each ifo In _LibInfos.Values
             InsertInvisibleDicItem(ifo.LibID, expOrder)
@@ -518,7 +518,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
     ''' Id 1 and ids already in the list are never added.
     ''' </summary>
     Private Sub InsertInvisibleDicItem(ByVal DicID As Integer, ByRef ifoList As List(Of DicInfo))
-        If DicID = 1 OrElse ifoList Is Nothing Then
+        If DicID = DICT_MainDICFileID OrElse ifoList Is Nothing Then
             Return
         End If
 
@@ -532,7 +532,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
 
         If Not found Then
             Dim ifo As DicInfo = GetDicInfo(DicID)
-            If ifo.LibID <> -999 Then
+            If ifo.LibID <> UNKNOWN_DICID Then
                 ifo.IsVisible = False
                 ifoList.Add(ifo)
             End If
@@ -544,7 +544,6 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
     Public Function GetCustomDicExplain(ByVal word As String, ByVal exp As String) As String
         HTMLLayout.NewExp(word, Nothing, DicHTMLLayout.ExpFrameStyle.Normal)
         HTMLLayout.AddExpSection("DicCus", "我添加的解释", exp)
-        Dim tmpl As String = DicHTMLLayout.HtmlTemple_Dic.Replace("@HEADTEXT", word)
         Return HTMLLayout.GetMergedExp()
     End Function
 
@@ -596,7 +595,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
         ' Indexes from other libraries are re-resolved by word in the main data. If the word is
         ' missing, Mydat stays Nothing and only the libraries in the order list are searched by
         ' word.
-        If dbidx.LibID <> 1 Then
+        If dbidx.LibID <> DICT_MainDICFileID Then
             Dim dbidx2 As DBIndex = Nothing
             If MainDataBase.GetDicIdx(dbidx.Word, False, dbidx2) Then
                 dbidx = dbidx2
@@ -645,7 +644,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
         Dim Mydat As DicData = Nothing
         Dim result As Boolean = True
 
-        If dbidx.LibID <> 1 Then
+        If dbidx.LibID <> DICT_MainDICFileID Then
             Dim dbidx2 As DBIndex = Nothing
             If MainDataBase.GetDicIdx(dbidx.Word, False, dbidx2) Then
                 dbidx = dbidx2
@@ -683,34 +682,34 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
     ''' from their own library.
     ''' </summary>
     Private Sub GetLibHtml(ByVal _LibID As Integer, ByRef dbidx As DBIndex, ByRef _mainData As DicData, ByVal expFrameStyle As DicHTMLLayout.ExpFrameStyle)
-        If _LibID <= 0 OrElse _LibID = 1 Then
+        If _LibID <= 0 OrElse _LibID = DICT_MainDICFileID Then
             If _mainData Is Nothing Then
                 Return
             End If
 
             Select Case _LibID
-                Case -1
+                Case MainDB.FC
                     HTMLLayout.AddExpSection("FC", GetText("Lib.MainDB_OC"), _mainData.ExpFC)
-                Case -3
+                Case MainDB.FE
                     HTMLLayout.AddExpSection("FE", GetText("Lib.MainDB_OE"), _mainData.ExpFE)
-                Case -2
+                Case MainDB.FF
                     HTMLLayout.AddExpSection("FF", GetText("Lib.MainDB_OO"), _mainData.ExpFF)
-                Case -4
+                Case MainDB.SYN
                     HTMLLayout.AddExpSection("SYN", GetText("Lib.MainDB_SYN"), _mainData.ExpSyn)
-                Case -5
+                Case MainDB.SPEC
                     HTMLLayout.AddExpSection("SPEC", GetText("Lib.MainDB_SPEC"), _mainData.ExpSpec)
             End Select
         Else
-            If _LibID = 9 Then
+            If _LibID = DICT_LjDICFileID Then
                 If _mainData Is Nothing Then
                     Return
                 End If
 
                 Dim _fetch As DictionaryFetchBase
                 If Libs.TryGetValue(_LibID, _fetch) Then
-                    Dim SynList As String = _mainData.ExpLJ
-                    If SynList <> "" Then
-                        HTMLLayout.AddExpSection("ID" + _LibID.ToString, _fetch.Database.GetDicInfo.DicName, SynList)
+                    Dim ljList As String = _mainData.ExpLJ
+                    If ljList <> "" Then
+                        HTMLLayout.AddExpSection("ID" + _LibID.ToString, _fetch.Database.GetDicInfo.DicName, ljList)
                     End If
                 End If
 
@@ -783,7 +782,7 @@ Partial Public Class DicLibsWindows : Inherits DicLibsBase
             AddHandler _myTrans.OnGotExplainAsync, AddressOf OnGetTransExp
         End If
 
-        Dim olnDat As New OnlineDicData(-999, "文章翻译", line, isMouse)
+        Dim olnDat As New OnlineDicData(UNKNOWN_DICID, "文章翻译", line, isMouse)
         _myTrans.StartTranslate(olnDat, Translation.TranslateLanguages.Auto)
         Return "<div id=""" & olnDat.Uuid & """>正在翻译, 请稍候...</div><br />"
     End Function

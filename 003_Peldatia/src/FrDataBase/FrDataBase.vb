@@ -512,14 +512,14 @@ Namespace FrDataBase
         Public Sub LoadHtmlTmple()
             Dim cssFile As String = FrResource.GetMainStyleFile()
             Dim cssStr As String = IO.File.ReadAllText(cssFile)
-            Dim jsFile As String = IO.File.ReadAllText(FrDBConstants.ApplicationPath & "\dat\res\main.js")
+            Dim jsStr As String = IO.File.ReadAllText(FrDBConstants.ApplicationPath & "\dat\res\main.js")
             ' "//_extra_javascript" is a script comment, so the template stays valid script even
             ' if it is left unreplaced.
-            HtmlTemple_Dic = FrResource.GetText("HtmlTemple.Dic").Replace("<!--cssstyle-->", cssStr).Replace("//_extra_javascript", jsFile)
+            HtmlTemple_Dic = FrResource.GetText("HtmlTemple.Dic").Replace("<!--cssstyle-->", cssStr).Replace("//_extra_javascript", jsStr)
 
             HtmlTemple_MouseCap = FrResource.GetText("HtmlTemple.MouseCap")
 
-            HtmlTemple_MouseCapBase = FrResource.GetText("HtmlTemple.MouseCapBase").Replace("<!--cssstyle-->", cssStr).Replace("//_extra_javascript", jsFile)
+            HtmlTemple_MouseCapBase = FrResource.GetText("HtmlTemple.MouseCapBase").Replace("<!--cssstyle-->", cssStr).Replace("//_extra_javascript", jsStr)
 
             HtmlTemple_DicDIV = FrResource.GetText("HtmlTemple.DicDIV")
         End Sub
@@ -675,7 +675,7 @@ Namespace FrDataBase
 #End Region
         Public Function GetDicFetch(ByVal DicID As Integer, ByRef thisFetch As DictionaryFetchBase, ByVal loadInvisibleLib As Boolean) As Boolean
             ' -999 is a sentinel that resolves to no dictionary.
-            If DicID = -999 Then
+            If DicID = UNKNOWN_DICID Then
                 Return False
             End If
 
@@ -780,11 +780,11 @@ Namespace FrDataBase
             Get
                 ' The main database lives under key 1. When it is missing, the libraries are
                 ' reloaded, which puts it back or throws.
-                If Libs.ContainsKey(1) Then
-                    Return Libs(1)
+                If Libs.ContainsKey(DICT_MainDICFileID) Then
+                    Return Libs(DICT_MainDICFileID)
                 Else
                     LoadLibs(True)
-                    Return Libs(1)
+                    Return Libs(DICT_MainDICFileID)
                 End If
             End Get
 
@@ -816,8 +816,7 @@ Namespace FrDataBase
             ' Libraries not yet loaded are not loaded here, and an unknown LibID yields an empty
             ' DBIndex.
             If GetDicFetch(LibID, df, False) Then
-                Dim dbi As DBIndex = df.Database.ReadIndex(RecordId)
-                Return dbi
+                Return df.Database.ReadIndex(RecordId)
             Else
                 Return New DBIndex
             End If
@@ -830,18 +829,16 @@ Namespace FrDataBase
                 If Libs.Count = 0 Then
                     Return False
                 End If
-                Dim qequed As List(Of Integer)
+                Dim queued As List(Of Integer)
                 If isMouse Then
-                    qequed = MouseExpOrderList
+                    queued = MouseExpOrderList
                 Else
-                    qequed = ExpOrderList
+                    queued = ExpOrderList
                 End If
-                Dim libkey As Integer
                 ' Libraries are tried in the user's set order, and the first exact hit returns at
                 ' once. A later library never overrides an earlier one.
-                For Each x As Integer In qequed
-                    libkey = x
-                    If GetDicFetch(libkey, thisDic, False) Then
+                For Each x As Integer In queued
+                    If GetDicFetch(x, thisDic, False) Then
                         ' Online dictionaries are skipped in this lookup.
                         If thisDic.Database.Header.DICT_TYPE <> DBEnums.DICTYPES.OnlineDic Then
                             If thisDic.GetDicIdx(WordToFind, FindByIdx, tmpRecIdx) Then

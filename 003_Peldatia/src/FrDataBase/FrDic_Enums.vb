@@ -222,11 +222,9 @@ Namespace FrDataBase
             Dim str0 As Char() = WordToRemove.ToLower.ToCharArray()
 
             Dim hasOe As Boolean = False
-            Dim uach As Char
             For i As Integer = 0 To str0.Length - 1
 
-                uach = str0(i)
-                Select Case uach
+                Select Case str0(i)
                     Case "à"c, "â"c, "ä"c, "á"c
                         str0(i) = "a"c
                     Case "è"c, "é"c, "ê"c, "ë"c

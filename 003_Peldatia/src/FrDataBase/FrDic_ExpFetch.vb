@@ -100,7 +100,7 @@ Namespace FrDataBase
             Dim HighVal As Integer
             Dim CurVal As Integer
 
-            GetFindRage(WordToFind, HighVal, LowVal)
+            GetFindRange(WordToFind, HighVal, LowVal)
             While (HighVal >= LowVal)
                 CurVal = (HighVal + LowVal) >> 1
                 thisRec = Database.ReadIndex(CurVal)
@@ -143,7 +143,7 @@ Namespace FrDataBase
             Dim HighVal As Integer
             Dim CurVal As Integer
 
-            GetFindRage(WordToFind, HighVal, LowVal)
+            GetFindRange(WordToFind, HighVal, LowVal)
             While HighVal >= LowVal
                 CurVal = (HighVal + LowVal) >> 1
                 thisRec = Me.Database.ReadIndex(CurVal)
@@ -169,7 +169,7 @@ Namespace FrDataBase
             Return False
         End Function
 
-        Private Sub GetFindRage(ByVal WordToFind As String, ByRef High As Integer, ByRef Low As Integer)
+        Private Sub GetFindRange(ByVal WordToFind As String, ByRef High As Integer, ByRef Low As Integer)
 
             ' Without a usable two-letter prefix, the whole index is searched, with records
             ' numbered from 1.

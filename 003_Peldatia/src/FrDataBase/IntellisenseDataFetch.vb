@@ -42,12 +42,10 @@ Namespace FrDataBase
         End Function
         Private Function GetListLong(ByVal headstr As String) As Array
             Dim rlist As New ArrayList
-            Dim rvala As IntellisenseDicIndex
             Dim High, Mid As Integer
-            rvala = GetDicIdx(headstr)
 
 
-            rlist.Add(rvala)
+            rlist.Add(GetDicIdx(headstr))
             Mid = currentID + 1
             ' Raising the last character marks where the prefix ends: "abc" is followed by "abd",
             ' and the records between the two hits all start with "abc". currentID is read right
