@@ -45,7 +45,7 @@ Public Class FrmFrkey
             btn.ToolTipText = FrResource.GetText("Frkey.IntelInput1")
             btn.Enabled = False
         Else
-            btn.ToolTipText = FrResource.GetText("Frkey.IntelInput2") & " | 快捷键：" & ctrlTextBoxShortKey.ProcessText(CType(config.ShortCut_IntelliInputOnOFF, System.Enum).ToString())
+            btn.ToolTipText = FrResource.GetText("Frkey.IntelInput2") & " | 快捷键：" & ctrlTextBoxShortKey.ProcessText(config.ShortCut_IntelliInputOnOFF.ToString())
             btn.Checked = config.ScreenKey_IntelliInput
             If config.ScreenKey_IntelliInput Then
                 myIntelliInput = New frmIntelliInput()
@@ -87,9 +87,9 @@ Public Class FrmFrkey
             config.ScreenKey_Position.X = allscreens(allscreens.Length - 1).Bounds.Right - Me.Width
         End If
 
-        ' -1 is HWND_TOPMOST and 16 is SWP_NOACTIVATE. The width adds 8 for the left grip panel,
+        ' 16 is SWP_NOACTIVATE. The width adds 8 for the left grip panel,
         ' and the height is fixed at 24.
-        SetWindowPos(Me.Handle.ToInt32, -1, config.ScreenKey_Position.X, config.ScreenKey_Position.Y, KeyBar.PreferredSize.Width + 8, 24, 16)
+        SetWindowPos(Me.Handle.ToInt32, HWND_TOPMOST, config.ScreenKey_Position.X, config.ScreenKey_Position.Y, KeyBar.PreferredSize.Width + 8, 24, 16)
         PanelLeft.Size = New System.Drawing.Size(8, 24)
         PanelRight.Size = New System.Drawing.Size(KeyBar.PreferredSize.Width, 24)
         ' This starts the bar just after the 8-pixel grip.
@@ -242,7 +242,7 @@ Public Class FrmFrkey
         Get
             Dim cp As CreateParams = MyBase.CreateParams
             ' 0x8000000 WS_EX_NOACTIVATE 
-            cp.ExStyle = cp.ExStyle Or CInt(&H8000000)
+            cp.ExStyle = cp.ExStyle Or &H8000000
             Return cp
         End Get
     End Property

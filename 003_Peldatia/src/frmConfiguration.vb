@@ -90,7 +90,7 @@ Public Class frmConfiguration
         Me.DialogResult = DialogResult.OK
     End Sub
     Private Sub CreateSidear(ByVal LoadTab As String)
-        Dim osystem, oDicLibs, osppper, oReg, oshortcuts, oscreenkey, oMouse, oAutoUpt As SuperTabItem
+        Dim osystem, oDicLibs, oSpeaker, oReg, oshortcuts, oscreenkey, oMouse, oAutoUpt As SuperTabItem
         osystem = New SuperTabItem
         osystem.Name = "btnSystem"
         osystem.Text = FrResource.GetText("Config.System.Name")
@@ -101,10 +101,10 @@ Public Class frmConfiguration
         oDicLibs.Text = FrResource.GetText("Config.DicLib.Name")
         SideBar.Tabs.Add(oDicLibs)
 
-        osppper = New SuperTabItem
-        osppper.Name = "btnSpeak"
-        osppper.Text = FrResource.GetText("Config.Speech.Name")
-        SideBar.Tabs.Add(osppper)
+        oSpeaker = New SuperTabItem
+        oSpeaker.Name = "btnSpeak"
+        oSpeaker.Text = FrResource.GetText("Config.Speech.Name")
+        SideBar.Tabs.Add(oSpeaker)
 
         oMouse = New SuperTabItem
         oMouse.Name = "btnMouse"

@@ -11,7 +11,7 @@ Public Class frmErrorReporter
         End If
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonExit.Click
+    Private Sub ButtonExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonExit.Click
         Me.Close()
         ' This dialog is closed before the main form is asked to close.
         SystemCtrl.CloseMainForm()

@@ -13,7 +13,7 @@ Partial Class frmSync
     Friend WithEvents lbPass As System.Windows.Forms.Label
     Friend WithEvents LinkRegNew As System.Windows.Forms.LinkLabel
     Friend WithEvents lbInfo As System.Windows.Forms.Label
-    Friend WithEvents cbAutoSync As System.Windows.Forms.CheckBox
+    Friend WithEvents cbSavePass As System.Windows.Forms.CheckBox
     Private Sub InitializeComponent()
         Me.btnStart = New System.Windows.Forms.Button()
         Me.btnClose = New System.Windows.Forms.Button()
@@ -24,7 +24,7 @@ Partial Class frmSync
         Me.tbPass = New System.Windows.Forms.TextBox()
         Me.lbUser = New System.Windows.Forms.Label()
         Me.lbPass = New System.Windows.Forms.Label()
-        Me.cbAutoSync = New System.Windows.Forms.CheckBox()
+        Me.cbSavePass = New System.Windows.Forms.CheckBox()
         Me.LinkRegNew = New System.Windows.Forms.LinkLabel()
         Me.progressBar = New System.Windows.Forms.ProgressBar()
         Me.lbProgress = New System.Windows.Forms.Label()
@@ -104,12 +104,12 @@ Partial Class frmSync
         Me.LinkRegNew.Text = FrResource.GetText("frmSync.lbReg")
         Me.LinkRegNew.TabIndex = 5
         '
-        'cbAutoSync
+        'cbSavePass
         '
-        Me.cbAutoSync.AutoSize = True
-        Me.cbAutoSync.Location = New System.Drawing.Point(99, 138)
-        Me.cbAutoSync.Text = FrResource.GetText("frmSync.cbSavePass")
-        Me.cbAutoSync.Checked = _config.Sync_SavePass
+        Me.cbSavePass.AutoSize = True
+        Me.cbSavePass.Location = New System.Drawing.Point(99, 138)
+        Me.cbSavePass.Text = FrResource.GetText("frmSync.cbSavePass")
+        Me.cbSavePass.Checked = _config.Sync_SavePass
         '
         'progressBar
         '
@@ -133,7 +133,7 @@ Partial Class frmSync
         Me.Controls.Add(Me.progressBar)
         Me.Controls.Add(Me.lbProgress)
         Me.Controls.Add(Me.LinkRegNew)
-        Me.Controls.Add(Me.cbAutoSync)
+        Me.Controls.Add(Me.cbSavePass)
         Me.Controls.Add(Me.lbPass)
         Me.Controls.Add(Me.lbUser)
         Me.Controls.Add(Me.tbPass)

@@ -23,7 +23,7 @@ Public Class frmSync
     Private Sub frmSync_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         tbUser.Text = _config.Sync_UserName
         tbPass.Text = _config.Sync_Pass
-        cbAutoSync.Checked = _config.Sync_SavePass
+        cbSavePass.Checked = _config.Sync_SavePass
     End Sub
 
     Private Sub StartSync()
@@ -135,10 +135,10 @@ Public Class frmSync
         SystemCtrl.ShellStart("http://www.dictionary.example/NewAccount.aspx")
     End Sub
 
-    Private Sub cbSave_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbAutoSync.CheckStateChanged
+    Private Sub cbSave_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbSavePass.CheckStateChanged
         ' Only registered users can change the save-password setting.
         If IsRegUser Then
-            _config.Sync_SavePass = cbAutoSync.Checked
+            _config.Sync_SavePass = cbSavePass.Checked
         End If
     End Sub
 End Class

@@ -26,9 +26,8 @@ Public Class optAutoUpdate
         If (tbUser.Text.Trim() <> Config.NET_Proxy_UserName) OrElse (tbPass.Text <> Config.NET_Proxy_Password) Then
             Config.NET_Proxy_UserName = tbUser.Text.Trim()
             Config.NET_Proxy_Password = tbPass.Text
-            Dim NCredential As New System.Net.NetworkCredential(Config.NET_Proxy_UserName, Config.NET_Proxy_Password)
             ' Process-wide: later web requests through the default proxy use these.
-            System.Net.WebRequest.DefaultWebProxy.Credentials = NCredential
+            System.Net.WebRequest.DefaultWebProxy.Credentials = New System.Net.NetworkCredential(Config.NET_Proxy_UserName, Config.NET_Proxy_Password)
         End If
     End Sub
 

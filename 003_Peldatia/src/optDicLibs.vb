@@ -224,11 +224,11 @@ Public Class optDicLibs
 
                         Else
                             AddedDic.Add(NewItem.LibID)
-                            ' Entries with Product_Id 1 go to the front. Several of them end up in
+                            ' Entries with Product_Id Peldatia go to the front. Several of them end up in
                             ' reverse order, so feed order A, B becomes B, A. The list is added to
                             ' on the UI thread, which draws and reads it.
                             Me.Invoke(New System.Windows.Forms.MethodInvoker(Sub()
-                                If NewItem.Product_Id = 1 Then
+                                If NewItem.Product_Id = FrDataBase.DBEnums.TalnoViaProducts.Peldatia Then
                                     Me.onlineOrder.Insert(0, NewItem)
                                 Else
                                     Me.onlineOrder.Add(NewItem)
@@ -240,9 +240,8 @@ Public Class optDicLibs
             End If
             If Me.needRefresh Then
                 Me.needRefresh = False
-                Dim meth As New System.Windows.Forms.MethodInvoker(AddressOf Me.RefreshLibList)
                 ' The list belongs to the UI thread, so the redraw is marshalled there.
-                Me.Invoke(meth)
+                Me.Invoke(New System.Windows.Forms.MethodInvoker(AddressOf Me.RefreshLibList))
             End If
         Catch ex As Exception
 
@@ -255,8 +254,7 @@ Public Class optDicLibs
             ' Row indices match currentOrder because rows are built in list order, and
             ' MoveLibOrder moves both together.
             Dim selItem As FrDataBase.DicInfo = Me.currentOrder(Me.cbDicList.SelectedIndices(0))
-            Dim InfoTxt As String = selItem.GetInfoTxt
-            MsgBox(InfoTxt, MsgBoxStyle.Information, selItem.DicName)
+            MsgBox(selItem.GetInfoTxt, MsgBoxStyle.Information, selItem.DicName)
         End If
     End Sub
 
@@ -282,7 +280,6 @@ Public Class optDicLibs
         Else
             Dim selIndex As Integer = Me.cbDicList.SelectedIndices(0)
             If selIndex < Me.cbDicList.Items.Count - 1 Then
-                Dim selItem As ListViewItem = Me.cbDicList.SelectedItems(0)
                 Me.MoveLibOrder(selIndex, selIndex + 1)
             End If
         End If
