@@ -73,8 +73,7 @@ Namespace Peldatia.Speech
         Public Function GetVoices(Optional RequiredAttributes As String = "", Optional OptionalAttributes As String = "") As ISpeechObjectTokens
             If voices Is Nothing Then
                 Dim list As New ISpeechObjectTokens
-                Dim lines = RunTool("espeak-ng", "--voices", Nothing).Split(ChrW(10))
-                For Each l In lines.Skip(1)
+                For Each l In RunTool("espeak-ng", "--voices", Nothing).Split(ChrW(10)).Skip(1)
                     ' Pty Language Age/Gender VoiceName File [Other languages]
                     Dim c = l.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
                     If c.Length < 5 Then Continue For

@@ -33,8 +33,7 @@ Public Module Server
         l.Start()
         Console.WriteLine("web stand-in listening on 127.0.0.1:80")
         Do
-            Dim ctx = l.GetContext()
-            Threading.ThreadPool.QueueUserWorkItem(AddressOf Handle, ctx)
+            Threading.ThreadPool.QueueUserWorkItem(AddressOf Handle, l.GetContext())
         Loop
     End Sub
 
@@ -312,8 +311,7 @@ Public Module Server
                 File.WriteAllText(f, t & vbLf & q("data"))
                 Send(res, "OK" & vbTab & t, "text/plain")
             ElseIf File.Exists(f) Then
-                Dim s = File.ReadAllText(f)
-                Send(res, "OK" & vbTab & s, "text/plain")
+                Send(res, "OK" & vbTab & File.ReadAllText(f), "text/plain")
             Else
                 Send(res, "OK" & vbTab & "0" & vbLf, "text/plain")
             End If

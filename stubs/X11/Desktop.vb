@@ -14,40 +14,40 @@ Namespace X11
     ''' timer of the calling thread's message loop.
     ''' </summary>
     Public NotInheritable Class Desktop
-        Private Const Lib11 As String = "libX11.so.6", LibXtst As String = "libXtst.so.6"
-        <DllImport(Lib11)> Private Shared Function XOpenDisplay(ByVal name As IntPtr) As IntPtr
+        Private Const LibX11 As String = "libX11.so.6", LibXtst As String = "libXtst.so.6"
+        <DllImport(LibX11)> Private Shared Function XOpenDisplay(ByVal name As IntPtr) As IntPtr
         End Function
-        <DllImport(Lib11)> Private Shared Function XCloseDisplay(ByVal d As IntPtr) As Integer
+        <DllImport(LibX11)> Private Shared Function XCloseDisplay(ByVal d As IntPtr) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XDefaultRootWindow(ByVal d As IntPtr) As IntPtr
+        <DllImport(LibX11)> Private Shared Function XDefaultRootWindow(ByVal d As IntPtr) As IntPtr
         End Function
-        <DllImport(Lib11)> Private Shared Function XGetInputFocus(ByVal d As IntPtr, ByRef w As IntPtr, ByRef revertTo As Integer) As Integer
+        <DllImport(LibX11)> Private Shared Function XGetInputFocus(ByVal d As IntPtr, ByRef w As IntPtr, ByRef revertTo As Integer) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XSetInputFocus(ByVal d As IntPtr, ByVal w As IntPtr, ByVal revertTo As Integer, ByVal time As IntPtr) As Integer
+        <DllImport(LibX11)> Private Shared Function XSetInputFocus(ByVal d As IntPtr, ByVal w As IntPtr, ByVal revertTo As Integer, ByVal time As IntPtr) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XQueryPointer(ByVal d As IntPtr, ByVal w As IntPtr, ByRef root As IntPtr, ByRef child As IntPtr, ByRef rootX As Integer, ByRef rootY As Integer, ByRef x As Integer, ByRef y As Integer, ByRef mask As Integer) As Boolean
+        <DllImport(LibX11)> Private Shared Function XQueryPointer(ByVal d As IntPtr, ByVal w As IntPtr, ByRef root As IntPtr, ByRef child As IntPtr, ByRef rootX As Integer, ByRef rootY As Integer, ByRef x As Integer, ByRef y As Integer, ByRef mask As Integer) As Boolean
         End Function
-        <DllImport(Lib11)> Private Shared Function XQueryTree(ByVal d As IntPtr, ByVal w As IntPtr, ByRef root As IntPtr, ByRef parent As IntPtr, ByRef children As IntPtr, ByRef n As Integer) As Integer
+        <DllImport(LibX11)> Private Shared Function XQueryTree(ByVal d As IntPtr, ByVal w As IntPtr, ByRef root As IntPtr, ByRef parent As IntPtr, ByRef children As IntPtr, ByRef n As Integer) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XGetWindowAttributes(ByVal d As IntPtr, ByVal w As IntPtr, ByRef a As WindowAttributes) As Integer
+        <DllImport(LibX11)> Private Shared Function XGetWindowAttributes(ByVal d As IntPtr, ByVal w As IntPtr, ByRef a As WindowAttributes) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XFree(ByVal p As IntPtr) As Integer
+        <DllImport(LibX11)> Private Shared Function XFree(ByVal p As IntPtr) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XKeysymToKeycode(ByVal d As IntPtr, ByVal keysym As IntPtr) As Byte
+        <DllImport(LibX11)> Private Shared Function XKeysymToKeycode(ByVal d As IntPtr, ByVal keysym As IntPtr) As Byte
         End Function
-        <DllImport(Lib11)> Private Shared Function XKeycodeToKeysym(ByVal d As IntPtr, ByVal keycode As Byte, ByVal index As Integer) As IntPtr
+        <DllImport(LibX11)> Private Shared Function XKeycodeToKeysym(ByVal d As IntPtr, ByVal keycode As Byte, ByVal index As Integer) As IntPtr
         End Function
-        <DllImport(Lib11)> Private Shared Function XGrabKey(ByVal d As IntPtr, ByVal keycode As Integer, ByVal modifiers As Integer, ByVal w As IntPtr, ByVal ownerEvents As Boolean, ByVal pointerMode As Integer, ByVal keyboardMode As Integer) As Integer
+        <DllImport(LibX11)> Private Shared Function XGrabKey(ByVal d As IntPtr, ByVal keycode As Integer, ByVal modifiers As Integer, ByVal w As IntPtr, ByVal ownerEvents As Boolean, ByVal pointerMode As Integer, ByVal keyboardMode As Integer) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XUngrabKey(ByVal d As IntPtr, ByVal keycode As Integer, ByVal modifiers As Integer, ByVal w As IntPtr) As Integer
+        <DllImport(LibX11)> Private Shared Function XUngrabKey(ByVal d As IntPtr, ByVal keycode As Integer, ByVal modifiers As Integer, ByVal w As IntPtr) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XUngrabKeyboard(ByVal d As IntPtr, ByVal time As IntPtr) As Integer
+        <DllImport(LibX11)> Private Shared Function XUngrabKeyboard(ByVal d As IntPtr, ByVal time As IntPtr) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XPending(ByVal d As IntPtr) As Integer
+        <DllImport(LibX11)> Private Shared Function XPending(ByVal d As IntPtr) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XNextEvent(ByVal d As IntPtr, ByVal ev As IntPtr) As Integer
+        <DllImport(LibX11)> Private Shared Function XNextEvent(ByVal d As IntPtr, ByVal ev As IntPtr) As Integer
         End Function
-        <DllImport(Lib11)> Private Shared Function XSync(ByVal d As IntPtr, ByVal discard As Boolean) As Integer
+        <DllImport(LibX11)> Private Shared Function XSync(ByVal d As IntPtr, ByVal discard As Boolean) As Integer
         End Function
         <DllImport(LibXtst)> Private Shared Function XTestFakeKeyEvent(ByVal d As IntPtr, ByVal keycode As Integer, ByVal press As Boolean, ByVal delay As IntPtr) As Integer
         End Function
