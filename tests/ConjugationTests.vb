@@ -21,7 +21,7 @@ Public Class ConjugationTests
         Return New ConjugaisonFetchPC(FrDBConstants.ApplicationPath + "\dic\cg.bin", Path.Combine(OutDir, "Peldatia.exe"))
     End Function
 
-    ' FormMain.DicList_InertNormalizedItem
+    ' FormMain.DicList_InsertNormalizedItem
     <Fact> Public Sub InflectedFormLeadsToItsBaseForm()
         Dim dl = Dic()
         Dim found As New List(Of String)

@@ -57,8 +57,7 @@ Partial Public Class FormMain
 
             '设置代理信息
             If myStatus.config.NET_Proxy_UserName <> Nothing Then
-                Dim netc As New System.Net.NetworkCredential(myStatus.config.NET_Proxy_UserName, myStatus.config.NET_Proxy_Password)
-                System.Net.WebRequest.DefaultWebProxy.Credentials = netc
+                System.Net.WebRequest.DefaultWebProxy.Credentials = New System.Net.NetworkCredential(myStatus.config.NET_Proxy_UserName, myStatus.config.NET_Proxy_Password)
             End If
 
             '查看是否有查询请求
@@ -100,7 +99,7 @@ Partial Public Class FormMain
             myStatus.MainfrmLoading = False
             If myStatus.config.System_RunMin Then
                 Me.WindowState = FormWindowState.Minimized
-                If Me.myStatus.HostOS < 2 Then ShowWindow(Me.Handle.ToInt32, 0)
+                If Me.myStatus.HostOS < FrmMainStatus.OSType.Windows7Up Then ShowWindow(Me.Handle.ToInt32, SW_HIDE)
             ElseIf myStatus.config.System_RunMax Then
                 Me.WindowState = FormWindowState.Maximized
             End If
@@ -394,7 +393,7 @@ Partial Public Class FormMain
         myStatus.RefreshingList = True
 
         Dim itm As CustomizeListItemSQL = myCustomize.HisList(myCustomize.currentHisIdx)
-        If CType(itm.dbidx.RecordType, Integer) = -9999 Then
+        If itm.dbidx.RecordType = FrDataBase.DBEnums.RecordItem_TYPE.DIC_Item Then
             btnDicClick(itm.Word)
             tbDicEnterPressed()
         Else

@@ -178,7 +178,7 @@ Partial Public Class FormMain
                 LbLeft.BeginUpdate()
                 LbLeftModel_dicList.Nodes.Clear()
                 Dim newrootnode As New LbLeftNode(If(Mode = 1, FrResource.GetText("FrmMain.AdvSearch2"), "模糊搜索"))
-                CType(newrootnode, Node).IsExpanded = True
+                newrootnode.IsExpanded = True
                 Dim found As IEnumerable(Of DBIndex) = If(Mode = 1, AdvSearch.PerformFullTextSearch(cbSearchTmp, DicFetch.MainDataBase, -1), AdvSearch.PerformDistanceSearch(cbSearchTmp, DicFetch.MainDataBase, -1))
                 For Each item As DBIndex In found
                     LBLeftAddNew(item, -1, newrootnode)
@@ -251,9 +251,9 @@ Partial Public Class FormMain
                 myStatus.BtnStatus = FrmMainStatus.btnStatuses.HISTORY
                 panelBarTitle.Text = FrResource.GetText("FrmMain.Lists.History")
             Case "btnStudy"
-                ' The status is changed only below 11. The study ribbon tab is selected in
+                ' The status is changed only below StudyList. The study ribbon tab is selected in
                 ' every case.
-                If myStatus.BtnStatus < 11 Then
+                If myStatus.BtnStatus < FrmMainStatus.btnStatuses.StudyList Then
                     myStatus.BtnStatus = FrmMainStatus.btnStatuses.StudyList
                     panelBarTitle.Text = FrResource.GetText("FrmMain.Lists.Study")
                 End If
@@ -362,15 +362,15 @@ Partial Public Class FormMain
             Case "mnuHightLight"
                 ' This relies on ToolBar2 item 6 being a ButtonItem. Reordering the toolbar
                 ' breaks this cast.
-                Dim cbStudyCat As DevComponents.DotNetBar.ButtonItem = CType(ToolBar2.Items.Item(6), DevComponents.DotNetBar.ButtonItem)
+                Dim btnHighLight As DevComponents.DotNetBar.ButtonItem = CType(ToolBar2.Items.Item(6), DevComponents.DotNetBar.ButtonItem)
                 ' This case's sender must be a LabelItem. Its BackColor becomes the button's
                 ' colour.
-                cbStudyCat.ForeColor = CType(myButton, DevComponents.DotNetBar.LabelItem).BackColor
+                btnHighLight.ForeColor = CType(myButton, DevComponents.DotNetBar.LabelItem).BackColor
                 ' An unnamed Color reports its ARGB value in hex as Name, and Color.Empty
                 ' reports "0". Name "0" therefore clears the highlight instead of painting
                 ' one.
-                If cbStudyCat.ForeColor.Name <> "0" Then
-                    myStatus.config.System_Main_HighLightColor = cbStudyCat.ForeColor.Name
+                If btnHighLight.ForeColor.Name <> "0" Then
+                    myStatus.config.System_Main_HighLightColor = btnHighLight.ForeColor.Name
                     AddHighLight(False)
                 Else
                     AddHighLight(True)
@@ -478,20 +478,20 @@ Partial Public Class FormMain
     ''' the manage entry always comes last after a group separator.
     ''' </summary>
     Public Sub RefreshCatMenu()
-        Dim ShowTextMenu As ButtonItem = CType(ToolBar2.Items.Item("btnAddToStudyList"), ButtonItem)
-        ShowTextMenu.SubItems.Clear()
+        Dim btnLists As ButtonItem = CType(ToolBar2.Items.Item("btnAddToStudyList"), ButtonItem)
+        btnLists.SubItems.Clear()
         For Each item As StudyCategoryItemSQL In myCustomize.StudyCategory
             If Not item.Tombstone Then
                 Dim menu = CreateToolbarButton("mnuAddStudyCat", item.Name, Nothing, Nothing, Nothing, False)
                 ' The CategoryId must convert to Long, because the click handler reads this
                 ' Tag back with CType(..., Long).
                 menu.Tag = item.CategoryId
-                ShowTextMenu.SubItems.Add(menu)
+                btnLists.SubItems.Add(menu)
             End If
         Next
         Dim menu2 = CreateToolbarButton("mnuAddStudyCatSet", FrResource.GetText("FrmMain.btnManageCat"), Nothing, "category16.png", Nothing, False)
         menu2.BeginGroup = True
-        ShowTextMenu.SubItems.Add(menu2)
+        btnLists.SubItems.Add(menu2)
     End Sub
 
 #End Region

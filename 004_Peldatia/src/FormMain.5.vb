@@ -186,7 +186,7 @@ Partial Public Class FormMain
         myStatus.BtnStatus = FrmMainStatus.btnStatuses.DIC_Blur
         Dim dbIDX As DBIndex
         Dim OneWord As String
-        Dim dbGraduate As Integer
+        Dim firstRecordId As Integer
         Dim lbNode As LbLeftNode
         ' Runs once; While True only gives the checks below a way to exit early.
         While True
@@ -203,7 +203,7 @@ Partial Public Class FormMain
             If (posCut2 > 0 AndAlso posCut2 < posCut1) OrElse posCut1 = 0 Then posCut1 = posCut2
             OneWord = cbSearchTmp.Substring(0, posCut1 - 1)
             Me.DicFetch.MainDataBase.GetDicIdx(OneWord, False, dbIDX)
-            dbGraduate = dbIDX.RecordId
+            firstRecordId = dbIDX.RecordId
             ' An empty prefix (wildcard in first position) or "z" has no usable next prefix, so
             ' "zzz" is the upper bound.
             If OneWord = Nothing OrElse OneWord.ToLower = "z" Then
@@ -218,7 +218,7 @@ Partial Public Class FormMain
             Me.LbLeftModel_dicList.Nodes.Add(lbNode)
             ' Scan record ids from the prefix's position up to the bound and keep words that match
             ' the VB Like pattern (? one character, * any run).
-            For jj = dbGraduate To dbIDX.RecordId
+            For jj = firstRecordId To dbIDX.RecordId
                 dbIDX = Me.DicFetch.MainDataBase.GetDicIdx(jj)
                 If dbIDX.Word Like cbSearchTmp Then
                     LBLeftAddNew(dbIDX, -1, lbNode)
@@ -235,11 +235,11 @@ Partial Public Class FormMain
             ' Stop growing the list upward once it holds more than 80 entries.
             If LbLeftModel_dicList.Nodes(0).Nodes.Count > 80 Then Exit Sub
             If Not LbLeftModel_dicList.Nodes Is Nothing And LbLeftModel_dicList.Nodes.Count <> 0 Then
-                Dim idxTime As Integer = 0
-                If Not LbLeft.SelectedNode Is Nothing Then idxTime = LbLeft.SelectedNode.Index
+                Dim selIndex As Integer = 0
+                If Not LbLeft.SelectedNode Is Nothing Then selIndex = LbLeft.SelectedNode.Index
                 ' Only at the top of the list is the record just before the first one fetched and
                 ' prepended, so moving up keeps extending the list.
-                If idxTime = 0 Then
+                If selIndex = 0 Then
                     Dim _LbLeftNode As LbLeftNode = LbLeftModel_dicList.Nodes(0).Nodes(0)
                     ' Record ids start at 1, so nothing exists before record 1.
                     If _LbLeftNode.dbIdx.RecordId > 1 Then
@@ -287,15 +287,15 @@ Partial Public Class FormMain
         Dim cgTMPIDX As DBIndex = Me.cgFetch.FindCG(cbSearchTmp)
         If cgTMPIDX IsNot Nothing Then
             Dim tenseTypes As New List(Of String)
-            Dim DBIndexes As List(Of String) = Me.cgFetch.GetCGOrgVerb(cgTMPIDX, tenseTypes, False)
+            Dim verbs As List(Of String) = Me.cgFetch.GetCGOrgVerb(cgTMPIDX, tenseTypes, False)
             Dim tmpLbNode As LbLeftNode
             Dim tmpDBIDX As DBIndex
-            For i = 0 To DBIndexes.Count - 1
+            For i = 0 To verbs.Count - 1
                 tmpDBIDX = Nothing
-                If Me.DicFetch.GetDicIdx(DBIndexes(i), False, tmpDBIDX, False) Then
+                If Me.DicFetch.GetDicIdx(verbs(i), False, tmpDBIDX, False) Then
                     tmpLbNode = New LbLeftNode
                     tmpLbNode.Text = tmpDBIDX.Word + " - 变位提示"
-                    ' tenseTypes runs parallel to DBIndexes; the tense line is added only when
+                    ' tenseTypes runs parallel to verbs; the tense line is added only when
                     ' tenses were returned.
                     If tenseTypes.Count > 0 Then
                         tmpLbNode.Text += (vbCrLf & "时态：" & tenseTypes(i))
@@ -319,9 +319,9 @@ Partial Public Class FormMain
         Dim DBIdx3 As DBIndex
         Me.DicFetch.PhraseFetch.GetDicIdx(cbSearchTmp, False, DBIdxTmp)
         ' Phrases that are also main dictionary words are left out to avoid duplicates; RecordType
-        ' -9998 marks a phrase node.
+        ' Phrase_Item marks a phrase node.
         If Not Me.DicFetch.GetDicIdx(DBIdxTmp.Word, False, DBidx2, False) Then
-            DBIdxTmp.RecordType = -9998
+            DBIdxTmp.RecordType = DBEnums.RecordItem_TYPE.Phrase_Item
             LBLeftAddNew(DBIdxTmp, 0, Me.LbLeftModel_dicList.Nodes(0))
         End If
         Dim count As Integer = 1
@@ -331,7 +331,7 @@ Partial Public Class FormMain
             DBIdx3 = Me.DicFetch.PhraseFetch.GetDicIdx(DBIdxTmp.RecordId + count)
             If DBIdx3.Idx IsNot Nothing AndAlso DBIdx3.Idx.Contains(cbSearchTmp) Then
                 If Not Me.DicFetch.GetDicIdx(DBIdx3.Word, False, DBidx2, False) Then
-                    DBIdx3.RecordType = -9998
+                    DBIdx3.RecordType = DBEnums.RecordItem_TYPE.Phrase_Item
                     LBLeftAddNew(DBIdx3, 0, Me.LbLeftModel_dicList.Nodes(0))
                 End If
             Else
@@ -342,7 +342,7 @@ Partial Public Class FormMain
         End While
     End Sub
 
-    Private Sub DicList_InertNormalizedItem(ByVal firstCandidateWord As String)
+    Private Sub DicList_InsertNormalizedItem(ByVal firstCandidateWord As String)
         ' Base forms derived by stripping word endings; the input itself is skipped.
         Dim DicListExactWord As List(Of NormalizeItem) = IndexOprt.RemoveWordEnds(cbSearchTmp)
         Dim lbitem As LbLeftNode
@@ -381,8 +381,9 @@ Partial Public Class FormMain
         ' A full-search entry is offered only when the first candidate differs from the input
         ' ignoring accents.
         If IndexOprt.RemoveAccentForIdx(firstCandidateWord) = IndexOprt.RemoveAccentForIdx(cbSearchTmp) Then Exit Sub
-        ' RecordType -9999 marks this node as a search request rather than a word.
-        DBIDX = New DBIndex(-9999, cbSearchTmp)
+        ' A DIC_Item index of the typed text; the node's Search category marks it as a search
+        ' request rather than a word.
+        DBIDX = New DBIndex(DBEnums.RecordItem_TYPE.DIC_Item, cbSearchTmp)
         LbItem = New LbLeftNode
         LbItem.Text = "搜索 " & DBIDX.Word
         LbItem.dbIdx = DBIDX
@@ -420,7 +421,7 @@ Partial Public Class FormMain
         InsertPhrase()
 
         LBLeftAddNew(dbFirstOne, -1, lbNode)
-        DicList_InertNormalizedItem(dbFirstOne.Word)
+        DicList_InsertNormalizedItem(dbFirstOne.Word)
         DicList_InsertCGItem()
         DicList_InsertDoFullSearchItem(dbFirstOne.Word)
         ''GetDicList填充 LbLeft_Dic 的Node

@@ -36,7 +36,7 @@ Partial Public Class FormMain
     End Sub
     Private Sub LbLeft_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles LbLeft.GotFocus
         ' In the first few modes, focus goes back to the search box so typing continues there.
-        If myStatus.BtnStatus <= 3 Then Me.cbSearch.Focus()
+        If myStatus.BtnStatus <= FrmMainStatus.btnStatuses.CG Then Me.cbSearch.Focus()
     End Sub
 
     Private Sub LbLeft_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LbLeft.SelectionChanged
@@ -61,16 +61,16 @@ Partial Public Class FormMain
                 Me.CleanNodeExpTags()
                 Me.dic_ShowExplain(sNode.dbIdx, sNode)
             Case TreeNodeCategories.CgItem
-                With CType(sNode, LbLeftNode)
+                With sNode
                     Debug.Assert(.dbIdx.IsCg)
                     cbSearchTmp = sNode.Text
                     cbSearch.Text = cbSearchTmp
                     cgFetch.GetCGDATA(-1, .dbIdx, False)
                     myStatus.CurrentIdx = .dbIdx
                     cgFetch.currentCGData.WhichCg = .dbIdx.WhichCg
-                    ' WhichCg 99 shows every category through CG_GenerateAll; any other value
+                    ' WhichCg ALL_CG shows every category through CG_GenerateAll; any other value
                     ' shows one category.
-                    If .dbIdx.WhichCg = 99 Then
+                    If .dbIdx.WhichCg = ConjugaisonFetchPC.ALL_CG Then
                         CG_Show(cgFetch.CG_GenerateAll(False, cgFetch.currentCGData))
                     Else
                         CG_Show(cgFetch.CG_Generate(False, cgFetch.currentCGData))
@@ -111,9 +111,9 @@ Partial Public Class FormMain
         cbSearch.Text = cbSearchTmp
         myStatus.RefreshingList = False
         myStatus.CurrentIdx = selectedItem
-        ' RecordType -999 entries are explained from the user's own note, with a fallback text
+        ' CUSTOMDIC_Item entries are explained from the user's own note, with a fallback text
         ' when no note exists.
-        If selectedItem.RecordType = -999 Then
+        If selectedItem.RecordType = DBEnums.RecordItem_TYPE.CUSTOMDIC_Item Then
             Dim curNote As String = myCustomize.GetCusWordExp(selectedItem.Word)
             If Not String.IsNullOrEmpty(curNote) Then
                 sExp = DicFetch.GetCustomDicExplain(selectedItem.Word, curNote)
@@ -122,14 +122,14 @@ Partial Public Class FormMain
             End If
             myCustomize.NeedRefreshAnno = True
         Else
-            If selectedItem.RecordType = -9998 Then
-                Dim dbIgnored As Peldatia.FrDataBase.DBIndex
+            If selectedItem.RecordType = DBEnums.RecordItem_TYPE.Phrase_Item Then
+                Dim keyIdx As Peldatia.FrDataBase.DBIndex
                 ' Word must contain a space here; the key is the text before the first space, and
                 ' with no space IndexOf gives -1 and Substring throws.
                 Dim keyWord As String = selectedItem.Word.Substring(0, selectedItem.Word.IndexOf(" "))
                 ' If the key is not found, the original index is kept and explained as it is.
-                If DicFetch.GetDicIdx(keyWord, False, dbIgnored, False) Then
-                    selectedItem = dbIgnored
+                If DicFetch.GetDicIdx(keyWord, False, keyIdx, False) Then
+                    selectedItem = keyIdx
                 End If
             End If
             sExp = DicFetch.GetHTMLExplain(selectedItem, canPostAsyncData)
@@ -203,7 +203,7 @@ Partial Public Class FormMain
             cgFetch.currentCGData.WhichCg = cgFetch.CGCategoryList(index).GetWhichCg
             ' The current index takes the chosen category as its RecordType.
             myStatus.CurrentIdx.RecordType = cgFetch.currentCGData.WhichCg
-            If cgFetch.currentCGData.WhichCg <> 99 Then
+            If cgFetch.currentCGData.WhichCg <> ConjugaisonFetchPC.ALL_CG Then
                 Me.CG_Show(cgFetch.CG_Generate(False, cgFetch.currentCGData))
             Else
                 CG_Show(cgFetch.CG_GenerateAll(False, cgFetch.currentCGData))
@@ -276,8 +276,8 @@ Partial Public Class FormMain
         If myStatus.MainfrmLoading Then Exit Sub
 
         If Me.WindowState = FormWindowState.Minimized Then
-            ' Only on hosts below Win32NT is the minimized window also hidden.
-            If myStatus.HostOS < System.PlatformID.Win32NT Then
+            ' Only on hosts below Windows 7 is the minimized window also hidden.
+            If myStatus.HostOS < FrmMainStatus.OSType.Windows7Up Then
                 SystemCtrl.ShowWindow(Me.Handle.ToInt32, SystemCtrl.SW_HIDE)
             End If
         Else
@@ -390,9 +390,8 @@ Partial Public Class FormMain
         TTSSpeak(txtSpeak)
     End Sub
     Private Sub cbSearch_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        Dim he As System.Windows.Forms.HandledMouseEventArgs = CType(e, System.Windows.Forms.HandledMouseEventArgs)
         ' Marking the wheel event handled stops it from changing the combo box selection.
-        he.Handled = True
+        CType(e, System.Windows.Forms.HandledMouseEventArgs).Handled = True
     End Sub
 
 

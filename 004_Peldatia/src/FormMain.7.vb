@@ -53,8 +53,7 @@ Partial Public Class FormMain
                 NavigateCG(url.Substring(6).Replace("%20", " ").Replace(ChrW(1) & ChrW(1), "").Trim, True)
             Case "about:", "oln://"
                 Dim sw As String = SystemCtrl.DecodeUrl(url.Substring(6).Replace("%20", " ").Replace(ChrW(1) & ChrW(1), "").Trim)
-                Dim aa As New DBIndex(CType(-9999, DBEnums.RecordItem_TYPE), sw)
-                NavigateDic(aa)
+                NavigateDic(New DBIndex(DBEnums.RecordItem_TYPE.DIC_Item, sw))
             Case "cmd://"
                 e.Cancel = False
                 Select Case url.Substring(6)
@@ -177,7 +176,7 @@ Partial Public Class FormMain
     End Sub
 
     Private Sub LoadThumbnail()
-        If Me.DicFetch.MainDataBase IsNot Nothing AndAlso Me.DicFetch.ExpOrderList.Contains(CInt(-6)) Then
+        If Me.DicFetch.MainDataBase IsNot Nothing AndAlso Me.DicFetch.ExpOrderList.Contains(DicLibsBase.MainDB.IMAGE) Then
             ' The thumbnail file is named after the word itself, with no extension.
             Dim path = IO.Path.Combine(FrDBConstants.myUserAppDataPath, "thumbs\") & myStatus.CurrentIdx.Word
             If File.Exists(path) Then
@@ -270,9 +269,9 @@ Partial Public Class FormMain
             lbFillSortedList(mySortedList)
         Else
             Dim node As New LbLeftNode("筛选 " & cbSearchTmp & " 开头的单词")
-            For index007 As Integer = 0 To mySortedList.Count - 1
-                If IndexOprt.IsSimilar(mySortedList(index007).Word, cbSearchTmp) Then
-                    LBLeftAddNew(mySortedList(index007).dbidx, mySortedList(index007).Rating, node)
+            For i As Integer = 0 To mySortedList.Count - 1
+                If IndexOprt.IsSimilar(mySortedList(i).Word, cbSearchTmp) Then
+                    LBLeftAddNew(mySortedList(i).dbidx, mySortedList(i).Rating, node)
                 End If
             Next
             If node.Nodes.Count > 0 Then LbLeftModel_dicList.Nodes.Add(node)
@@ -286,8 +285,8 @@ Partial Public Class FormMain
     Private Sub lbFillSortedList(ByVal mySortedList As List(Of CustomizeListItemSQL))
         ' 0 groups by add date, 1 by name, 2 by star rating. Any other value leaves the tree
         ' empty.
-        Dim IsDate As Integer = myStatus.config.System_LeftListSortType
-        If IsDate = 0 Then ' by adddate
+        Dim sortType As Integer = myStatus.config.System_LeftListSortType
+        If sortType = 0 Then ' by adddate
             ' Non-study lists ignore categories and leave the loop after the first pass. An empty
             ' StudyCategory therefore leaves the tree empty for every list type.
             For Each sc As StudyCategoryItemSQL In myCustomize.StudyCategory
@@ -341,7 +340,7 @@ Partial Public Class FormMain
                     Exit For
                 End If
             Next
-        ElseIf IsDate = 1 Then ' by name
+        ElseIf sortType = 1 Then ' by name
             If myStatus.BtnStatus = FrmMainStatus.btnStatuses.StudyList Then ' 生词单本身，需要分类
                 For Each sc As StudyCategoryItemSQL In myCustomize.StudyCategory
                     Dim rootNode As New LbLeftNode(sc.Name)
@@ -361,7 +360,7 @@ Partial Public Class FormMain
                     LBLeftAddNew(mySortedList(index0).dbidx, mySortedList(index0).Rating, LbLeftModel_dicList.Root)
                 Next
             End If
-        ElseIf IsDate = 2 Then
+        ElseIf sortType = 2 Then
             For Each sc As StudyCategoryItemSQL In myCustomize.StudyCategory
                 ' The plural label is used for 2 to 5 stars and the singular label for 0 and 1.
                 Dim starMain As String = FrResource.GetText("FrmMain.StudyStars")

@@ -107,7 +107,7 @@ Partial Public Class FormMain
         Dim item As CustomizeListItem = Nothing
         ' Which store the entry is removed from depends on the list the main window currently
         ' shows.
-        Select Case CType(myStatus.BtnStatus, FrmMainStatus.btnStatuses)
+        Select Case myStatus.BtnStatus
             Case FrmMainStatus.btnStatuses.ANNO
                 myCustomize.RemoveAnnoListItem(node.dbIdx)
             Case FrmMainStatus.btnStatuses.StudyList
@@ -184,7 +184,7 @@ Partial Public Class FormMain
         Dim node As LbLeftNode
         Dim Online As New LbLeftNode
         Online.Text = "在线百科"
-        Online.Category = CType(TreeNodeCategories.Online, TreeNodeCategories)
+        Online.Category = TreeNodeCategories.Online
         Online.IsExpanded = True
         ' The online node is inserted at index 0 after loading, so it sits above every node read
         ' from TreeIdx.bin.

@@ -226,7 +226,7 @@ Public Class FrmMouseCaption
         Next
         If idx Is Nothing Then
             If Not cfg.Mouse_ShowNoFound Then Exit Sub
-            idx = New DBIndex(CType(-9999, DBEnums.RecordItem_TYPE), word)
+            idx = New DBIndex(DBEnums.RecordItem_TYPE.DIC_Item, word)
         End If
         capIdx = idx
         Dim page = mother.DicFetch.GetHTMLExplain(idx, DicHTMLLayout.ExpFrameStyle.MouseCap, cfg.Mouse_ShowFirstExplain, mother.canPostAsyncData)

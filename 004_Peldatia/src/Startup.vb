@@ -55,8 +55,7 @@ Module Startup
         ' Only -1 starts the main window; any other result, including a found handle, ends the
         ' process here.
         If hwnd = -1 Then
-            Dim formMain As New FormMain
-            Windows.Forms.Application.Run(formMain)
+            Windows.Forms.Application.Run(New FormMain)
         End If
     End Sub
 
