@@ -107,7 +107,7 @@ Partial Public Class FormMain : Inherits RibbonForm
 #End Region
 
 #Region "Messges from drop captureform"
-    ' FormMain_SizeChanged (FormMain.6.vb) hides the capture form; FormMain_MouseClick (FormMain.8.vb) shows it again.
+    ' FormMain_SizeChanged (FormMain.Selection.vb) hides the capture form; FormMain_MouseClick (FormMain.LeftPanel.vb) shows it again.
 #End Region
 
 #Region "test reg"
