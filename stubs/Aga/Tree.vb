@@ -319,7 +319,7 @@ Namespace Aga.Controls.Tree
         Friend Sub SelectNode(ByVal n As Node)
             If n Is Selected Then Return
             Selected = n
-            Dim i As Integer = If(n Is Nothing, -1, Rows_().IndexOf(n))
+            Dim i As Integer = If(n Is Nothing, -1, ShownRows().IndexOf(n))
             If i >= 0 Then
                 Layout()
                 If tops(i) < _scroll Then _scroll = tops(i)
@@ -330,7 +330,7 @@ Namespace Aga.Controls.Tree
         End Sub
 
         Private Sub Navigate(ByVal d As Integer)
-            Dim r = Rows_()
+            Dim r = ShownRows()
             If r.Count = 0 Then Return
             Dim i As Integer = r.IndexOf(Selected) + d
             SelectNode(r(Math.Max(0, Math.Min(r.Count - 1, i))))
@@ -350,7 +350,7 @@ Namespace Aga.Controls.Tree
         End Function
 
         ' The shown rows: the top level, and the children of expanded nodes.
-        Private Function Rows_() As List(Of Node)
+        Private Function ShownRows() As List(Of Node)
             If rows Is Nothing Then
                 rows = New List(Of Node)
                 levels.Clear()
@@ -369,7 +369,7 @@ Namespace Aga.Controls.Tree
         End Sub
 
         Private Shadows Sub Layout()
-            Dim r = Rows_()
+            Dim r = ShownRows()
             If tops.Count = r.Count + 1 Then Return
             tops.Clear()
             tops.Add(0)
