@@ -124,7 +124,7 @@ Public Class DictionaryTests
         Dim dl = FirstStart()
         Dim expOrder As New List(Of DicInfo), mouseOrder As New List(Of DicInfo)
         dl.BuildExpOrderList(expOrder, mouseOrder)
-        Dim fe = expOrder.First(Function(d) d.LibID = -3)
+        Dim fe = expOrder.First(Function(d) d.LibID = DicLibsBase.MainDB.FE)
         expOrder.Remove(fe)
         expOrder.Insert(0, fe)
         expOrder.First(Function(d) d.LibID = 9).IsVisible = False

@@ -84,7 +84,7 @@ Public Class MainWindowTests
     End Function
 
     ''' <summary>A click on a tool bar button or menu item.</summary>
-    Private Sub Bar(ByVal name As String)
+    Private Sub ClickBar(ByVal name As String)
         Run("ToolBar2_ItemClick", New DevComponents.DotNetBar.ButtonItem(name), EventArgs.Empty)
         Pump(300)
     End Sub
@@ -235,7 +235,7 @@ Public Class MainWindowTests
         Run("lp_btnDel_Click", Nothing, EventArgs.Empty)
         f.lbFillList(True)
         Assert.DoesNotContain("maison", Rows.Select(Function(r) r.Text))
-        Assert.Contains("frmCategory", Dialog(Sub() Bar("mnuAddStudyCatSet")))
+        Assert.Contains("frmCategory", Dialog(Sub() ClickBar("mnuAddStudyCatSet")))
     End Sub
 
     <Fact> Public Sub GroupRowSelectedDeletesNoEntry()
@@ -410,7 +410,7 @@ Public Class MainWindowTests
 
     <Fact> Public Sub FontSizeIsAppliedAndKept()
         Start()
-        Bar("btnFont_0")
+        ClickBar("btnFont_0")
         Assert.Equal(13, f.myStatus.config.System_FontSize)
         Assert.Equal(13.0F, CType(f.htmlViewer.Controls(0), Browser.PageView).BaseFontSize)
     End Sub
@@ -420,7 +420,7 @@ Public Class MainWindowTests
         f.NavigateDic("chat")
         Pump(300)
         Dim click = Sub(name As String) Run("Ribbon_ItemClick", New DevComponents.DotNetBar.ButtonItem(name), EventArgs.Empty)
-        Assert.Contains("DialogForm", Dialog(Sub() Bar("btnSave"))) ' the save dialog
+        Assert.Contains("DialogForm", Dialog(Sub() ClickBar("btnSave"))) ' the save dialog
         Assert.Contains("frmBackup", Dialog(Sub() click("btnBackup")))
         Assert.Contains("frmSync", Dialog(Sub() click("btnSyncList")))
         Assert.Contains("frmAbout", Dialog(Sub() click("btnAbout")))

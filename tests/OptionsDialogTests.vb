@@ -166,7 +166,7 @@ Public Class OptionsDialogTests
 
     ''' <summary>Every public setting, as text, to tell whether Cancel left any of them changed.</summary>
     Private Shared Function Settings(ByVal c As Configuration) As String
-        Return String.Join("|", GetType(Configuration).GetFields().Select(Function(fi) fi.Name & "=" & If(TypeOf fi.GetValue(c) Is Array, String.Join(",", CType(fi.GetValue(c), Array).Cast(Of Object)), CStr(fi.GetValue(c)?.ToString()))))
+        Return String.Join("|", GetType(Configuration).GetFields().Select(Function(fi) fi.Name & "=" & If(TypeOf fi.GetValue(c) Is Array, String.Join(",", CType(fi.GetValue(c), Array).Cast(Of Object)), fi.GetValue(c)?.ToString())))
     End Function
 
     <Fact> Public Sub CancelKeepsEveryPanelsSettings()

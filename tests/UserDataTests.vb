@@ -144,7 +144,7 @@ Public Class UserDataTests
         s = New CustomizeSQL
         Assert.Equal("maison aller chat", Words(s.HisList))
         s.currentHisIdx += 2
-        Assert.Equal(-9999, CInt(s.HisList(s.currentHisIdx).dbidx.RecordType))
+        Assert.Equal(DBEnums.RecordItem_TYPE.DIC_Item, s.HisList(s.currentHisIdx).dbidx.RecordType)
         s.currentHisIdx -= 1
         Assert.Equal(3, CInt(s.HisList(s.currentHisIdx).dbidx.RecordType))
         Dim c As New Configuration
