@@ -86,6 +86,16 @@ Public Class HtmlControlTests
         Assert.Equal(at - 3, lit(0).Start)
     End Sub
 
+    <Fact> Public Sub NewPageStartsWithNothingSelected()
+        Dim h = NewView()
+        h.LoadHtml("<p>maison demeure</p>")
+        Engine(h).SelectRange(7, 7)
+        h.HighLightSelection("Yellow")
+        Assert.Equal("demeure", h.SelectedText)
+        h.LoadHtml("<p>livre ouvrage</p>")
+        Assert.Equal("", h.SelectedText)
+    End Sub
+
     <Fact> Public Sub DoubleClickedWordRaisesOnDbClickNav()
         Dim h = NewView(), word As String = Nothing
         AddHandler h.OnDbClickNav, Sub(w) word = w

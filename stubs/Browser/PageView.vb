@@ -76,7 +76,8 @@ Namespace Browser
             End Set
         End Property
 
-        ''' <summary>Shows new runs; the old form controls are disposed.</summary>
+        ''' <summary>Shows new runs; the old form controls are disposed. A new page (keepScroll False) starts
+        ''' with nothing selected; a re-render of the same page keeps its scroll and selection.</summary>
         Public Sub SetPage(ByVal newRuns As List(Of PageRun), ByVal keepScroll As Boolean)
             Dim y = -AutoScrollPosition.Y
             For Each r In Runs
@@ -91,7 +92,7 @@ Namespace Browser
                 If r.Field IsNot Nothing Then Controls.Add(r.Field)
             Next
             _text = sb.ToString()
-            If selStart + selLen > _text.Length Then selStart = 0 : selLen = 0
+            If Not keepScroll OrElse selStart + selLen > _text.Length Then selStart = 0 : selLen = 0
             DoLayout()
             AutoScrollPosition = New Point(0, If(keepScroll, y, 0))
             PlaceFields()
