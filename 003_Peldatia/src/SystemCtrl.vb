@@ -86,9 +86,11 @@ Partial Public Module SystemCtrl
         ShellStart("Peldatia.exe")
     End Sub
 
-    ''' <summary>The main window is the first form the program opened.</summary>
+    ''' <summary>Closes the main window, the first form the program opened, and ends the program: under
+    ''' Mono, a close from inside a modal dialog does not end Application.Run.</summary>
     Public Sub CloseMainForm()
         If Application.OpenForms.Count > 0 Then Application.OpenForms(0).Close()
+        Application.Exit()
     End Sub
 
     ''' <summary>No splash screen is shown by this program, so there is nothing to close.</summary>
